@@ -1,0 +1,56 @@
+Partial Class PeldevioDiab
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents lblAmputasjon As AxMBActiveLink.AxActiveLink
+    Public WithEvents chkAmputasjon As System.Windows.Forms.CheckBox
+    Public WithEvents picSaar As System.Windows.Forms.Panel
+    Public WithEvents lblSaar As AxMBActiveLink.AxActiveLink
+    Public WithEvents chkSaar As System.Windows.Forms.CheckBox
+    Public WithEvents picHypoglyk As System.Windows.Forms.Panel
+    Public WithEvents lblHypoglyk As AxMBActiveLink.AxActiveLink
+    Public WithEvents chkHypoglyk As System.Windows.Forms.CheckBox
+    Public WithEvents picM_HbA1c As System.Windows.Forms.Panel
+    Public WithEvents txtM_HbA1c As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_HbA1c As System.Windows.Forms.TextBox
+    Public WithEvents picM_KolRatio As System.Windows.Forms.Panel
+    Public WithEvents txtM_KolRatio As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_KolRatio As System.Windows.Forms.TextBox
+    Public WithEvents xlblE As System.Windows.Forms.Label
+    Public WithEvents picM_LDL As System.Windows.Forms.Panel
+    Public WithEvents txtM_LDL As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_LDL As System.Windows.Forms.TextBox
+    Public WithEvents picM_Trigl As System.Windows.Forms.Panel
+    Public WithEvents txtM_Trigl As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_Trigl As System.Windows.Forms.TextBox
+    Public WithEvents picM_BT As System.Windows.Forms.Panel
+    Public WithEvents txtM_BT As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_BT As System.Windows.Forms.TextBox
+    Public WithEvents picM_Vekt As System.Windows.Forms.Panel
+    Public WithEvents txtM_Vekt As System.Windows.Forms.TextBox
+    Public WithEvents tlblM_Vekt As System.Windows.Forms.TextBox
+    Public WithEvents Line1 As System.Windows.Forms.Label
+    Public WithEvents Line2 As System.Windows.Forms.Label
+    Public WithEvents xlblKMI As System.Windows.Forms.TextBox
+    Public WithEvents xlblKreatinin As System.Windows.Forms.TextBox
+    Public WithEvents xlblF As System.Windows.Forms.Label
+    Public WithEvents xlblBasis As System.Windows.Forms.Label
+    Public WithEvents xlblKtr As System.Windows.Forms.Label
+    Public WithEvents xlblArv As System.Windows.Forms.Label
+    Public WithEvents xlblBehandling As System.Windows.Forms.Label
+    Public WithEvents xlblKompl As System.Windows.Forms.Label
+    Public WithEvents xlblMaal As System.Windows.Forms.Label
+    Public WithEvents xlblResultat As System.Windows.Forms.Label
+    Friend WithEvents LinkLblSamtykke As System.Windows.Forms.LinkLabel
+    Public WithEvents picWarfarin As System.Windows.Forms.Panel
+    Public WithEvents chkWarfarin As System.Windows.Forms.CheckBox
+    Public WithEvents lblWarfarin As AxMBActiveLink.AxActiveLink
+    Public WithEvents picTromb As System.Windows.Forms.Panel
+    Public WithEvents chkTromb As System.Windows.Forms.CheckBox
+    Public WithEvents lblTromb As AxMBActiveLink.AxActiveLink
+    Public WithEvents fpSpread As AxFPSpread.AxvaSpread
+    Friend WithEvents lblBekreft As System.Windows.Forms.Label
+    Friend WithEvents btnBekreft As System.Windows.Forms.Button
+    Friend WithEvents cmbHistorikk As System.Windows.Forms.ComboBox
+    Friend WithEvents lblHistorikk As System.Windows.Forms.Label
+    Friend WithEvents LinkKopier As System.Windows.Forms.LinkLabel
+End Class
