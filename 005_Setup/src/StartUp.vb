@@ -53,10 +53,8 @@ Module StartUp
                 If EPRsystem = "OP" Then ConfigureOP(False)
             Else
                 Dim setupmenu As New SetupMenu
-                setupmenu.Show()
-                ' Run without a form keeps the message loop alive until Application.Exit or
-                ' ExitThread is called. Closing the menu form alone does not end the process.
-                Windows.Forms.Application.Run()
+                ' The message loop ends when the menu closes, after Fortsett or the close box.
+                Windows.Forms.Application.Run(setupmenu)
             End If
         Catch ex As Exception
             MsgBox("Programmet feilet. Teknisk feilmelding: " + ex.ToString())
@@ -138,8 +136,10 @@ Module StartUp
         If DBServer = "" Or DBName = "" Then
             Dim IDFilIni As String = clsConfigFunctions.GetConfigurationFilePathFromShortcut("clientinstall.config")
 
-            IDFilServer = clsConfigFunctions.GetXMLConfigurationSetting("SQLserver", IDFilIni)
-            IDFilNavn = clsConfigFunctions.GetXMLConfigurationSetting("Database", IDFilIni)
+            If IDFilIni <> "" Then
+                IDFilServer = clsConfigFunctions.GetXMLConfigurationSetting("SQLserver", IDFilIni)
+                IDFilNavn = clsConfigFunctions.GetXMLConfigurationSetting("Database", IDFilIni)
+            End If
 
             ' End stops the process at once, so nothing below runs and nothing further is written.
             If IDFilServer = "" Or IDFilNavn = "" Then

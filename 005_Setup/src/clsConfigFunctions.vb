@@ -215,13 +215,12 @@ Public Class clsConfigFunctions
 
         Do While (Not EOF(CheckFile))
             CurrentLine = LineInput(CheckFile)
-            ' Mid counts from the start of the line, not from where the tag was found, so Len(Tag)
-            ' + 5 skips the tag plus two leading characters. For "  <Port>8080</Port>", Mid starts
-            ' at 9, giving "8080</Port>", and cutting at the last < leaves "8080". With no < after
-            ' the value, LastIndexOf gives -1 and Mid throws.
+            ' Mid starts right after the tag, wherever it stands. For "  <Port>8080</Port>" it
+            ' gives "8080</Port>", and cutting at the last < leaves "8080". With no < after the
+            ' value, LastIndexOf gives -1 and Mid throws.
             If (InStr(1, CurrentLine, "<" & Tag & ">", CompareMethod.Text) <> 0) Then
                 ' Afklip alt fra <tagnavn>
-                GetXMLConfigurationSetting = Mid(CurrentLine, Len(Tag) + 5).Trim()
+                GetXMLConfigurationSetting = Mid(CurrentLine, InStr(1, CurrentLine, "<" & Tag & ">", CompareMethod.Text) + Len(Tag) + 2).Trim()
                 ' Afklip alt fra sidste <
                 GetXMLConfigurationSetting = Mid(GetXMLConfigurationSetting, 1, GetXMLConfigurationSetting.LastIndexOf("<")).TrimEnd
                 Exit Do
