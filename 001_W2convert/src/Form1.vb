@@ -114,8 +114,9 @@ Public Class Form1
                 Dim sqlGetId As String = "SELECT patientId FROM Patients WHERE birthDate='" & birthDate.ToString("yyyyMMdd") & "' AND personalID=?"
                 Dim cmdGetId As New OleDbCommand(sqlGetId, connOleDb)
                 cmdGetId.Parameters.AddWithValue("personalID", personalId.Trim)
-                Dim newId As Guid = cmdGetId.ExecuteScalar
+                Dim newId As Object = cmdGetId.ExecuteScalar
                 If connOleDb.State = ConnectionState.Open Then connOleDb.Close()
+                If newId Is Nothing OrElse IsDBNull(newId) Then Return ""
                 Return newId.ToString
             End If
             Return ""
@@ -136,9 +137,9 @@ Public Class Form1
             Dim value As String = ""
             If Not IsDBNull(reader.Item(i)) Then
                 If InStr(strDataType, "Date", CompareMethod.Text) > 0 Then
-                    value = DateTime.Parse(CStr(reader.Item(i))).ToString("yyyy/MM/dd")
+                    value = DateTime.Parse(CStr(reader.Item(i))).ToString("yyyy/MM/dd", Globalization.CultureInfo.InvariantCulture)
                 Else
-                    value = reader.Item(i).ToString
+                    value = Convert.ToString(reader.Item(i), Globalization.CultureInfo.InvariantCulture)
                 End If
             Else
                 value = "NULL"
@@ -532,7 +533,7 @@ Public Class Form1
             ' Uten access rettigheter
             Dim passw As String = ""
             Try
-                passw = "Provider=Lcpi.IBPROVIDER.3;Data Source=" & ValnevikDbFile & ";User ID=READID;Password=Password=PASSWORD_PLACEHOLDER;Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
+                passw = "Provider=Lcpi.IBPROVIDER.3;Data Source=" & ValnevikDbFile & ";User ID=READID;Password=PASSWORD_PLACEHOLDER;Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 connOleDb = New OleDbConnection(passw)
                 If connOleDb.State = ConnectionState.Closed Then connOleDb.Open()
             Catch ex As Exception
@@ -542,6 +543,7 @@ Public Class Form1
                     If connOleDb.State = ConnectionState.Closed Then connOleDb.Open()
                 Catch ex2 As Exception
                     MsgBox(ex2.ToString, vbOKOnly + vbCritical, "VALNEVIK")
+                    Button1.Enabled = True
                     Exit Sub
                 End Try
             End Try
@@ -587,6 +589,7 @@ Public Class Form1
                 oleReader.Close()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, vbOKOnly + vbCritical, "VALNEVIK")
+                Button1.Enabled = True
                 Exit Sub
             End Try
         End Try

@@ -84,7 +84,7 @@ Friend Class frmObdaNo
         FinnOmr()
 		If Logging = True Then StartLoggFil()
 		
-		imaLogo.Image = System.Drawing.Image.FromFile(ProgramOmr & "\Bilder\Valnevik.gif")
+		imaLogo.Image = System.Drawing.Image.FromFile((ProgramOmr & "\Bilder\Valnevik.gif").Replace("\", "/"))
 		
 		cmdAdm.Visible = False
 		
@@ -194,6 +194,8 @@ Friend Class frmObdaNo
             Else
 
                 txtSign_Leave(txtSign, New System.EventArgs())
+                ' A refused signature has been cleared: the report is not made.
+                If txtSign.Text = "" Then Exit Sub
 
                 FraTilDato(True, txtFraDatoR.Text, txtTilDatoR.Text)
                 If blnDatoFeil = True Then

@@ -15,7 +15,7 @@ Public Partial Class frmSpread
 
         Try
             ' A missing logo file is ignored.
-            imaLogo.Image = Image.FromFile(ProgramOmr & "\Bilder\" & "Valnevik.gif")
+            imaLogo.Image = Image.FromFile((ProgramOmr & "\Bilder\" & "Valnevik.gif").Replace("\", "/"))
         Catch ex As Exception
         End Try
 

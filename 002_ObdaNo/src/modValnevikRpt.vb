@@ -365,8 +365,9 @@ Module modValnevikRpt
             .Col2 = 9
             LRad = .DataRowCnt     'antall linjer i spread
 
-            AntSider = (LRad - 2) \ RadPrSide
-            If RadPrSide * AntSider < LRad - 2 Then AntSider = AntSider + 1
+            ' The data rows are rows 2 to LRad.
+            AntSider = (LRad - 1) \ RadPrSide
+            If RadPrSide * AntSider < LRad - 1 Then AntSider = AntSider + 1
 
             ArkPrint1 = 1
             .Row = 2
@@ -828,7 +829,8 @@ PrintNei:
                                 End If
                                 Dim strTmp6 As String
                                 ' Age is given in whole years, for example 730 months \ 12 = 60.
-                                strTmp6 = EGFR(AldMnd \ 12, strLabVerdi, XKjonn)
+                                ' The patient card gives women as "2".
+                                strTmp6 = EGFR(AldMnd \ 12, strLabVerdi, If(XKjonn = "2", "K", XKjonn))
                                 strVerdi = strTmp6
                                 If strVerdi = "0" Then strVerdi = " "
                             Else
@@ -1307,9 +1309,9 @@ PrintNei:
                 ColDiv(ArkPrint3 + 1) = 0
 
                 LRad = .DataRowCnt     'antall linjer i spread
-                AntSider = (LRad - 2) \ RadPrSide
+                AntSider = (LRad - 1) \ RadPrSide
 
-                If RadPrSide * AntSider < LRad - 2 Then AntSider = AntSider + 1
+                If RadPrSide * AntSider < LRad - 1 Then AntSider = AntSider + 1
                 ' Total page count = row pages × column slices, because every 30-row block is
                 ' printed once per slice.
                 AntSider = ArkPrint3 * AntSider
@@ -1407,7 +1409,8 @@ PrintNei:
         intPasID = CInt(strInnPasID)
         SXHentKartotekInfo(intPasID)
 
-        XSign = SXHentSign(XSign)
+        ' As SXHentDiagnose, the signature is compared without the "$" that INIT may hold.
+        XSign = SXHentSign(XSign).Replace("$", "")
 
         Dim blnFyllAlleFelt As Boolean = False
         Dim blnRappakseptert As Boolean = False
@@ -1814,9 +1817,9 @@ PrintNei:
                         End If
                         ' Strips leading zeros from the fixed-width format. For example, an
                         ' average of 148.4 formatted "00000" gives "00148", which becomes "148". A
-                        ' zero directly before a "." separator is kept.
-                        While strSum3.Substring(0, 1) = "0"
-                            If strSum3.Substring(1, 1) <> "." Then
+                        ' zero directly before the decimal separator ("." or ",") is kept.
+                        While strSum3.Length > 1 AndAlso strSum3.Substring(0, 1) = "0"
+                            If strSum3.Substring(1, 1) <> "." And strSum3.Substring(1, 1) <> "," Then
                                 strSum3 = strSum3.Substring(1)
                             Else
                                 Exit While
@@ -1899,9 +1902,8 @@ PrintNei:
 
         ' Kombinere katalog og filnavn 
         strKomplettFil = strExcelPath & "\" & strExcelNavn
-        ' Appends ".xls" only when there is no dot anywhere in the full path, including the
-        ' directory part.
-        If InStr(strKomplettFil, ".") = 0 Then strKomplettFil = strKomplettFil & ".xls"
+        ' Appends ".xls" when the file name has no extension.
+        If InStr(strExcelNavn, ".") = 0 Then strKomplettFil = strKomplettFil & ".xls"
 
         With Ark
             .ColHeadersShow = True 'lagde ikke radoverskrift (kolonne A,B,C,D...)

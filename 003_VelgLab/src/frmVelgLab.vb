@@ -46,6 +46,9 @@ Partial Friend Class frmVelgLab
             DormelixIniPath = ".." & "\Dormelix.ini"
         End If
 
+        ' As for Dormelix.ini: ..\Mediata.ini when it names the local folder, else Mediata.ini in the Windows folder.
+        If LesIniFile("..\Mediata.ini", "IDserver", "LocalNOKLUSdir") <> "" Then MediataIniPath = "..\Mediata.ini"
+
         'Få nødvendig informasjon om det lokale og sentrale miljøet
         FinnOmr()
 

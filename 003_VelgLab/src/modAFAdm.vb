@@ -30,6 +30,7 @@ Module modAFAdm
     Public Avbryt As Boolean = False
     Public TestMode As Boolean = False
     Public DormelixIniPath As String = "Dormelix.ini"
+    Public MediataIniPath As String = "Mediata.ini"
     Const StorPasID = 987654321
     Public InterBaseAdr As String
     Public SQLserverName As String
@@ -476,6 +477,14 @@ LukkDBFeil:
 
 
     End Sub
+    ''' <summary>
+    ''' The connection to Infodoc's SQL Server database named by SQLserverName and DatabaseName (read by
+    ''' FinnOmr), with the Windows login of the machine; the caller opens it.
+    ''' </summary>
+    Public Function GetInfodocConnection() As OleDb.OleDbConnection
+        Return New OleDb.OleDbConnection("Provider=SQLOLEDB;Data Source=" & SQLserverName & ";Initial Catalog=" & DatabaseName & ";Integrated Security=SSPI;")
+    End Function
+
     Public Sub AapneRDO()
     End Sub
     Public Sub Vent(ByRef Periode As Single)

@@ -23,7 +23,7 @@ Partial Friend Class PeldevioDiab
 
         ' Index and Seek below work only on a table-type DAO recordset, so dbOpenTable is required
         ' here.
-        recPeldevioDiab = dbLORVELOR2skj.OpenRecordset("tblPeldevioDiab", RecordsetTypeEnum.dbOpenTable)
+        recPeldevioDiab = dbNOKL2skj.OpenRecordset("tblPeldevioDiab", RecordsetTypeEnum.dbOpenTable)
         With recPeldevioDiab
 
             EditertSkjema = False

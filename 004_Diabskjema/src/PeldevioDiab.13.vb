@@ -21,7 +21,8 @@ Partial Friend Class PeldevioDiab
 		
 		'----------------------------------------------------------------
 		ExistingRec = False
-		DagensDato = CDate("2014/12/31")
+		' The RoSa form is dated 31.12.2014: a local, so the run's DagensDato stays today.
+		Dim DagensDato As Date = CDate("2014/12/31")
 		With recPeldevioDiab
 			If AapentSkjemaID_RoSa <> 0 Then
 				.Index = "SkjemaID"

@@ -123,47 +123,6 @@ Partial Friend Class PeldevioDiab
         SaveData()
     End Sub
 
-    Private Sub btnSave_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnSave.MouseClick
-        SaveData()
-    End Sub
-
-    Private Sub linkInnstillinger_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles linkInnstillinger.MouseClick
-        Dim frmInnst As New frmInnstillinger
-        ' TopMost keeps the settings dialog above other windows, and ShowDialog blocks until it
-        ' closes.
-        frmInnst.TopMost = True
-        frmInnst.ShowDialog()
-
-    End Sub
-
-    Private Sub LinkKopier_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LinkKopier.MouseClick
-        ''Kopier notat til utklippstavla
-        Dim strNotat As String
-        strNotat = LagNotat("PeldevioDiab")
-        ' The agreement is added under its own heading line only when it is non-empty.
-        If Avtale <> "" Then
-            strNotat = strNotat + vbCrLf + "Avtale med pasienten:" + vbCrLf + Avtale
-        End If
-
-        ' A blank note leaves the clipboard unchanged.
-        If Trim(strNotat) <> "" Then
-            Try
-                ' With True, the text stays on the clipboard after this program exits.
-                Clipboard.SetDataObject(strNotat, True)
-            Catch
-                'Skriv ikke ut feilmelding.
-            End Try
-        End If
-    End Sub
-
-    Private Sub btnBekreft_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnBekreft.MouseClick
-        ' Hiding the label and the button means the confirmation cannot be given twice in this
-        ' session.
-        BekreftetO = 1
-        lblBekreft.Visible = False
-        btnBekreft.Visible = False
-    End Sub
-
     Private Sub cmdMineDiabetespasienter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdMineDiabetespasienter.Click
         Dim strStart As String
         strStart = CStr(MsgBox("Om du trykker OK, så avsluttes diabetesskjema på denne pasienten" & vbCrLf & "og du får opp rapportprogrammet 'Mine diabetespasienter'." & vbCrLf & "Trykk Avbryt for å fortsette diabetesskjema på denne pasienten.", MsgBoxStyle.OkCancel, "Valnevik diabetesskjema"))

@@ -22,7 +22,7 @@ Partial Friend Class PeldevioDiab
             ' non-numeric ID gives 0.
             SQLsetn = "SELECT * FROM tblPeldevioDiab WHERE PasID=" & Val(mPasID) & " ORDER BY SkjemaEndret Desc ;"
             Try
-                recPeldevioDiab = dbLORVELOR2skj.OpenRecordset(SQLsetn, DAO.RecordsetTypeEnum.dbOpenSnapshot)
+                recPeldevioDiab = dbNOKL2skj.OpenRecordset(SQLsetn, DAO.RecordsetTypeEnum.dbOpenSnapshot)
             Catch e As Exception
                 LoggStatus("Feilet på følgende spørring mot VALNEVIK-databasen (Start RoSa): " & SQLsetn & vbNewLine & e.ToString)
                 ' On a failed query the database is closed, the error is shown and the whole

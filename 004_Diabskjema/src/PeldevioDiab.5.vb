@@ -448,7 +448,7 @@ Partial Friend Class PeldevioDiab
 	
 	Private Sub lblHjerneSlagDebut_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblHjerneslagDebut.LostFocus
 		If Historikk Or ValueError Then Exit Sub
-		If ctrControl.Name = "lblHjerneSlagDebut" Then
+		If ctrControl.Name = "lblHjerneslagDebut" Then
 			If Not AltListActive Then HideAltList(ctrControl.Name)
 		End If
 	End Sub
@@ -465,7 +465,7 @@ Partial Friend Class PeldevioDiab
 
 
 		If Historikk Then Exit Sub
-		If ctrControl.Name = "lblHjerneSlagDebut" Then
+		If ctrControl.Name = "lblHjerneslagDebut" Then
 			If Not AltListActive Then HideAltList(ctrControl.Name)
 		End If
 	End Sub

@@ -171,7 +171,7 @@ Partial Friend Class PeldevioDiab
 			
 			Dim rAF As Object
 			rAF = 0
-			If lblAtrieflimmer.Caption = "Ja" Then rAF = 1
+			If lblAtrieflimmer.Caption = "ja" Then rAF = 1
 			rAtrieflimmer = rAF
 			
 			Dim rSyst As Object

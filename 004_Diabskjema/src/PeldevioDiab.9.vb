@@ -103,7 +103,7 @@ Partial Friend Class PeldevioDiab
             ' BlockMode 1 applies alignment and cell type to the whole block of columns 1–16 and
             ' rows 1–10. Setting it back to 0 returns to single-cell addressing.
             .BlockMode = 1
-            .TypeHAlign = FPSpread.TypeHAlignConstants.TypeHAlignRight
+            .TypeHAlign = TypeHAlignConstants.TypeHAlignRight
             .CellType = CellTypeConstants.CellTypeStaticText
             .BlockMode = 0
 

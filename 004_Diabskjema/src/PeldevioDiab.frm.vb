@@ -415,9 +415,9 @@ Partial Friend Class PeldevioDiab
             If altList.Left > 700 Then
                 altList.Left = ctrPicture.Left + ctrControl.Left - altList.Width + 3
             End If
-            ' The list ends up 14 pixels below the label's top within its picture container.
+            ' The list ends up 14 pixels below the label's top, beside the label, or left of it
+            ' near the right edge.
             altList.Top = altList.Top + 14
-            altList.Left = ctrPicture.Left + ctrControl.Left
             ' A list is never narrower than the label it belongs to.
             If altList.Width < ctrControl.Width Then
                 altList.Width = ctrControl.Width

@@ -7,7 +7,11 @@ Module modLesCaptionPaaBilde
 
     Private CaptionNavn As String
     Private AntCaptions As Integer
-    Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassname As String, ByVal lpWindowName As String) As IntPtr
+    ' A DllImport, not a Declare: Declare hands its String arguments over by reference, and Mono's
+    ' marshaller throws on the Nothing that asks for the first window.
+    <Runtime.InteropServices.DllImport("user32", EntryPoint:="FindWindowA", CharSet:=Runtime.InteropServices.CharSet.Ansi)>
+    Public Function FindWindow(ByVal lpClassname As String, ByVal lpWindowName As String) As IntPtr
+    End Function
     ''' <summary>
     ''' GW_HWNDNEXT asks GetWindow for the window just below in the Z-order.
     ''' </summary>

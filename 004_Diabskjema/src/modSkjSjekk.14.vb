@@ -58,7 +58,7 @@ Partial Module modSkjSjekk
 		
 		''''''''''''''''''
 		AApneDB()
-		rsSjekk = dbLORVELOR2skj.OpenRecordset("tblValgGruppeLab", DAO.RecordsetTypeEnum.dbOpenSnapshot)
+		rsSjekk = dbNOKL2skj.OpenRecordset("tblValgGruppeLab", DAO.RecordsetTypeEnum.dbOpenSnapshot)
 		
 		
 		With rsSjekk
@@ -99,8 +99,8 @@ Partial Module modSkjSjekk
 				" (LabType Integer, LabDato Date, LabResTxt Text(50), LabRes Single) ;"
 		
 		Try
-			dbLORVELOR2skj.Execute(SQLsetn)
-			recTmp = dbLORVELOR2skj.OpenRecordset(LtblNavn, DAO.RecordsetTypeEnum.dbOpenTable)
+			dbNOKL2skj.Execute(SQLsetn)
+			recTmp = dbNOKL2skj.OpenRecordset(LtblNavn, DAO.RecordsetTypeEnum.dbOpenTable)
 		Catch ex As Exception
 			MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 		End Try
@@ -511,7 +511,7 @@ Partial Module modSkjSjekk
 		' queries.
 		SQLsetn = "PARAMETERS pPasID Double; SELECT * FROM tblPeldevioDiab WHERE PasID=[pPasID] ORDER BY SkjemaID ;"
 		Try
-			Dim qdSjekk As DAO.QueryDef = dbLORVELOR2skj.CreateQueryDef("", SQLsetn)
+			Dim qdSjekk As DAO.QueryDef = dbNOKL2skj.CreateQueryDef("", SQLsetn)
 			qdSjekk.Parameters("pPasID").Value = CDbl(mPasID)
 			rsSjekk = qdSjekk.OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot)
 		Catch ex As Exception

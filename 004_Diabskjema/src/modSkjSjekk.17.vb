@@ -394,7 +394,7 @@ Partial Public Module modSkjSjekk
                             Ut = ""
                             Exit Do
                         End If
-                        For IntX = 2 To Len(Test)
+                        For IntX = 2 To Len(Ut)
                             Test = Mid(Ut, IntX, 1)
                             If IsNumeric(Test) Then
                                 GoTo tallfunnet

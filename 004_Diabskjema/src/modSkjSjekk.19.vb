@@ -7,16 +7,12 @@ Imports Microsoft.Win32
 Imports System.Threading
 
 
-Public Module modSkjSjekk
+Partial Public Module modSkjSjekk
 
-    Public dbNOKL2skj As DAO.Database
-    Public DormelixOmr As String
-    Public SQLsetn As String
     ''' <summary>
     ''' Set by the validators: True after they return "Error", False after a value passes.
     ''' </summary>
     Public ValueError As Boolean
-    Public DormelixIniPath As String
 
     ''' <summary>
     ''' Replaces six single-character codes with Æ, Ø, Å, æ, ø, å. DBNull or empty input returns a

@@ -6,7 +6,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Drawing
 Imports System.Drawing.Printing
 
-Public Module modSkjSjekk
+Partial Public Module modSkjSjekk
     ''' <summary>
     ''' Startup for one patient's diabetes form. It reads settings, opens the log, brings the
     ''' settings database up to date and applies the autostart rules. Then it makes sure today's
@@ -17,8 +17,8 @@ Public Module modSkjSjekk
         lokDormelixdir = Application.ExecutablePath
         ' Drops the exe name and then its folder, so the ini file is looked for one level above
         ' the program folder: C:\A\B\Diabskjema.exe gives C:\A\Dormelix.ini.
-        lokDormelixdir = lokDormelixdir.Substring(0, lokDormelixdir.LastIndexOf("\"))
-        lokDormelixdir = lokDormelixdir.Substring(0, lokDormelixdir.LastIndexOf("\")) & "\Dormelix.ini"
+        lokDormelixdir = lokDormelixdir.Substring(0, lokDormelixdir.LastIndexOf(IO.Path.DirectorySeparatorChar))
+        lokDormelixdir = lokDormelixdir.Substring(0, lokDormelixdir.LastIndexOf(IO.Path.DirectorySeparatorChar)) & "\Dormelix.ini"
         Dim Kommando As String = LesIniFile(lokDormelixdir, "IDserver", "LocalNOKLUSdir")
         If Kommando Is Nothing Then Kommando = ""
         ' DormelixIniPath is only replaced when LocalNOKLUSdir has a value; otherwise it keeps its

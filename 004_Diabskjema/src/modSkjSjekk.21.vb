@@ -33,11 +33,11 @@ Partial Public Module modSkjSjekk
         ' stops values from an earlier load showing up when a field in this record is NULL.
         ReDim xMLhistorikk(xMLhistorikk.Length - 1)
         '
-        AApneDB() ' Må åpne, - vi leser rett fra  LORVELOR2skjDataMed.MDB!!!
+        AApneDB() ' Må åpne, - vi leser rett fra  NOKL2skj.mdb!!!
         '
         SQLsetn = "SELECT * FROM tblPeldevioDiab WHERE PasID=" & mPasID & " AND SkjemaEndret=#" & (strDato) & "# ;"
         Try
-            tblDiab = dbLORVELOR2skj.OpenRecordset(SQLsetn, DAO.RecordsetTypeEnum.dbOpenDynaset)
+            tblDiab = dbNOKL2skj.OpenRecordset(SQLsetn, DAO.RecordsetTypeEnum.dbOpenDynaset)
         Catch ex As Exception
             ' If the query cannot be opened, the error is shown, the form is disposed and the
             ' whole application ends; execution never comes back to this routine.

@@ -1,8 +1,6 @@
 Imports System.Data.Odbc
 
 Partial Module modSkjSjekk
-    Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassname As String, ByVal lpWindowName As Integer) As Integer
-    Public JournalOmr As String
 
     Public Sub FinnOmr_OLD()    '- rutine som henter ut alle nødvendige lokalisasjons-strengen for programbruk
         JournalOmr = ""

@@ -522,4 +522,14 @@ Partial Public Module modSkjSjekk
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' The connection to Infodoc's SQL Server database named by [IDserver] SQLserverName and
+    ''' DatabaseName in Dormelix.ini (read by FinnOmr), with the Windows login of the machine; the
+    ''' callers open it.
+    ''' </summary>
+    Private Function GetInfodocConnection() As OleDbConnection
+        Return New OleDbConnection("Provider=SQLOLEDB;Data Source=" & SQLserverName & ";Initial Catalog=" &
+                                   DatabaseName & ";Integrated Security=SSPI;")
+    End Function
 End Module

@@ -272,7 +272,7 @@ Partial Public Module modSkjSjekk
         ' Rows come in SkjemaID order, so earlier forms are added to recTmp in that order.
         SQLsetn = "PARAMETERS pPasID Long; SELECT * FROM tblPeldevioDiab WHERE PasID=[pPasID] ORDER BY SkjemaID ;"
         Try
-            Dim qdPeldevio As DAO.QueryDef = dbLORVELOR2skj.CreateQueryDef("", SQLsetn)
+            Dim qdPeldevio As DAO.QueryDef = dbNOKL2skj.CreateQueryDef("", SQLsetn)
             qdPeldevio.Parameters("pPasID").Value = mPasID
             rPeldevio = qdPeldevio.OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot)
         Catch ex As Exception

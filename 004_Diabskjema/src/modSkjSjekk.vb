@@ -3,13 +3,11 @@ Imports System.Runtime.InteropServices
 Imports System.Data.Odbc
 Imports System.Data.SqlClient
 
-Public Module modSkjSjekk
+Partial Public Module modSkjSjekk
     '  Dette programmet leser allerede innlagte parametere fra den
     '  aktuelle journal/dormelixbase's Params tabell, samt EDB-tabellen,
     'og legger dette i aktuelt skjema...
 
-
-    Public Const JSyS = "ID"
 
     ''' <summary>
     ''' This is a constant, so switching logging off needs a rebuild.
@@ -92,7 +90,6 @@ Public Module modSkjSjekk
     Public CurrentControl As AxMBActiveLink.AxActiveLink
     Public ctrFrame As Control
     Public ctrPicture As Control
-    Public ValueError As Boolean = False
     Public AllowKillList As Boolean
 
     Public GmlDato As Date

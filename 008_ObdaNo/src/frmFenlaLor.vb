@@ -22,6 +22,10 @@ Friend Class frmFenlaLor
     ''' Set by a Shift key-down and cleared only when RoSa or test mode is started.
     ''' </summary>
     Dim ShiftKey As Boolean = False
+    ''' <summary>
+    ''' The program folder that ..\Mediata.ini names ([IDserver] LocalNOKLUSdir), where VelgLab.exe is.
+    ''' </summary>
+    Dim MediataOmr As String = ""
 
     <STAThread()> Public Shared Sub Main()
         System.Windows.Forms.Application.Run(My.Forms.frmFenlaLor)
@@ -87,6 +91,7 @@ Friend Class frmFenlaLor
         End If
         If strTmp <> "" Then
             MediataIniPath = "..\Mediata.ini"
+            MediataOmr = strTmp
         End If
         ' This is always the previous calendar year: a run during 2024 reports 01.01.2023 to
         ' 31.12.2023.
@@ -109,7 +114,7 @@ Friend Class frmFenlaLor
         RButHelsenett.Checked = True
         '
         'Følgende plasserer logo
-        imaLogo.Image = System.Drawing.Bitmap.FromFile(ProgramOmr & "\Bilder\Valnevik.gif")
+        imaLogo.Image = System.Drawing.Bitmap.FromFile((ProgramOmr & "\Bilder\Valnevik.gif").Replace("\", "/"))
         '
         cmdAdm.Visible = False
         Dim blnAdmMode As Boolean = False
@@ -268,13 +273,11 @@ Friend Class frmFenlaLor
         Else
             If Not InnRapport Then lblTilDato.Text = NesteDato
             DatoTilBygg = NesteDato
-            ' ByggTilDatoAcc gets the inclusive end date and ByggTilDato gets the day after it.
-            ' For example, 31.12.2023 gives 31.12.2023 for ACC and 01.01.2024 for ID. DatoTilBygg
-            ' is left holding the later date.
+            ' ByggTilDatoAcc and DatoTilBygg get the inclusive end date and ByggTilDato gets the
+            ' day after it. For example, 31.12.2023 gives 31.12.2023 for ACC and 01.01.2024 for ID.
             ByggTilDatoAcc = ByggSQLDato(DatoTilBygg, "ACC")
             Dim blnOK As Boolean = True
-            DatoTilBygg = DatoTilBygg.AddDays(1)
-            ByggTilDato = ByggSQLDato(DatoTilBygg, "ID")
+            ByggTilDato = ByggSQLDato(DatoTilBygg.AddDays(1), "ID")
         End If
     End Sub
 

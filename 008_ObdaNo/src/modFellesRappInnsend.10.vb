@@ -12,7 +12,7 @@ Partial Module modFellesRappInnsend
 
     Public Sub PVHentDiabetesDiagnose1Aar()
 
-        Call dictHPRcreate(RaltaZa.Enumerations.EPRtypes.Kreftregisteret)
+        Call dictHPRcreate(RaltaZa.Enumerations.EPRtypes.Vision)
 
         ' ByggFraDato and ByggTilDato go unquoted into TO_DATE, so they must carry their own
         ' quotes and DD-MM-YYYY form. GROUP BY gives one row per patient.

@@ -95,6 +95,19 @@ Partial Module modFellesRappInnsend
         End If
     End Sub
 
+    ''' <summary>
+    ''' Reads the period's diagnoses into the report base from the record system that JSys names.
+    ''' </summary>
+    Public Sub LesDiagnoserFraJournal()
+        Select Case JSys
+            Case "ID" : IPHentDiagnose()
+            Case "W3" : W3HentDiagnose()
+            Case "WM" : WMHentDiagnose()
+            Case "PV" : PVHentDiagnose()
+            Case "SX" : SXHentDiagnose()
+        End Select
+    End Sub
+
 #Region "1. LES DIAGNOSER"
 
     ''' <summary>

@@ -204,10 +204,8 @@ Partial Module modFellesRappInnsend
                             If rsetn2 IsNot Nothing Then
                                 While rsetn2.Read
                                     If IsDBNull(rsetn2("DOC_ID")) = False Then
-                                        ' This is a case-insensitive text containment test of
-                                        ' DOC_ID within the string from SX_BrukerNR, not an
-                                        ' equality test.
-                                        If InStr(SX_BrukerNR(BrSign), CStr(rsetn2("DOC_ID")), CompareMethod.Text) > 0 Then
+                                        ' SX_BrukerNR gives ",n,m,", so DOC_ID is looked up with its commas.
+                                        If InStr(SX_BrukerNR(BrSign), "," & CStr(rsetn2("DOC_ID")) & ",", CompareMethod.Text) > 0 Then
                                             XBrgr = True
                                         End If
                                     End If

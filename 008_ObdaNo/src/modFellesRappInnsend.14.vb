@@ -13,7 +13,7 @@ Partial Module modFellesRappInnsend
     'Diverse test variabler
 
     Public Sub SXHentDiabetesDiagnose1Aar()
-        dictHPRcreate(RaltaZa.Enumerations.EPRtypes.Lege)
+        dictHPRcreate(RaltaZa.Enumerations.EPRtypes.SystemX)
         'Test for diabetes diagnose
         SQLsetn = "SELECT ID FROM DIAGNOSE WHERE " & strDiagBet & " AND (DATO >= " & ByggFraDato & ") AND (DATO <= " & ByggTilDato & ") GROUP BY ID ;"
         Dim ITaktPas As Integer

@@ -307,7 +307,7 @@ Partial Module modFellesRappInnsend
 
             If strSign <> strSisteMedSign Then
                 strSisteMedHPR = GetHPRfromSign(strSign)
-                strSisteLabSign = strSign
+                strSisteMedSign = strSign
             End If
 
             ' This routine never writes the closing tag for the last patient.
@@ -353,7 +353,7 @@ Partial Module modFellesRappInnsend
 
             If strSign <> strSisteMedSign Then
                 strSisteMedHPR = GetHPRfromSign(strSign)
-                strSisteLabSign = strSign
+                strSisteMedSign = strSign
             End If
 
             If strFnr <> strSisteMedFnr Then

@@ -446,6 +446,16 @@ Module modZipSend
     Private RemoteFileList(,) As String = New String(1, 0) {}
 
     ''' <summary>
+    ''' A key of the [SFTP] section of Dormelix.ini, which points the upload at another server; a key
+    ''' that is left out keeps the value written above.
+    ''' </summary>
+    Private Function SftpInnstilling(ByVal strKey As String, ByVal strStandard As String) As String
+        Dim strVerdi As String = LesIniFile(DormelixIniPath, "SFTP", strKey)
+        If strVerdi = "" Then strVerdi = strStandard
+        Return strVerdi
+    End Function
+
+    ''' <summary>
     ''' Uploads one file over SFTP. Returns 0 on success, or 1 after any failure has been reported.
     ''' </summary>
     Public Function PutFile(ByVal SourceFile As String, ByVal DestinationFile As String) As Integer
@@ -454,12 +464,13 @@ Module modZipSend
             Dim sessionOptions As New SessionOptions
             With sessionOptions
                 .Protocol = Protocol.Sftp
-                .HostName = hostname
-                .UserName = username
-                .Password = password
+                .HostName = SftpInnstilling("HostName", hostname)
+                .PortNumber = CInt(SftpInnstilling("PortNumber", CStr(port)))
+                .UserName = SftpInnstilling("UserName", username)
+                .Password = SftpInnstilling("Password", password)
                 ' WinSCP refuses the session unless the server's host key matches this
                 ' fingerprint.
-                .SshHostKeyFingerprint = sshHostKeyFingerprint
+                .SshHostKeyFingerprint = SftpInnstilling("SshHostKeyFingerprint", sshHostKeyFingerprint)
             End With
 
             Using session As New Session

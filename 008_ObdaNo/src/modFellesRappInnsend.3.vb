@@ -190,7 +190,7 @@ Partial Module modFellesRappInnsend
           & "JOIN IDSYS.JouNotat jn ON jn.jouNotatId=jr.JouNotat_Id " _
           & "JOIN IDSYS.JouHend jh ON jh.JouHendId=jn.JouHend_Id " _
           & "JOIN IDSYS.JouKart jk ON jk.JourId=jh.Jou_Id " _
-          & "WHERE jr.RpType=1 AND jk.RegKontaktId = XPasId "
+          & "WHERE jr.RpType=1 AND jk.RegKontaktId = " & XPasID
 
         Dim RGDr As System.Data.OleDb.OleDbDataReader
 

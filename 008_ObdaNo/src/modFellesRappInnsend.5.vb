@@ -320,7 +320,7 @@ Partial Module modFellesRappInnsend
         Dim XText As String
         ' This is called with this record system's type before any signature is mapped to an HPR
         ' number.
-        dictHPRcreate(MR.EPRtypes.cIP)
+        dictHPRcreate(MR.EPRtypes.Infodoc)
 
 
         StrORA = "SELECT jk.RegKontaktId" _
@@ -329,7 +329,7 @@ Partial Module modFellesRappInnsend
             & " JOIN IDSYS.JouKart jk on jk.JourId=jh.Jou_Id" _
             & " WHERE " & strDiagBetIP _
             & " AND (jh.HendDateTm >= " & ByggFraDato & ")" _
-            & " AND (jh.HendDateTm <= " & ByggTilDato & ")" _
+            & " AND (jh.HendDateTm < " & ByggTilDato & ")" _
             & " GROUP BY jk.RegKontaktId "
 
         SQLsetn = StrORA
@@ -450,7 +450,7 @@ Partial Module modFellesRappInnsend
         Dim pipa As Integer
         Dim strSign As String
         Dim strHPR As String
-        dictHPRcreate(MR.EPRtypes.cW3)
+        dictHPRcreate(MR.EPRtypes.WinMed3)
 
         StrORA = "SELECT PATIENTID" _
             & " FROM DIAGNOSES D" _

@@ -161,8 +161,8 @@ Partial Module modFellesRappInnsend
             Try
                 PDato = SjkDato(drOleDB("HendDateTm"))
                 ' The query returns all of the patient's samples; the date range is applied here,
-                ' inclusive at both ends.
-                If (PDato >= DatoFraBygg) And (PDato <= DatoTilBygg) Then
+                ' with the whole end day included.
+                If (PDato >= DatoFraBygg) And (PDato < DatoTilBygg.AddDays(1)) Then
                     Xind = 0
                     XProveSvar = ""
                     SisOp = ""

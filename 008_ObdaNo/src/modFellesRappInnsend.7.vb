@@ -3,8 +3,6 @@ Partial Module modFellesRappInnsend
 
     Public dbLORVELOR2skj As DAO.Database
 
-    Private strDiagBet As String
-
     Public Sub WMHentDiagnose()
         'Henter register over alle pasienter, og sjekk om de skal ha
         ' og sjekker da hvem som har henholdsvis legeskjema og lab.utt.skjema,
@@ -102,9 +100,9 @@ Partial Module modFellesRappInnsend
                 If XPasID > 0 Then
                     recRapp.AddNew()
                     recRapp.Fields("PasID").Value = XPasID
-                    ' 1 Jan 1901 is SjkDato's mark for a missing or unreadable date, and DiagDato
+                    ' 1 Jan 2050 is SjkDato's mark for a missing or unreadable date, and DiagDato
                     ' stays empty then.
-                    If DDiagDato <> #1/1/1901# Then
+                    If DDiagDato <> #1/1/2050# Then
                         recRapp.Fields("DiagDato").Value = DDiagDato
                     End If
                     recRapp.Update()
@@ -241,8 +239,8 @@ Partial Module modFellesRappInnsend
                 XPasID = .Fields("PasID").Value
                 .Edit()
                 '
-                XRegDato = #1/1/1901#
-                XEndrDato = #1/1/1901#
+                XRegDato = #1/1/2050#
+                XEndrDato = #1/1/2050#
                 Dim MinDato As Date
                 ' Forms are ignored unless dated after this floor. Each accepted form raises the
                 ' floor to its own date, so only a later form can replace it, and the values kept
@@ -260,7 +258,7 @@ Partial Module modFellesRappInnsend
                     Do While recSkjema.Fields("PasID").Value = XPasID
                         XEkstern = False
                         XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget").Value)
-                        If XRegDato <> #1/1/1901# And XRegDato > MinDato And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
+                        If XRegDato <> #1/1/2050# And XRegDato > MinDato And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret").Value)
                             XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet").Value)
                             If Not IsDBNull(recSkjema.Fields("Ekstern").Value) Then
@@ -283,10 +281,10 @@ Partial Module modFellesRappInnsend
                     ' finnes ikke fra før/nyeste skjema opereres på:
                     If MinDato >= DatoFraBygg And MinDato <= DatoTilBygg Then
                         .Fields("SkjemaLaget").Value = MinDato
-                        If XEndrDato <> #1/1/1901# Then
+                        If XEndrDato <> #1/1/2050# Then
                             .Fields("skjemaendret").Value = XEndrDato
                         End If
-                        If XAvsluttDato <> #1/1/1901# Then
+                        If XAvsluttDato <> #1/1/2050# Then
                             .Fields("SkjemaAvsluttet").Value = XAvsluttDato
                         End If
                         .Fields("Samtykke").Value = strSamtykke
@@ -329,16 +327,16 @@ Partial Module modFellesRappInnsend
                         DDiagDato = SjkDato(.Fields("DiagDato").Value)
                         ' Patients taken only from the diagnosis query have no form date, so the
                         ' diagnosis date stands in.
-                        If XRegDato = #1/1/1901# Then XRegDato = SjkDato(.Fields("DiagDato").Value)
-                        If XFDato <> #1/1/1901# Then
-                            If DDiagDato <> #1/1/1901# Then
+                        If XRegDato = #1/1/2050# Then XRegDato = SjkDato(.Fields("DiagDato").Value)
+                        If XFDato <> #1/1/2050# Then
+                            If DDiagDato <> #1/1/2050# Then
                                 ' Age is measured to the diagnosis date, else the form-change
                                 ' date, else the form date. DateDiff counts month boundaries
                                 ' crossed, so 31 Jan 1950 to 1 Feb 2020 gives 841 months, which
                                 ' becomes age 70 after the division below.
                                 AldMnd = DateDiff(DateInterval.Month, XFDato, DDiagDato)
                             Else
-                                If XEndrDato <> #1/1/1901# Then
+                                If XEndrDato <> #1/1/2050# Then
                                     AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
                                 Else
                                     AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
@@ -357,7 +355,7 @@ Partial Module modFellesRappInnsend
                         If XKjonnNum = 2 Then XKjonn = "K"
                         '-----------------------------------------
                         .Fields("PasNavn").Value = XNavn
-                        If XFDato <> #1/1/1901# Then
+                        If XFDato <> #1/1/2050# Then
                             .Fields("PasFdato").Value = XFDato
                             ' Age is in whole years by integer division of the month count. Birth
                             ' date and age are left unset when the birth date is missing.
@@ -576,10 +574,10 @@ Partial Module modFellesRappInnsend
     End Function
 
     Public Function SjkDato(ByVal InnVarD As Object) As Date
-        'Sjekker om variabel er dato, og bruker den i så fall - ellers returneres #01/01/1901#
+        'Sjekker om variabel er dato, og bruker den i så fall - ellers returneres DummyDato (#01/01/2050#)
         Dim InnData As Date
         '
-        InnData = #1/1/1901#
+        InnData = DummyDato
         If Not IsDBNull(InnVarD) Then
             If IsDate(InnVarD) Then
                 InnData = CDate(InnVarD)

@@ -11,7 +11,7 @@ Partial Module modFellesRappInnsend
     ''' </summary>
     Public Sub WMHentDiabetesDiagnose1Aar()
 
-        dictHPRcreate(Enumerations.EPRtypes.eLegekontaktEgen)
+        dictHPRcreate(Enumerations.EPRtypes.Winmed2)
 
         ' GROUP BY returns each patient once even when several diagnosis rows fall in the period.
         ' strDiagBet, ByggFraDato and ByggTilDato are pasted in as SQL text, so each must already

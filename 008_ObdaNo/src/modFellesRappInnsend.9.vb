@@ -8,13 +8,6 @@ Partial Module modFellesRappInnsend
 
     'Generelle variabler
 
-    ''' <summary>
-    ''' The patient ID is appended after "PAT_ID = ".
-    ''' </summary>
-    Private Const SQL1 As String = "SELECT PAT_DOB, PAT_LASTNAME, PAT_FIRSTNAME, PAT_SEX, USER_ID " & _
-                               "FROM PATIENT " & _
-                               "WHERE PAT_ID = "
-
     'Kartotekvariabler
 
 

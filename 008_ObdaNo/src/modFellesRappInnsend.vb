@@ -239,6 +239,7 @@ Partial Module modFellesRappInnsend
             FinnesSign = True
             Exit Function
         End If
+        If InterbaseAdr <> "" Then Return SX_BrukerNR(BrSign) <> " "
         Dim Msg As String
         Dim EndreDatabasenavn, OKknapp, Tomdatabase, FinnesFilen As Boolean
         Dim Params As String, recParams As DAO.Recordset, tdfParams As DAO.TableDef
@@ -324,6 +325,12 @@ Partial Module modFellesRappInnsend
         SQLserverName = LesIniFile(DormelixIniPath, "IDserver", "SQLserverName")
         DatabaseName = LesIniFile(DormelixIniPath, "IDserver", "DatabaseName")
         I3 = LesIniFile(DormelixIniPath, "IDserver", "I3")
+        ' A System X install has [SXserver] instead, with its Interbase database in DBFil.
+        InterbaseAdr = LesIniFile(DormelixIniPath, "SXserver", "DBFil")
+        If InterbaseAdr <> "" Then
+            JournalOmr = LesIniFile(DormelixIniPath, "SXserver", "ServerDir")
+            ProgramOmr = LesIniFile(DormelixIniPath, "SXserver", "LocalNOKLUSdir")
+        End If
 
         If JournalOmr = "" Then
             JournalOmr = System.IO.Directory.GetCurrentDirectory
@@ -401,6 +408,8 @@ Partial Module modFellesRappInnsend
         End Try
 
         Dim BrukeIP As Boolean = True
+        ' System X has no Infodoc users to look up: FinnesSign reads its BRUKERE.
+        If InterbaseAdr <> "" Then Exit Sub
 
         ConnIP = GetInfodocConnection()
 
@@ -426,6 +435,14 @@ Partial Module modFellesRappInnsend
 
 
     End Sub
+
+    ''' <summary>
+    ''' The connection to Infodoc Plenario's SQL Server that FinnOmr has read from [IDserver]
+    ''' (SQLserverName, DatabaseName), with the Windows logon. It is not opened here: the callers open it.
+    ''' </summary>
+    Public Function GetInfodocConnection() As OleDbConnection
+        Return New OleDbConnection("Provider=SQLOLEDB;Data Source=" & SQLserverName & ";Initial Catalog=" & DatabaseName & ";Integrated Security=SSPI;")
+    End Function
 
 
     Public Sub ForberedLesJournalsystem()
@@ -454,7 +471,7 @@ Partial Module modFellesRappInnsend
         Dim MDBExists As Boolean = False
         Dim MDBNoExists As Boolean = False
 
-        EPRtype = RaltaZa.Enumerations.EPRtypes.m2000Com
+        EPRtype = RaltaZa.Enumerations.EPRtypes.Infodoc
 
         Dim usernameIDsys As String = ""
 

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Data;
 using System.Data.OleDb;
 using System.Data.Odbc;
-using RaltaZa.Methods;
 using RaltaZa.Enumerations;
 using System.Net.NetworkInformation;
 using RaltaZa.Functions.Utilities;

@@ -5,7 +5,6 @@ using System.Data;
 using System.Data.Odbc;
 using System.Data.OleDb;
 using RaltaZa.Enumerations;
-using RaltaZa.Classes;
 using RaltaZa.Functions.Utilities;
 
 namespace RaltaZa.Functions.EPRDatabaseRelated

@@ -3,7 +3,6 @@ using System.Text;
 using LLCryptoLib.Rand;
 using System.Security.Cryptography;
 using LLCryptoLib.Crypto;
-using LLCryptoLib.HMAC;
 using LLCryptoLib.Hash;
 using LLCryptoLib.Utils;
 using LLCryptoLib.Security.Certificates;

@@ -10,8 +10,8 @@ namespace RaltaZa.Functions.Utilities
 
         /// <summary>
         /// Returns 0 on success or when the file is absent, and 1 on any exception. remotePath is
-        /// joined to fileName with no separator, so it must end with '/'. The last parameter is
-        /// never read, so no host key is set.
+        /// joined to fileName with no separator, so it must end with '/'. The last parameter ("true")
+        /// accepts any host key, as no fingerprint is set.
         /// </summary>
         public static int GetFile(string fileName, string remotePath, string localPath, string inHostName, string inUserName, string inPassword, string GiveUpSecurityAndAcceptAnySshHostKey)
         {
@@ -24,6 +24,7 @@ namespace RaltaZa.Functions.Utilities
                     HostName = inHostName,
                     UserName = inUserName,
                     Password = inPassword,
+                    GiveUpSecurityAndAcceptAnySshHostKey = string.Equals(GiveUpSecurityAndAcceptAnySshHostKey, "true", StringComparison.OrdinalIgnoreCase),
                 };
 
                 using (WinSCP.Session session = new WinSCP.Session())

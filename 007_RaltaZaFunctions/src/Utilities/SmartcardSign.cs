@@ -1,7 +1,6 @@
 using System;
 using System.Text;
 using System.Data.SqlClient;
-using RaltaZa.Properties;
 using RaltaZa.Enumerations;
 using System.Windows.Forms;
 using System.Security.Cryptography.X509Certificates;
@@ -42,7 +41,7 @@ namespace RaltaZa.Functions.Utilities
 
                 // Verify the signature of the signed XML.
                 Console.WriteLine("Verifying signature...");
-                bool result = VerifyXmlFile("SignedExample.xml", key);
+                bool result = VerifyXmlFile("signedExample.xml", key);
 
                 // Display the results of the signature verification to
                 // the console.
@@ -72,10 +71,10 @@ namespace RaltaZa.Functions.Utilities
             X509Store st = new X509Store(StoreName.My, StoreLocation.CurrentUser);
             st.Open(OpenFlags.OpenExistingOnly);
             X509Certificate2Collection coll = st.Certificates;
-            st.Close();
             coll = coll.Find(X509FindType.FindByTimeValid, DateTime.Now, true);
             coll = coll.Find(X509FindType.FindByIssuerName, "Buypass Class 3", true);
             coll = coll.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.NonRepudiation, true);
+            st.Close();
 
             if (coll.Count > 1)
             {

@@ -1,0 +1,182 @@
+Imports System.Globalization
+Imports System.Reflection
+Imports System.Threading
+Imports Diabskjema
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The rules in modSkjSjekk that the form's field checks rest on, called as the form calls them,
+''' on a Norwegian machine (decimal comma), with every message box answered and its text kept;
+''' and the cardiac risk through modUKPDS.AllRisk.
+''' </summary>
+Public Class RuleTests
+    Implements IDisposable
+
+    Private ReadOnly OldCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
+    Private ReadOnly Messages As New List(Of String)
+
+    Public Sub New()
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("nb-NO")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Thread.CurrentThread.CurrentCulture = OldCulture
+    End Sub
+
+    ''' <summary>Runs a check, closing each message box it shows and keeping the box's text.</summary>
+    Private Function Answered(Of T)(check As Func(Of T)) As T
+        Dim answer As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If f.Modal Then
+                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                                            Messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                                            f.Close()
+                                        End If
+                                    Next
+                                End Sub
+        answer.Start()
+        Try
+            Return check()
+        Finally
+            answer.Stop()
+            answer.Dispose()
+        End Try
+    End Function
+
+    Private Sub AssertRefused(result As String, message As String)
+        Assert.Equal("Error", result)
+        Assert.True(modSkjSjekk.ValueError)
+        Assert.Equal({message}, Messages)
+    End Sub
+
+    Private Sub AssertAccepted(expected As String, result As String)
+        Assert.Equal(expected, result)
+        Assert.False(modSkjSjekk.ValueError)
+        Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub SjekkAar_TakesAYearSinceBirthAndClearsAnEmptyField()
+        modSkjSjekk.ValueError = True
+        AssertAccepted("", modSkjSjekk.SjekkAar("  ", "1950"))
+        AssertAccepted("1990", modSkjSjekk.SjekkAar(" +1990 ", "1950"))
+    End Sub
+
+    <Theory>
+    <InlineData("19x0", "FEIL I ÅRSTALL! Inntastingen må være numerisk i formatet åååå")>
+    <InlineData("90", "FEIL I ÅRSTALL! Må angis i formatet åååå og verdien må være rimelig!")>
+    <InlineData("NEXT", "FEIL I ÅRSTALL! Må angis i formatet åååå og verdien må være rimelig!")>
+    <InlineData("1949", "FEIL I ÅRSTALL! Det er angitt før pasientens fødselsår!")>
+    Public Sub SjekkAar_RefusesWithTheProgramsMessage(year As String, message As String)
+        If year = "NEXT" Then year = (Today.Year + 1).ToString()
+        AssertRefused(Answered(Function() modSkjSjekk.SjekkAar(year, "1950")), message)
+    End Sub
+
+    <Fact>
+    Public Sub SjekkHoyde_ReadsADecimalPointAsComma()
+        AssertAccepted("172,5", modSkjSjekk.SjekkHoyde(" 172.50 "))
+    End Sub
+
+    <Theory>
+    <InlineData("1x72", "Feltet kan bare inneholde tall og komma!")>
+    <InlineData("49", "Urimelig verdi for høyde!")>
+    <InlineData("221", "Urimelig verdi for høyde!")>
+    Public Sub SjekkHoyde_Refuses(value As String, message As String)
+        AssertRefused(Answered(Function() modSkjSjekk.SjekkHoyde(value)), message)
+    End Sub
+
+    <Theory>
+    <InlineData("82.4", "82,4", Nothing)>
+    <InlineData("24,9", "Error", "Urimelig verdi for vekt!")>
+    <InlineData("251", "Error", "Urimelig verdi for vekt!")>
+    <InlineData("80kg", "Error", "Feltet kan bare inneholde tall og komma!")>
+    Public Sub SjekkVekt_Range25To250(value As String, expected As String, message As String)
+        Dim result = Answered(Function() modSkjSjekk.SjekkVekt(value))
+        If message Is Nothing Then AssertAccepted(expected, result) Else AssertRefused(result, message)
+    End Sub
+
+    <Theory>
+    <InlineData("95.5", "95,5", Nothing)>
+    <InlineData("39", "Error", "Urimelig verdi for midjemål!")>
+    <InlineData("251", "Error", "Urimelig verdi for midjemål!")>
+    <InlineData("ca 90", "Error", "Kun tall er tillatt i feltet!")>
+    Public Sub SjekkMidje_Range40To250(value As String, expected As String, message As String)
+        Dim result = Answered(Function() modSkjSjekk.SjekkMidje(value))
+        If message Is Nothing Then AssertAccepted(expected, result) Else AssertRefused(result, message)
+    End Sub
+
+    <Fact>
+    Public Sub SjekkBlodtrykk_KeepsSystolicAndDiastolic()
+        AssertAccepted("135/85", modSkjSjekk.sjekkBlodtrykk(" 135/85 "))
+        Assert.Equal(135S, modSkjSjekk.SystNum)
+        Assert.Equal(85S, modSkjSjekk.DiasNum)
+    End Sub
+
+    <Theory>
+    <InlineData("135-85", "Blodtrykk må oppgis med skråstrek som skilletegn. Eksempel: 130/80")>
+    <InlineData("251/80", "Systolisk blodtrykk kan ikke være under 50 eller over 250")>
+    <InlineData("140/29", "Diastolisk blodtrykk kan ikke være under 30 eller over 150!")>
+    <InlineData("140/x", "Blodtrykksverdiene må være tall!")>
+    <InlineData("80/80", "Systolisk blodtrykk må være større enn diastolisk!")>
+    Public Sub SjekkBlodtrykk_Refuses(value As String, message As String)
+        AssertRefused(Answered(Function() modSkjSjekk.sjekkBlodtrykk(value)), message)
+    End Sub
+
+    <Fact>
+    Public Sub SjekkDato_NormalisesMonthAndYear()
+        Dim entry As String = " 3/020 "
+        AssertAccepted("03/20", modSkjSjekk.SjekkDato(entry))
+        Assert.Equal("3/020", entry)
+    End Sub
+
+    <Theory>
+    <InlineData("3/2020", "Formatet må være mm/åå!")>
+    <InlineData("NEXT", "Angitt år ligger fram i tid!")>
+    <InlineData("13/20", "Måned må være mellom 1 og 12!")>
+    <InlineData("m3/20", "Måned angis med to siffer!")>
+    <InlineData("03/2x", "Årstall angis med to siffer!")>
+    <InlineData("03-20", "Bruk skråstrek som skilletegn mellom måned og år!")>
+    Public Sub SjekkDato_Refuses(value As String, message As String)
+        If value = "NEXT" Then value = "01/" & ((Today.Year + 1) Mod 100).ToString("00")
+        AssertRefused(Answered(Function() modSkjSjekk.SjekkDato(value)), message)
+    End Sub
+
+    <Theory>
+    <InlineData("ca 7,5 %", 7.5)>
+    <InlineData("-2,5", -2.5)>
+    <InlineData("- 3", -3.0)>
+    <InlineData("ikke målt", -5000000.0)>
+    <InlineData("", -5000000.0)>
+    Public Sub TrekkTall_ReadsTheFirstNumber(text As String, expected As Double)
+        Assert.Equal(expected, modSkjSjekk.TrekkTall(CObj(text)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub SettKomma_TurnsTheDecimalPointIntoAComma()
+        modSkjSjekk.Tekstnavn = New TextBox With {.Text = "6.5"}
+        modSkjSjekk.SettKomma()
+        Assert.Equal("6,5", modSkjSjekk.Tekstnavn.Text)
+    End Sub
+
+    Private Shared Function AllRisk(age As Short, duration As Short, gender As String, ethnic As Short, smoking As Short,
+                                    sysBP As Short, hba1c As Double, lipidRatio As Double) As Double
+        Dim m = GetType(modSkjSjekk).Assembly.GetType("Diabskjema.modUKPDS").GetMethod("AllRisk")
+        Return CDbl(m.Invoke(Nothing, New Object() {age, duration, gender, False, ethnic, smoking, sysBP, hba1c, lipidRatio,
+                                                    10S, 1S, 1S, 1S}))
+    End Function
+
+    ''' <summary>Reference values worked out by hand from the UKPDS 56 equation, 10 years ahead.</summary>
+    <Fact>
+    Public Sub AllRisk_GivesTheUkpdsCoronaryRisk()
+        ' Diagnosed at 55, male, HbA1c 6.72 %, SBP 146, ln(TC/HDL) = 1.59: q = 0.0112 * 1.088^1.03.
+        Assert.Equal(0.160797, AllRisk(55, 0, "M", 1, 0, 146, 6.72, Math.Exp(1.59)), 5)
+        ' Diagnosed at 50, 10 years ago, HbA1c 8.0 %, SBP 130, TC/HDL 5.0.
+        Assert.Equal(0.266720, AllRisk(50, 10, "M", 1, 1, 130, 8.0, 5.0), 5)
+        ' The same woman of african origin who smokes daily: 0.525 * 0.390 * 1.35.
+        Assert.Equal(0.082177, AllRisk(50, 10, " f ", 2, 2, 130, 8.0, 5.0), 5)
+    End Sub
+
+End Class

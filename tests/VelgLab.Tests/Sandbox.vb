@@ -1,0 +1,126 @@
+Imports System.IO
+Imports System.Reflection
+Imports Mono.Data.Sqlite
+Imports VelgLab
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' One office for one test: the Windows folder with Dormelix.ini, ServerDir\Dormelix\Data\Nokl2skj.mdb made from
+''' the schema the suite ships, the record system's SQL Server database (servers\SRV1\W3DB.db, read through the
+''' OLE DB stand-in) holding the office's lab tests, and the message boxes the program shows, closed and recorded.
+''' </summary>
+Friend Class Sandbox
+    Implements IDisposable
+
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "velglab_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Messages As New List(Of String)
+    Private WithEvents m_Timer As New Timer With {.Interval = 50}
+
+    Public Sub New()
+        Dim winDir As String = Path.Combine(Root, "win")
+        Directory.CreateDirectory(winDir)
+        Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Data"))
+        Directory.CreateDirectory(Path.Combine(Root, "servers", "SRV1"))
+        Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Bin"))
+        Environment.CurrentDirectory = Path.Combine(Root, "Dormelix", "Bin")
+        Environment.SetEnvironmentVariable("WINDIR", winDir)
+        Environment.SetEnvironmentVariable("OLEDB_SERVER_DIR", Path.Combine(Root, "servers"))
+        File.WriteAllText(Path.Combine(winDir, "Dormelix.ini"),
+            "[W3server]" & vbLf & "ServerDir=" & Root & vbLf & "SQLserverName=SRV1" & vbLf & "DatabaseName=W3DB" & vbLf)
+        modAFAdm.DormelixIniPath = "Dormelix.ini"
+        modVelgLab.LabGr = 0
+        Run(Nokl2skj, Script("Data/Nokl2skj.sql"))
+        Run(Server, Script("stubs/W3Server/W3.sql"))
+        m_Timer.Start()
+    End Sub
+
+    Public ReadOnly Property Nokl2skj As String
+        Get
+            Return Path.Combine(Root, "Dormelix", "Data", "Nokl2skj.mdb")
+        End Get
+    End Property
+
+    Public ReadOnly Property Server As String
+        Get
+            Return Path.Combine(Root, "servers", "SRV1", "W3DB.db")
+        End Get
+    End Property
+
+    ''' <summary>A lab test of the record system: its name and the dates it was taken.</summary>
+    Public Sub AddTest(ByVal id As String, ByVal name As String, ParamArray taken() As Date)
+        Run(Server, "INSERT INTO AnalyseName (AnalysisId, AnalysisName) VALUES (@p0, @p1)", id, name)
+        For Each d As Date In taken
+            Run(Server, "INSERT INTO Analyses (analysisId, Date) VALUES (@p0, @p1)", id, d.ToString("yyyyMMdd"))
+        Next
+    End Sub
+
+    ''' <summary>VelgLab as it starts: the default instance shown, so its Load has run.</summary>
+    Public Function Start() As frmVelgLab
+        Dim f As frmVelgLab = frmVelgLab.DefInstance
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>The links in tblValgGruppeLab, as "ProveID=Labgruppe" by ProveID.</summary>
+    Public Function Links() As List(Of String)
+        Return Rows(Nokl2skj, "SELECT ProveID || '=' || Labgruppe FROM tblValgGruppeLab ORDER BY ProveID")
+    End Function
+
+    Private Shared Function Script(ByVal relative As String) As String
+        Dim dir As String = Path.GetDirectoryName(GetType(Sandbox).Assembly.Location)
+        Do Until File.Exists(Path.Combine(dir, "Suite.sln"))
+            dir = Path.GetDirectoryName(dir)
+        Loop
+        Return File.ReadAllText(Path.Combine(dir, relative))
+    End Function
+
+    Public Shared Sub Run(ByVal db As String, ByVal sql As String, ParamArray values() As Object)
+        Using c As New SqliteConnection("Data Source=" & db)
+            c.Open()
+            Using cmd As SqliteCommand = c.CreateCommand()
+                cmd.CommandText = sql
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Shared Function Rows(ByVal db As String, ByVal sql As String) As List(Of String)
+        Dim result As New List(Of String)
+        Using c As New SqliteConnection("Data Source=" & db)
+            c.Open()
+            Using cmd As SqliteCommand = c.CreateCommand()
+                cmd.CommandText = sql
+                Using r As SqliteDataReader = cmd.ExecuteReader()
+                    While r.Read()
+                        result.Add(Convert.ToString(r.GetValue(0)))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Timer.Stop()
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            f.Dispose()
+        Next
+        Environment.CurrentDirectory = Path.GetTempPath()
+        Directory.Delete(Root, True)
+    End Sub
+End Class
