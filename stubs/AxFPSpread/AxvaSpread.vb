@@ -1025,9 +1025,40 @@ Namespace AxFPSpread
         Private Sub Grid_CellPainting(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs)
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
             Dim cl = GetCell(e.ColumnIndex + 1, e.RowIndex + 1, False)
-            If cl Is Nothing OrElse cl.Borders = 0 Then Return
-            e.Paint(e.ClipBounds, DataGridViewPaintParts.All)
-            DrawBorders(e.Graphics, cl, e.CellBounds)
+            ' With AllowCellOverflow, a left-aligned text runs on over the empty cells to its right.
+            Dim source As Cell = Nothing, sourceLeft As Integer = e.CellBounds.Left
+            If AllowCellOverflow AndAlso grid.CurrentCell IsNot grid(e.ColumnIndex, e.RowIndex) Then
+                If cl IsNot Nothing AndAlso cl.Text <> "" Then
+                    source = cl
+                Else
+                    For c = e.ColumnIndex - 1 To 0 Step -1
+                        If Not grid.Columns(c).Visible Then Continue For
+                        sourceLeft -= grid.Columns(c).Width
+                        Dim left = GetCell(c + 1, e.RowIndex + 1, False)
+                        If left IsNot Nothing AndAlso left.Text <> "" Then
+                            source = left
+                            Exit For
+                        End If
+                    Next
+                End If
+                If source IsNot Nothing AndAlso (AlignmentOf(source) <> StringAlignment.Near OrElse
+                        sourceLeft + TextRenderer.MeasureText(source.Text, CellFont(source)).Width <= e.CellBounds.Left + If(source Is cl, e.CellBounds.Width, 0)) Then
+                    source = Nothing
+                End If
+            End If
+            If source Is Nothing AndAlso (cl Is Nothing OrElse cl.Borders = 0) Then Return
+            If source Is Nothing Then
+                e.Paint(e.ClipBounds, DataGridViewPaintParts.All)
+            Else
+                e.Paint(e.ClipBounds, DataGridViewPaintParts.Background Or DataGridViewPaintParts.Border)
+                Dim state = e.Graphics.Save()
+                e.Graphics.SetClip(e.CellBounds)
+                TextRenderer.DrawText(e.Graphics, source.Text, CellFont(source),
+                                      New Rectangle(sourceLeft + 2, e.CellBounds.Top, 4000, e.CellBounds.Height), Color.Black,
+                                      TextFormatFlags.Left Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix Or TextFormatFlags.SingleLine)
+                e.Graphics.Restore(state)
+            End If
+            If cl IsNot Nothing Then DrawBorders(e.Graphics, cl, e.CellBounds)
             e.Handled = True
         End Sub
 

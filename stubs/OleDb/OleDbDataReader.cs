@@ -11,7 +11,25 @@ namespace System.Data.OleDb
         readonly SqliteDataReader r;
         readonly SqliteCommand cmd;
 
-        internal OleDbDataReader(SqliteDataReader reader, SqliteCommand command) { r = reader; cmd = command; }
+        readonly Collections.Generic.HashSet<string> dateColumns;
+
+        internal OleDbDataReader(SqliteDataReader reader, SqliteCommand command) { r = reader; cmd = command; dateColumns = DateColumns(command.CommandText); }
+
+        /// <summary>The aliases of "CONVERT(datetime, ...) AS x" columns: SQL Server gives a datetime, SQLite text without a type.</summary>
+        static Collections.Generic.HashSet<string> DateColumns(string sql)
+        {
+            var names = new Collections.Generic.HashSet<string>(StringComparer.OrdinalIgnoreCase);
+            foreach (Text.RegularExpressions.Match m in Text.RegularExpressions.Regex.Matches(sql, @"\bCONVERT\s*\(\s*'?(small)?date(time)?\b", Text.RegularExpressions.RegexOptions.IgnoreCase))
+            {
+                int depth = 0, i = m.Index + m.Value.IndexOf('(');
+                for (; i < sql.Length; i++)
+                    if (sql[i] == '(') depth++;
+                    else if (sql[i] == ')' && --depth == 0) break;
+                var alias = Text.RegularExpressions.Regex.Match(sql.Substring(Math.Min(i + 1, sql.Length)), @"^\s+AS\s+\[?(\w+)", Text.RegularExpressions.RegexOptions.IgnoreCase);
+                if (alias.Success) names.Add(alias.Groups[1].Value);
+            }
+            return names;
+        }
 
         public override object this[int ordinal] { get { return GetValue(ordinal); } }
         public override object this[string name] { get { return GetValue(GetOrdinal(name)); } }
@@ -27,6 +45,8 @@ namespace System.Data.OleDb
         {
             // in OLE DB's column order, as callers read it by index (001: Rows(i)(0) = ColumnName, Rows(i)(5) = DataType)
             var t = r.GetSchemaTable();
+            foreach (DataRow row in t.Rows)
+                if (dateColumns.Contains(row["ColumnName"].ToString())) row["DataType"] = typeof(DateTime);
             string[] order = { "ColumnName", "ColumnOrdinal", "ColumnSize", "NumericPrecision", "NumericScale", "DataType", "ProviderType" };
             for (int i = 0; i < order.Length; i++)
                 if (t.Columns.Contains(order[i])) t.Columns[order[i]].SetOrdinal(i);
@@ -42,9 +62,18 @@ namespace System.Data.OleDb
         }
         public override string GetName(int ordinal) { return r.GetName(ordinal); }
         public override string GetDataTypeName(int ordinal) { return r.GetDataTypeName(ordinal); }
-        public override Type GetFieldType(int ordinal) { return r.GetFieldType(ordinal); }
-        public override object GetValue(int ordinal) { return r.GetValue(ordinal); }
-        public override int GetValues(object[] values) { return r.GetValues(values); }
+        public override Type GetFieldType(int ordinal) { return dateColumns.Contains(r.GetName(ordinal)) ? typeof(DateTime) : r.GetFieldType(ordinal); }
+        public override object GetValue(int ordinal)
+        {
+            var v = r.GetValue(ordinal);
+            return v is string && dateColumns.Contains(r.GetName(ordinal)) ? SqlDialect.ToDate(v) : v;
+        }
+        public override int GetValues(object[] values)
+        {
+            int n = Math.Min(values.Length, r.FieldCount);
+            for (int i = 0; i < n; i++) values[i] = GetValue(i);
+            return n;
+        }
         public override bool IsDBNull(int ordinal) { return r.IsDBNull(ordinal); }
         public override bool GetBoolean(int ordinal) { return Convert.ToBoolean(GetValue(ordinal)); }
         public override byte GetByte(int ordinal) { return Convert.ToByte(GetValue(ordinal)); }

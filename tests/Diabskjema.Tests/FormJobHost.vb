@@ -23,7 +23,7 @@ Public Module FormJobHost
     Public Function MakeData() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "diabjob" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(dir, "Data"))
-        Dim schema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Nokl2skj.sql"))
+        Dim schema As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Nokl2skj.sql"))
         Using cn As New SqliteConnection("Data Source=" & Path.Combine(dir, "Data", "NOKL2skj.mdb"))
             cn.Open()
             Dim sql As String = schema & ";
@@ -43,7 +43,7 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
     End Function
 
     ''' <summary>Sets what the start sets for patient 100004 of doctor ABC, loads the latest form and shows the main form.</summary>
-    Public Function OpenForm(dir As String) As PeldevioDiab
+    Friend Function OpenForm(dir As String) As PeldevioDiab
         Thread.CurrentThread.CurrentCulture = New CultureInfo("nb-NO")
         JournalOmr = dir : DormelixOmr = dir : ProgramOmr = dir
         DataBaseFil = Path.Combine(dir, "Data", "NOKL2skj.mdb")
@@ -99,7 +99,7 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
     End Sub
 
     ''' <summary>Picks an item of the open choice list, with Enter or with the mouse.</summary>
-    Public Sub Pick(f As PeldevioDiab, item As String, Optional byMouse As Boolean = False)
+    Friend Sub Pick(f As PeldevioDiab, item As String, Optional byMouse As Boolean = False)
         Dim list As ListBox = f.altList
         list.SelectedIndex = list.Items.IndexOf(item)
         If byMouse Then
@@ -112,7 +112,7 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
     End Sub
 
     ''' <summary>Opens a choice field by clicking it and picks an item with Enter.</summary>
-    Public Sub Answer(f As PeldevioDiab, link As AxMBActiveLink.AxActiveLink, item As String)
+    Friend Sub Answer(f As PeldevioDiab, link As AxMBActiveLink.AxActiveLink, item As String)
         Click(link)
         Pick(f, item)
     End Sub
@@ -136,7 +136,7 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
         Public ReadOnly Messages As New List(Of String)
         Public ReadOnly Buttons As New Queue(Of String)
         Public OnDialog As Action(Of Form)
-        Private ReadOnly Tick As New Timer With {.Interval = 100}
+        Private ReadOnly Tick As New System.Windows.Forms.Timer With {.Interval = 100}
 
         Public Sub New(ParamArray buttonTexts As String())
             For Each b In buttonTexts : Buttons.Enqueue(b) : Next
@@ -193,7 +193,6 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
         ' Closing runs before FormClosing, which saves and ends the program: the note is on the clipboard by then.
         AddHandler f.Closing, Sub() File.WriteAllText(Path.Combine(dir, "clipboard.txt"), If(Clipboard.GetText(), ""))
         Dim answers As New Answerer()
-        AddHandler answers.Tick_, Nothing
         Select Case job
             Case "save"
                 ' frmLimInn: tick "Ikke vis meg denne meldingen" and close with OK.

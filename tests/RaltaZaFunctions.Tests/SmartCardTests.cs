@@ -9,10 +9,11 @@ namespace RaltaZaFunctions.Tests
     /// The smart card is stood in for by a certificate with its key in Mono's CurrentUser\My store (the tests'
     /// own store: XDG_CONFIG_HOME in the runsettings), issued by a test CA that the store trusts.
     /// </summary>
-    public class SmartCardTests
+    public sealed class CardStore
     {
-        [Fact]
-        public void SignatureGivesTheCardHoldersNameAfterSigningXml()
+        public readonly string Dir;
+
+        public CardStore()
         {
             string config = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME");
             Assert.False(string.IsNullOrEmpty(config), "runsettings set no store of the tests' own");
@@ -29,7 +30,22 @@ namespace RaltaZaFunctions.Tests
             Tools.Run("cert-sync", "--quiet --user " + dir + "/ca.crt");
             Tools.Run("certmgr", "-add -c My " + dir + "/card.cer");
             Tools.Run("certmgr", "-importKey -c -p kort My " + dir + "/card.p12");
+            Dir = dir;
+        }
+    }
 
+    public class SmartCardTests : IClassFixture<CardStore>
+    {
+        private readonly string dir;
+
+        public SmartCardTests(CardStore store)
+        {
+            dir = store.Dir;
+        }
+
+        [Fact]
+        public void SignatureGivesTheCardHoldersNameAfterSigningXml()
+        {
             string cwd = Directory.GetCurrentDirectory();
             Directory.SetCurrentDirectory(dir);
             try
@@ -43,6 +59,14 @@ namespace RaltaZaFunctions.Tests
             {
                 Directory.SetCurrentDirectory(cwd);
             }
+        }
+    
+
+        [Fact]
+        public void LogonFindsTheCardCertificate()
+        {
+            // The logon itself (PIN dialog, Windows credential, relaunch) needs Windows; its certificate lookup runs here.
+            Assert.Contains("CN=PER HANSEN", SmartCard.GetPKIcertificate().Subject);
         }
     }
 }

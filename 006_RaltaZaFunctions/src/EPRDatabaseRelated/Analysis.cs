@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.Data.Odbc;
 using System.Data.OleDb;
+using System.Globalization;
 using RaltaZa.Enumerations;
 using RaltaZa.Functions.Utilities;
 
@@ -83,8 +84,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             }
             else if (EPRsystem == EPRtypes.Winmed2)
             {
-                WhereStr = WhereStr.Replace("DateField", "a.DATOSVAR").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}")
-                    .Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                WhereStr = WhereStr.Replace("DateField", "a.DATOSVAR").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}")
+                    .Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}");
                 WhereStr = WhereStr.Replace("PatientID", "a.PASIENTID").Replace("AnalysisCode", "a.PRØVEID").Replace("AnalysisName", "n.NAVN");
 
                 queryString = @"SELECT a.PASIENTID AS PatientID, a.DATOSVAR AS xDate, a.PRØVEID AS AnalysisCode, n.NAVN AS AnalysisName, a.SVAR AS Result,

@@ -325,7 +325,7 @@ namespace RaltaZa.Functions.Utilities
                 userCaStore.Close();
             }
 
-            return null;
+            return pUserCertificate;
         }
 
 

@@ -1,0 +1,313 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports Mono.Data.Sqlite
+Imports Xunit
+
+''' <summary>
+''' Diabskjema started as the record system or the doctor starts it: the exe under Mono, beside a stand-in
+''' record-system window (a form of this test carrying Infodoc's titles), in a practice the test makes:
+''' Dormelix.ini in WINDIR, Nokl2skj.mdb from Data/Nokl2skj.sql, the record system's server database from
+''' stubs/InfodocServer/IDSYS.sql. What the program shows is read from the X server's window names
+''' (xdotool; Mono names each label's window by its text), what it stores from the databases.
+''' </summary>
+Public Class StartTests
+    Implements IDisposable
+
+    Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "diab-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Windows As New List(Of Form)
+    Private Program As Process
+    Private Const FormTitle As String = "^VALNEVIK diabetesskjema versjon"
+    Private Const PatientWindow As String = "Per Pasient (24.01.1945 12345) Infodoc Plenario Journal"
+
+    Private ReadOnly Property Mdb As String
+        Get
+            Return Place("praksis", "Dormelix", "Data", "NOKL2skj.mdb")
+        End Get
+    End Property
+
+    Private ReadOnly Property Idsys As String
+        Get
+            Return Place("servers", "SRV", "INFODOC.IDSYS.db")
+        End Get
+    End Property
+
+    ''' <summary>A practice with one doctor (AH, Anne Hansen) and one patient (1001, born 24.01.1945, T90),
+    ''' whose note of today holds HbA1c 53 and the findings "BT 142/86. Vekt 84 kg. Høyde 178 cm."</summary>
+    Public Sub New()
+        For Each d In {"win", "prog", "praksis/Dormelix/Data", "servers/SRV"}
+            Directory.CreateDirectory(Place(d))
+        Next
+        File.WriteAllText(Place("win", "Dormelix.ini"), "[IDserver]" & vbLf & "ServerDir=" & Place("praksis") & vbLf &
+                          "LocalNOKLUSdir=" & Place("prog") & vbLf & "SQLserverName=SRV" & vbLf & "DatabaseName=INFODOC" & vbLf)
+        Sql(Mdb, File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
+        Sql(Mdb, "INSERT INTO tblSenterInfo (SenterID) VALUES (4711); " &
+                 "INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (1, 'HbA1c', 'HbA1c');")
+        Sql(Place("servers", "SRV", "INFODOC.db"), "CREATE TABLE Versjon (Nr INTEGER);")
+        Sql(Idsys, File.ReadAllText(RepoFile("stubs", "InfodocServer", "IDSYS.sql")))
+        Sql(Idsys, "INSERT INTO INFTYPE VALUES (401, 'Pasient');
+            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, EtterNavn, ForNavn, MellomNavn, Navn, FodtDato, PersonNummer, Kjonn)
+              VALUES (1001, 401, 'Pasient', 'Per', '', 'Per Pasient', '1945-01-24 00:00:00', '12345', 'M');
+            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, Navn, Identifikasjon) VALUES (2001, 402, 'Anne Hansen', '1234567');
+            INSERT INTO SYSUSER (SysUserID, Signature, RegContact_ID) VALUES (7, 'AH', 2001);
+            INSERT INTO JOUKART (JouKartID, RegKontaktID, JourID, Lege) VALUES (1, 1001, 501, 'AH');
+            INSERT INTO JOUKARTA (JouKartID, PAL) VALUES (1, 'AH');
+            INSERT INTO INFCONTACT (InfContactID, Name) VALUES (1, 'Konsultasjon');
+            INSERT INTO JOUHEND (JouHendID, Jou_Id, HendDateTm, ConsType_InfContact_Id) VALUES (601, 501, @p0, 1);
+            INSERT INTO JOUNOTAT (JouNotatId, JouHend_Id, Jou_Id, Local_Id, System_Id, NotatDateTm) VALUES (701, 601, 501, 801, 1, @p0);
+            INSERT INTO JOUDIAGNOSE (JouNotat_Id, VALUE, ValueText, Classification_JouInfType_Id) VALUES (701, 'T90', 'Diabetes type 2', 1);
+            INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (801, 1, 901);
+            INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (901, 64, 951);
+            INSERT INTO SYSSESSION (SysSessionId, User_Id) VALUES (951, 7);
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HbA1c', 'HbA1c', '53');
+            INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name) VALUES (1, 'Funn');
+            INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
+            INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 142/86. Vekt 84 kg. Høyde 178 cm.');",
+            Today.ToString("yyyy-MM-dd HH:mm:ss"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program IsNot Nothing AndAlso Not Program.HasExited Then Program.Kill()
+        For Each f In Windows
+            f.Dispose()
+        Next
+        Try
+            Directory.Delete(Root, True)
+        Catch
+        End Try
+    End Sub
+
+    Private Function Place(ParamArray parts As String()) As String
+        Return Path.Combine({Root}.Concat(parts).ToArray())
+    End Function
+
+    Private Shared Function RepoFile(ParamArray parts As String()) As String
+        Dim dir As String = Path.GetDirectoryName(GetType(StartTests).Assembly.Location)
+        Do Until File.Exists(Path.Combine({dir}.Concat(parts).ToArray()))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        Loop
+        Return Path.Combine({dir}.Concat(parts).ToArray())
+    End Function
+
+    Private Shared Sub Sql(db As String, text As String, ParamArray values As Object())
+        Using c As New SqliteConnection("Data Source=" & db)
+            c.Open()
+            Using cmd As SqliteCommand = c.CreateCommand()
+                cmd.CommandText = text
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function Rows(db As String, query As String) As List(Of String)
+        Dim result As New List(Of String)
+        Using c As New SqliteConnection("Data Source=" & db)
+            c.Open()
+            Using cmd As SqliteCommand = c.CreateCommand()
+                cmd.CommandText = query
+                Using r = cmd.ExecuteReader()
+                    While r.Read()
+                        result.Add(String.Join("|", Enumerable.Range(0, r.FieldCount).Select(Function(i) If(TypeOf r.GetValue(i) Is Date,
+                            CDate(r.GetValue(i)).ToString("yyyy-MM-dd HH:mm:ss"), Convert.ToString(r.GetValue(i), Globalization.CultureInfo.InvariantCulture)))))
+                    End While
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    ''' <summary>The record system's windows: the open patient's journal and the main window with the user.</summary>
+    Private Sub OpenRecordSystem(Optional patientTitle As String = PatientWindow)
+        For Each title In {patientTitle, "Infodoc Plenario [Legekontoret] - Anne Hansen"}
+            Dim f As New Form With {.Text = title, .Width = 300, .Height = 80}
+            f.Show()
+            Windows.Add(f)
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Starts Diabskjema.exe as the README does; a fake date (faketime) sets the program's clock.</summary>
+    Private Sub Start(Optional commandLine As String = "", Optional fakeDate As String = Nothing)
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(StartTests).Assembly.Location), "Diabskjema.exe")
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & commandLine)
+        If fakeDate IsNot Nothing Then
+            psi = New ProcessStartInfo("faketime", "-f ""@" & fakeDate & """ mono """ & exe & """ " & commandLine)
+            psi.EnvironmentVariables("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
+        End If
+        psi.UseShellExecute = False
+        psi.WorkingDirectory = Path.GetDirectoryName(exe)
+        psi.EnvironmentVariables("LANG") = "nb_NO.UTF-8"
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("WINDIR") = Place("win")
+        psi.EnvironmentVariables("OLEDB_SERVER_DIR") = Place("servers")
+        Program = Process.Start(psi)
+    End Sub
+
+    Private Shared Function Xdotool(args As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            Dim text As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return text
+        End Using
+    End Function
+
+    ''' <summary>The names of all windows on the display, one line each.</summary>
+    Private Shared Function WindowNames() As List(Of String)
+        Return Xdotool("search --name . getwindowname %@").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(n) n.TrimEnd(ChrW(13))).ToList()
+    End Function
+
+    ''' <summary>Waits until a window name matches, pumping this test's own windows; False when the
+    ''' program ends first or the time runs out.</summary>
+    Private Function WaitForWindow(pattern As String, Optional seconds As Integer = 90) As Boolean
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        Do
+            Application.DoEvents()
+            If WindowNames().Any(Function(n) Regex.IsMatch(n, pattern)) Then Return True
+            If Program.HasExited OrElse Now > deadline Then Return False
+            Thread.Sleep(500)
+        Loop
+    End Function
+
+    Private Function WaitForEnd(Optional seconds As Integer = 90) As Boolean
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        Do Until Program.HasExited OrElse Now > deadline
+            Application.DoEvents()
+            Thread.Sleep(500)
+        Loop
+        Return Program.HasExited
+    End Function
+
+    ''' <summary>Types keys into the first window whose name matches, as the user does.</summary>
+    Private Shared Sub Keys(pattern As String, ParamArray keys As String())
+        Dim id As String = Xdotool("search --name """ & pattern & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).First()
+        Xdotool("windowfocus " & id)
+        For Each k In keys
+            Xdotool("key --window " & id & " " & k)
+        Next
+    End Sub
+
+    Private Function Log() As String
+        Return String.Join(vbLf, Directory.GetFiles(Place("prog", "Logg")).Select(Function(f) File.ReadAllText(f, Text.Encoding.Default)))
+    End Function
+
+    <Fact>
+    Public Sub ManualStart_ShowsTheFormOnThePatientOpenInTheRecordSystem()
+        OpenRecordSystem()
+        Start()
+        Assert.True(WaitForWindow(FormTitle), Log())
+        Dim names = WindowNames()
+        Assert.Contains("Per Pasient", names)
+        Assert.Contains("24.01.1945  (" & DateDiff(DateInterval.Year, #1/24/1945#, Now) & " år)", names)
+        ' Today's form row for the doctor and the patient, and the lab history the grid and the boxes show.
+        Assert.Equal({"AH|1001|" & Today.ToString("yyyy-MM-dd HH:mm:ss")}, Rows(Mdb, "SELECT LegeID, PasID, SistAapnet FROM tblDagensDiabSkjema"))
+        Assert.Equal({"1|53", "8|84,0", "9|178", "101|142/86"},
+                     Rows(Mdb, "SELECT LabType, LabResTxt FROM tmpLab_AH ORDER BY LabType"))
+    End Sub
+
+    <Theory>
+    <InlineData("age", "Pasienten er yngre enn 18 år.")>
+    <InlineData("diagnosis", "Pasienten har ingen diabetesdiagnose.")>
+    Public Sub ManualStart_RefusesWithTheProgramsMessage(refusal As String, message As String)
+        Dim title As String = PatientWindow
+        If refusal = "age" Then
+            Dim born As New Date(Today.Year - 10, 1, 24)
+            Sql(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss"))
+            title = title.Replace("1945", born.Year.ToString())
+        Else
+            Sql(Idsys, "UPDATE JOUDIAGNOSE SET VALUE = 'K86'")
+        End If
+        OpenRecordSystem(title)
+        Start()
+        Assert.True(WaitForWindow("^" & Regex.Escape(message) & "$"), Log())
+        Keys("^VALNEVIK diabetesskjema - melding$", "Return")
+        Assert.True(WaitForEnd())
+        Assert.Empty(Rows(Mdb, "SELECT * FROM tblDagensDiabSkjema"))
+    End Sub
+
+    <Fact>
+    Public Sub ManualStart_WithoutAPatientWindow_Ends()
+        Start()
+        Assert.True(WaitForEnd())
+        Assert.Contains("Tom tekststreng fra skjermbilde", Log())
+        Assert.Empty(Rows(Mdb, "SELECT * FROM tblDagensDiabSkjema"))
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticStart_AsksFirst_AndNeiEndsTheProgram()
+        OpenRecordSystem()
+        Start("/auto")
+        Assert.True(WaitForWindow("^Ønsker du å starte diabeteskjema nå\?$"), Log())
+        Assert.Contains("Per Pasient har en diabetesdiagnose.", WindowNames())
+        Keys("^VALNEVIK diabetesskjema - melding$", "Return")
+        Assert.True(WaitForEnd())
+        Assert.DoesNotContain("Starter Load Diabskjema", Log())
+    End Sub
+
+    <Theory>
+    <InlineData("machine")>
+    <InlineData("user")>
+    <InlineData("patient")>
+    <InlineData("finished")>
+    Public Sub AutomaticStart_EndsWithoutAsking_WhenTheSettingsSaySo(rule As String)
+        Select Case rule
+            Case "machine"
+                File.AppendAllText(Place("win", "Dormelix.ini"), "[VALNEVIK]" & vbLf & "AutotriggerThisMachine=0" & vbLf)
+            Case "user"
+                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES ('AH', '0', 'AutoTrigger', 0, 0)")
+            Case "patient"
+                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES (NULL, '1001', 'AutoTriggerPas', 0, 0)")
+            Case "finished"
+                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
+                    Today.AddMonths(-7).ToString("yyyy-MM-dd HH:mm:ss"))
+        End Select
+        OpenRecordSystem()
+        Start("/auto")
+        Assert.True(WaitForEnd())
+        Assert.Contains("Sjekket om denne pasienten er markert ferdig i 8 mndr", Log())
+        Assert.DoesNotContain("Autotrigget: Starter dialogen", Log())
+    End Sub
+
+    <Fact>
+    Public Sub AutomaticStart_AFinishedMarkOlderThan8Months_Asks()
+        Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
+            Today.AddMonths(-9).ToString("yyyy-MM-dd HH:mm:ss"))
+        OpenRecordSystem()
+        Start("/auto")
+        Assert.True(WaitForWindow("^Ønsker du å starte diabeteskjema nå\?$"), Log())
+    End Sub
+
+    <Fact>
+    Public Sub WithoutACentreNumber_AsksForItBeforeTheForm()
+        Sql(Mdb, "DELETE FROM tblSenterInfo")
+        OpenRecordSystem()
+        Start()
+        Assert.True(WaitForWindow("^VALNEVIK diabetesskjema - VALNEVIK-ID$"), Log())
+        Keys("^VALNEVIK diabetesskjema - VALNEVIK-ID$", "4", "7", "1", "1", "Return")
+        Assert.True(WaitForWindow(FormTitle), Log())
+        Assert.Equal({"4711"}, Rows(Mdb, "SELECT SenterID FROM tblSenterInfo"))
+    End Sub
+
+    ''' <summary>Started on 1 February of next year: AarsSjekk closes last year (the open rows of
+    ''' tblsatsdiab get 31 December, tblAarsRapp gets a row for each doctor) and the reminder to send
+    ''' the year's data comes before the form.</summary>
+    <Fact>
+    Public Sub AtTheTurnOfTheYear_ClosesTheYearAndRemindsOfTheReport()
+        Dim year As Integer = Today.Year
+        Sql(Mdb, "INSERT INTO tblGjeldendeAar (GjeldendeAar) VALUES (@p0); " &
+                 "INSERT INTO tblsatsdiab (SkjemaAvsluttet, LegeSign) VALUES (NULL, 'ah'), ('2020-05-05 00:00:00', 'XY');", year.ToString())
+        OpenRecordSystem()
+        Start("", (year + 1) & "-02-01 10:00:00")
+        Assert.True(WaitForWindow("^For at dere skal få en tilbakemeldingsrapport"), Log())
+        Assert.Equal({(year + 1) & "|AH"}, Rows(Mdb, "SELECT GjeldendeAar, LegeSign FROM tblAarsRapp"))
+        Assert.Equal({year & "-12-31 00:00:00|ah", "2020-05-05 00:00:00|XY"},
+                     Rows(Mdb, "SELECT SkjemaAvsluttet, LegeSign FROM tblsatsdiab ORDER BY rowid"))
+        Assert.Equal({(year + 1).ToString()}, Rows(Mdb, "SELECT GjeldendeAar FROM tblGjeldendeAar"))
+        Keys("^VALNEVIK diabetesskjema - melding$", "Return")
+        Assert.True(WaitForWindow(FormTitle), Log())
+    End Sub
+
+End Class
