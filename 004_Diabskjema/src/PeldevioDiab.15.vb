@@ -164,7 +164,12 @@ Partial Friend Class PeldevioDiab
         LoggStatus("Starter Shell DiabRapp.exe")
         ' Shell uses its Timeout only when Wait is True, so with Wait False it returns at once and
         ' the 6000 has no effect.
-        Shell(strCmd, AppWinStyle.NormalFocus, False, 6000)
+        Try
+            Shell(strCmd, AppWinStyle.NormalFocus, False, 6000)
+        Catch ex As Exception
+            ' DiabRapp.exe could not be started: the key stays, and the message below says so.
+            LoggStatus("Shell DiabRapp.exe feilet: " & ex.Message)
+        End Try
         Dim intnr As Integer
         intnr = 0
         ' The form closes only once the RappID Guid setting reads empty. While it still holds the

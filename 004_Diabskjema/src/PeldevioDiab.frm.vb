@@ -423,7 +423,10 @@ Partial Friend Class PeldevioDiab
                 altList.Width = ctrControl.Width
             End If
             altList.Visible = True
+            ' The focus moves from the link into its list: the link's LostFocus must not hide it.
+            AltListActive = True
             altList.Focus()
+            AltListActive = False
         End If
         CurrentControl = ctrControl
         ' When tabbing backwards the list takes the picture's own tab index; when tabbing forwards

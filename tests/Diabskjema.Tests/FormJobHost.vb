@@ -18,53 +18,119 @@ Imports Mono.Data.Sqlite
 Public Module FormJobHost
 
     Public ReadOnly LastYear As Integer = Today.Year - 1
+    Public Const Patient As String = "Per Pasient (24.01.1970 12345) Infodoc Plenario Journal"
 
-    ''' <summary>Makes the data folder: Data\NOKL2skj.mdb and Dormelix.ini.</summary>
-    Public Function MakeData() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "diabjob" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(dir, "Data"))
-        Dim schema As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "Nokl2skj.sql"))
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(dir, "Data", "NOKL2skj.mdb"))
+    Private Function Here(ParamArray parts As String()) As String
+        Return Path.Combine({Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)}.Concat(parts).ToArray())
+    End Function
+
+    Public Sub Sql(db As String, text As String, ParamArray values As Object())
+        Using cn As New SqliteConnection("Data Source=" & db)
             cn.Open()
-            Dim sql As String = schema & ";
-INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, SkjemaEndret, SkjemaAvsluttet, LegeSign, Samtykke, DiabType, DiagAar, Hoyde, KtrRoyk)
-  VALUES ('100004', '" & LastYear & "-06-15 00:00:00', '" & LastYear & "-06-15 00:00:00', '" & LastYear & "-12-31 00:00:00', 'ABC', 'ja', 'type 2', '2010', '180', 'dagligrøyker');
-CREATE TABLE tmpLab_ABC (LabType INTEGER, LabDato DATETIME, LabResTxt TEXT(50), LabRes SINGLE);
-INSERT INTO tmpLab_ABC VALUES (1, '" & Today.AddDays(-20).ToString("yyyy-MM-dd") & " 00:00:00', '58', 58);
-INSERT INTO tmpLab_ABC VALUES (3, '" & Today.AddDays(-20).ToString("yyyy-MM-dd") & " 00:00:00', '1,1', 1.1);
-INSERT INTO tmpLab_ABC VALUES (4, '" & Today.AddDays(-20).ToString("yyyy-MM-dd") & " 00:00:00', '5,5', 5.5);
-INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd") & " 00:00:00', '150/90', 0);"
-            Using cmd As New SqliteCommand(sql, cn)
+            Using cmd As New SqliteCommand(text, cn)
+                For i = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
                 cmd.ExecuteNonQuery()
             End Using
         End Using
-        File.WriteAllText(Path.Combine(dir, "Dormelix.ini"), "[VALNEVIK]" & vbLf)
+    End Sub
+
+    ''' <summary>
+    ''' A practice: Dormelix.ini, Nokl2skj.mdb holding last year's form of patient 1001, and the record
+    ''' system's server database with doctor AH and patient 1001 (born 24.01.1970, T90), whose note of
+    ''' today holds HbA1c 58, cholesterol 5,5, HDL 1,1, "BT 150/90. Vekt 92 kg. Høyde 180 cm." and a
+    ''' fixed prescription of metformin (A10BA02).
+    ''' </summary>
+    Public Function MakeData() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "diabjob" & Guid.NewGuid().ToString("N"))
+        For Each d In {"praksis/Dormelix/Data", "prog", "servers/SRV"}
+            Directory.CreateDirectory(Path.Combine(dir, d))
+        Next
+        File.WriteAllText(Path.Combine(dir, "Dormelix.ini"), "[IDserver]" & vbLf & "ServerDir=" & Path.Combine(dir, "praksis") & vbLf &
+                          "LocalNOKLUSdir=" & Path.Combine(dir, "prog") & vbLf & "SQLserverName=SRV" & vbLf & "DatabaseName=INFODOC" & vbLf)
+        Sql(Mdb(dir), File.ReadAllText(Here("Nokl2skj.sql")))
+        Sql(Mdb(dir), "INSERT INTO tblSenterInfo (SenterID) VALUES (4711);
+            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (1, 'HbA1c', 'HbA1c');
+            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (3, 'HDL', 'HDL');
+            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (4, 'Kolesterol', 'Kolesterol');
+            INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, SkjemaEndret, SkjemaAvsluttet, LegeSign, Samtykke, DiabType, DiagAar, Hoyde, KtrRoyk)
+              VALUES ('1001', @p0, @p0, @p1, 'AH', 'ja', 'type 2', '2010', '180', 'dagligrøyker');",
+            LastYear & "-06-15 00:00:00", LastYear & "-12-31 00:00:00")
+        Sql(Path.Combine(dir, "servers", "SRV", "INFODOC.db"), "CREATE TABLE Versjon (Nr INTEGER);")
+        Dim idsys As String = Path.Combine(dir, "servers", "SRV", "INFODOC.IDSYS.db")
+        Sql(idsys, File.ReadAllText(Here("IDSYS.sql")))
+        Sql(idsys, "INSERT INTO INFTYPE VALUES (401, 'Pasient');
+            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, EtterNavn, ForNavn, MellomNavn, Navn, FodtDato, PersonNummer, Kjonn)
+              VALUES (1001, 401, 'Pasient', 'Per', '', 'Per Pasient', '1970-01-24 00:00:00', '12345', 'M');
+            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, Navn, Identifikasjon) VALUES (2001, 402, 'Anne Hansen', '1234567');
+            INSERT INTO SYSUSER (SysUserID, Signature, RegContact_ID) VALUES (7, 'AH', 2001);
+            INSERT INTO JOUKART (JouKartID, RegKontaktID, JourID, Lege) VALUES (1, 1001, 501, 'AH');
+            INSERT INTO JOUKARTA (JouKartID, PAL) VALUES (1, 'AH');
+            INSERT INTO INFCONTACT (InfContactID, Name) VALUES (1, 'Konsultasjon');
+            INSERT INTO JOUHEND (JouHendID, Jou_Id, HendDateTm, ConsType_InfContact_Id) VALUES (601, 501, @p0, 1);
+            INSERT INTO JOUNOTAT (JouNotatId, JouHend_Id, Jou_Id, Local_Id, System_Id, NotatDateTm) VALUES (701, 601, 501, 801, 1, @p0);
+            INSERT INTO JOUDIAGNOSE (JouNotat_Id, VALUE, ValueText, Classification_JouInfType_Id) VALUES (701, 'T90', 'Diabetes type 2', 1);
+            INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (801, 1, 901);
+            INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (901, 64, 951);
+            INSERT INTO SYSSESSION (SysSessionId, User_Id) VALUES (951, 7);
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HbA1c', 'HbA1c', '58');
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'Kolesterol', 'Kolesterol', '5,5');
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HDL', 'HDL', '1,1');
+            INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name) VALUES (1, 'Funn');
+            INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
+            INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 150/90. Vekt 92 kg. Høyde 180 cm.');
+            INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, RpType, RpFlags) VALUES (701, 'A10BA02', 1, '32');",
+            Today.ToString("yyyy-MM-dd HH:mm:ss"))
         Return dir
     End Function
 
-    ''' <summary>Sets what the start sets for patient 100004 of doctor ABC, loads the latest form and shows the main form.</summary>
+    Public Function Mdb(dir As String) As String
+        Return Path.Combine(dir, "praksis", "Dormelix", "Data", "NOKL2skj.mdb")
+    End Function
+
+    Private Sub CallStep(name As String)
+        GetType(modSkjSjekk).GetMethod(name, BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Main's steps for the patient open in the record system (a window of this process carries its
+    ''' title): FinnOmr, HentInfodocPas, the history list, OppstartDiab, HentInfodocLabBT, the fixed
+    ''' medicines, then DefInstance.Show().
+    ''' </summary>
     Friend Function OpenForm(dir As String) As PeldevioDiab
         Thread.CurrentThread.CurrentCulture = New CultureInfo("nb-NO")
-        JournalOmr = dir : DormelixOmr = dir : ProgramOmr = dir
-        DataBaseFil = Path.Combine(dir, "Data", "NOKL2skj.mdb")
+        Dim boxes As New Answerer()
+        Environment.SetEnvironmentVariable("OLEDB_SERVER_DIR", Path.Combine(dir, "servers"))
+        For Each title In {Patient, "Infodoc Plenario [Legekontoret] - Anne Hansen"}
+            Dim w As New Form With {.Text = title, .Width = 300, .Height = 80}
+            w.Show()
+        Next
+        Application.DoEvents()
         DormelixIniPath = Path.Combine(dir, "Dormelix.ini")
-        LegeSign = "ABC" : OperatorSign = "ABC" : mHPR = "1234567"
-        mPasID = "100004" : mPasNavn = "Per Pasient" : mPasKjonn = "M" : mFDato = #1/24/1955#
-        DagensDato = Today
-        HistorikkDatoer = {"Skjema " & LastYear & " (15/06)"}
         AutoTrigget = False : Historikk = False : blnRosaModus = False : ValueError = False
-        LoadedForms = 0 : FeilTeller = 0 : BekreftetO = 0 : Avtale = ""
+        LoadedForms = 0 : FeilTeller = 0 : BekreftetO = 0 : Avtale = "" : OperatorSign = ""
         CurrentControl = Nothing : ctrControl = Nothing
+        DagensDato = Today
+        FinnOmr()
+        CallStep("HentInfodocPas")
+        OperatorSign = LegeSign
+        HistorikkDatoer = {"Skjema " & LastYear & " (15/06)"}
         OppstartDiab()
+        CallStep("HentInfodocLabBT")
+        PeldevioDiab.DefInstance.chkFastMed.CheckState = CheckState.Checked
+        AutoFasteMedisiner()
         Dim f As PeldevioDiab = PeldevioDiab.DefInstance
         f.Show()
         Application.DoEvents()
+        boxes.Dispose()
+        If boxes.Messages.Count > 0 Then Throw New InvalidOperationException("The start showed: " & String.Join(" | ", boxes.Messages))
         Return f
     End Function
 
     Public Function Rows(dir As String, sql As String) As List(Of Dictionary(Of String, Object))
         Dim list As New List(Of Dictionary(Of String, Object))
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(dir, "Data", "NOKL2skj.mdb"))
+        Using cn As New SqliteConnection("Data Source=" & Mdb(dir))
             cn.Open()
             Using cmd As New SqliteCommand(sql, cn), rd = cmd.ExecuteReader()
                 While rd.Read()
@@ -113,6 +179,11 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
 
     ''' <summary>Opens a choice field by clicking it and picks an item with Enter.</summary>
     Friend Sub Answer(f As PeldevioDiab, link As AxMBActiveLink.AxActiveLink, item As String)
+        ' The pointer leaves the list that is open (the next field's) on its way to the link.
+        If f.altList.Visible Then
+            GetType(Control).GetMethod("OnMouseLeave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.altList, {EventArgs.Empty})
+            Application.DoEvents()
+        End If
         Click(link)
         Pick(f, item)
     End Sub
@@ -136,6 +207,8 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
         Public ReadOnly Messages As New List(Of String)
         Public ReadOnly Buttons As New Queue(Of String)
         Public OnDialog As Action(Of Form)
+        ''' <summary>A file each message's text is added to as it comes (a child process may end at any time).</summary>
+        Public LogFile As String
         Private ReadOnly Tick As New System.Windows.Forms.Timer With {.Interval = 100}
 
         Public Sub New(ParamArray buttonTexts As String())
@@ -146,10 +219,12 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
 
         Private Sub OnTick(sender As Object, e As EventArgs)
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                If LogFile IsNot Nothing Then File.AppendAllText("/tmp/i9/dbg.txt", f.GetType().Name & " vis=" & f.Visible & " modal=" & f.Modal & " " & f.Bounds.ToString() & vbLf) 'DEBUG
                 If Not f.Visible Then Continue For
                 Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                 If text IsNot Nothing Then
                     Messages.Add(CStr(text.GetValue(f)))
+                    If LogFile IsNot Nothing Then File.AppendAllLines(LogFile, {Messages.Last()})
                     Dim want As String = If(Buttons.Count > 0, Buttons.Dequeue(), "")
                     Dim button = AllControls(f).OfType(Of Button).FirstOrDefault(Function(b) String.Equals(b.Text.Replace("&", ""), want, StringComparison.OrdinalIgnoreCase))
                     If button IsNot Nothing Then button.PerformClick() Else f.Close()
@@ -181,8 +256,11 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
             Dim out = p.StandardOutput.ReadToEndAsync()
-            If Not p.WaitForExit(90000) Then p.Kill() : Throw New TimeoutException(job)
+            Dim ended As Boolean = p.WaitForExit(60000)
+            If Not ended Then p.Kill()
+            p.WaitForExit()
             File.WriteAllText(Path.Combine(dir, "child.log"), out.Result & err.Result)
+            If Not ended Then Throw New TimeoutException(job & ": " & out.Result & err.Result)
             Return p.ExitCode
         End Using
     End Function
@@ -190,32 +268,67 @@ INSERT INTO tmpLab_ABC VALUES (101, '" & Today.AddDays(-20).ToString("yyyy-MM-dd
     Public Sub Main(args As String())
         Dim job As String = args(0), dir As String = args(1)
         Dim f As PeldevioDiab = OpenForm(dir)
+        Dim result As String = Path.Combine(dir, "result.txt")
         ' Closing runs before FormClosing, which saves and ends the program: the note is on the clipboard by then.
         AddHandler f.Closing, Sub() File.WriteAllText(Path.Combine(dir, "clipboard.txt"), If(Clipboard.GetText(), ""))
-        Dim answers As New Answerer()
+        Dim answers As New Answerer() With {.LogFile = Path.Combine(dir, "messages.txt")}
+        ' The job runs from the message loop, as the user's actions do.
+        Dim start As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler start.Tick, Sub()
+                                   start.Stop()
+                                   RunJob(job, dir, f, answers, result)
+                               End Sub
+        start.Start()
+        Application.Run()
+    End Sub
+
+    Private Sub RunJob(job As String, dir As String, f As PeldevioDiab, answers As Answerer, result As String)
         Select Case job
             Case "save"
                 ' frmLimInn: tick "Ikke vis meg denne meldingen" and close with OK.
                 answers.OnDialog = Sub(d)
-                                       Dim box = AllControls(d).OfType(Of CheckBox).FirstOrDefault()
-                                       If box IsNot Nothing Then box.Checked = True
-                                       AllControls(d).OfType(Of Button).First().PerformClick()
+                                       AllControls(d).OfType(Of CheckBox).Single().Checked = True
+                                       AllControls(d).OfType(Of Button).Single().PerformClick()
                                    End Sub
-                Answer(f, f.lblSamtykke, "ja")
+                Pick(f, "nei")
                 Answer(f, f.lblRoyk, "aldri røykt daglig")
                 TypeIn(f.txtVekt, "88")
+                f.btnBekreft.PerformClick()
                 f.btnSave.PerformClick()
             Case "avbryt"
+                answers.Buttons.Enqueue("No")
                 answers.Buttons.Enqueue("Yes")
-                Answer(f, f.lblSamtykke, "nei")
+                Pick(f, "nei")
                 f.cmdAvbryt.PerformClick()
+                File.WriteAllLines(result, {"still open after No: " & f.Visible})
+                f.cmdAvbryt.PerformClick()
+            Case "rosa"
+                ' frmRoSa: the referral to the endocrinologist "ja", then Ferdig.
+                answers.OnDialog = Sub(d)
+                                       If TypeOf d IsNot frmRoSa Then Return
+                                       frmRosaInstance.ComboBox1.SelectedIndex = 0
+                                       frmRosaInstance.Button1.PerformClick()
+                                   End Sub
+                Key(f, Keys.ShiftKey Or Keys.Shift)
+                Key(f, Keys.F11 Or Keys.Shift)
+                File.WriteAllLines(result, {"RoSa mode: " & blnRosaModus, "DagensDato: " & DagensDato.ToString("yyyy-MM-dd")})
+                f.btnSave.PerformClick()
             Case "mine"
                 answers.Buttons.Enqueue("OK")
                 f.cmdMineDiabetespasienter.PerformClick()
-                File.WriteAllText(Path.Combine(dir, "messages.txt"), String.Join(vbLf, answers.Messages))
-                Return
+                File.WriteAllLines(result, {"still open: " & f.Visible})
+                Environment.Exit(0)
+            Case "help"
+                f.cmdHjelp.PerformClick()
+                Dim help = Application.OpenForms.OfType(Of frmHjelp).Single(Function(h) h.Visible)
+                File.WriteAllLines(result, {help.rtfBoks.Text})
+                Environment.Exit(0)
+            Case "printinfo"
+                answers.OnDialog = Sub(d) d.Close()
+                ClickLink(f.LinkLblSamtykke)
+                File.WriteAllLines(result, {f.RichTextBoxEx1.Text})
+                Environment.Exit(0)
         End Select
-        Application.Run()
     End Sub
 
 End Module

@@ -29,24 +29,278 @@ Public Class FormJobsTests
     <Fact>
     Public Sub ChoiceField_OpensItsListAndAPickSetsTheCaptionAndTheFieldsThatDependOnIt()
         Dim f = Open()
+        ' The form opens on the first field, its list open; Enter picks and moves on to the next field's list.
+        Assert.Equal({"ja", "nei", "ubesvart", "utmeldt"}, f.altList.Items.Cast(Of String))
+        Pick(f, "ja")
+        Assert.Equal("ja", f.lblSamtykke.Caption)
+        Assert.Equal("lblDiabType", ctrControl.Name)
+        Assert.Equal("type 2", f.altList.Items(1))
+        Key(f, Keys.Escape)
+        Assert.False(f.altList.Visible)
+        ' A click opens the list beside its link; a pick by mouse enables the field that depends on it.
         Click(f.lblHjerte)
         Assert.True(f.altList.Visible)
         Assert.Equal({"nei", "ja", "vet ikke"}, f.altList.Items.Cast(Of String))
-        Assert.Equal(f.picHjerte.Left + f.lblHjerte.Right - 3, f.altList.Left)
-        Pick(f, "ja")
+        Assert.Equal(f.picHjerte.Top + f.lblHjerte.Top + 14, f.altList.Top)
+        Assert.InRange(f.altList.Left, f.picHjerte.Left, f.ClientSize.Width - f.altList.Width)
+        Assert.False(f.lblKoronarDebut.CtlEnabled)
+        Pick(f, "ja", byMouse:=True)
         Assert.Equal("ja", f.lblHjerte.Caption)
         Assert.False(f.altList.Visible)
         Assert.True(f.lblKoronarDebut.CtlEnabled)
         ' A year asked for: the entry box opens; a year before birth is refused with the program's message.
         Using answers As New Answerer()
             Click(f.lblKoronarDebut)
-            Pick(f, "årstall (åååå)", byMouse:=True)
+            Pick(f, "årstall (åååå)")
             Assert.True(f.etxtEnter.Visible)
             TypeIn(f.etxtEnter, "1950")
             Assert.Equal({"FEIL I ÅRSTALL! Det er angitt før pasientens fødselsår!"}, answers.Messages)
             TypeIn(f.etxtEnter, "2015")
         End Using
         Assert.Equal("2015", f.lblKoronarDebut.Caption)
+    End Sub
+
+    <Fact>
+    Public Sub TypedValues_AreCheckedAsTyped_BmiComputedAndTheDateStamped()
+        Dim f = Open()
+        Key(f, Keys.Escape)
+        Using answers As New Answerer()
+            TypeIn(f.txtVekt, "400")
+            Assert.Equal({"Urimelig verdi for vekt!"}, answers.Messages)
+            TypeIn(f.txtVekt, "81.0")
+            TypeIn(f.txtHoyde, "180")
+            TypeIn(f.txtBT, "135-85")
+            Assert.Equal("Blodtrykk må oppgis med skråstrek som skilletegn. Eksempel: 130/80", answers.Messages.Last())
+            TypeIn(f.txtBT, "135/85")
+            TypeIn(f.txtDiagAar, "1950")
+            Assert.Equal("FEIL I ÅRSTALL! Det er angitt før pasientens fødselsår!", answers.Messages.Last())
+            TypeIn(f.txtDiagAar, "2012")
+            Assert.Equal(4, answers.Messages.Count)
+        End Using
+        Assert.Equal("81", f.txtVekt.Text)
+        Assert.Equal("25,0", f.txtKMI.Text)
+        Assert.Equal(Today.ToString("dd.MM.yyyy"), f.tlblVektDato.Text)
+        Assert.Equal(Today.ToString("dd.MM.yyyy"), f.tlblBTdato.Text)
+        Assert.Equal("2012", f.txtDiagAar.Text)
+    End Sub
+
+    <Fact>
+    Public Sub TreatmentTargets_AreCheckedAgainstTheirRanges()
+        Dim f = Open()
+        Key(f, Keys.Escape)
+        Using answers As New Answerer()
+            TypeIn(f.txtM_HbA1c, "250")
+            TypeIn(f.txtM_HbA1c, "53")
+            TypeIn(f.txtM_KolRatio, "12")
+            TypeIn(f.txtM_KolRatio, "4.27")
+            TypeIn(f.txtM_LDL, "25")
+            TypeIn(f.txtM_LDL, "2,5")
+            TypeIn(f.txtM_Trigl, "11")
+            TypeIn(f.txtM_Trigl, "1,7")
+            TypeIn(f.txtM_BT, "80/90")
+            TypeIn(f.txtM_BT, "135/85")
+            TypeIn(f.txtM_Vekt, "2")
+            TypeIn(f.txtM_Vekt, "80")
+            Assert.Equal({"Urimelig mål for HbA1c i mmol/mol!", "Urimelig mål for Kolesterol/HDL ratio!", "Urimelig mål for LDL!",
+                          "Urimelig mål for triglyserider!", "Systolisk blodtrykk må være høyere enn diastolisk!", "Urimelig verdi for vekt!"},
+                         answers.Messages.Distinct())
+        End Using
+        Assert.Equal({"53,0", "4,3", "2,5", "1,7", "135/85", "80"},
+                     {f.txtM_HbA1c, f.txtM_KolRatio, f.txtM_LDL, f.txtM_Trigl, f.txtM_BT, f.txtM_Vekt}.Select(Function(t) t.Text.Trim()))
+    End Sub
+
+    <Fact>
+    Public Sub LiveCheck_FillsInThePercentageAndTheRiskFollowsTheAnswers()
+        Dim f = Open()
+        Key(f, Keys.Escape)
+        Dim filledBefore As String = f.xlblUtfylt.Text
+        Answer(f, f.lblKurs, "ja")
+        Assert.Matches("^\d+% utfylt$", f.xlblUtfylt.Text)
+        Assert.NotEqual(filledBefore, f.xlblUtfylt.Text)
+        Key(f, Keys.Escape)
+        ' Diet alone: the rules answer the medicines "nei".
+        f.chkFastMed.Checked = False
+        Answer(f, f.lblKost, "ja")
+        Assert.Equal("nei", f.lblMet.Caption)
+        Key(f, Keys.Escape)
+        Dim Risk As Func(Of Integer) = Function() CInt(Text.RegularExpressions.Regex.Match(f.txtRisiko.Text, "^(Lav|Middels|Høy) \((\d+)%\)$").Groups(2).Value)
+        Answer(f, f.lblRoyk, "dagligrøyker")
+        Dim smoker As Integer = Risk()
+        Answer(f, f.lblRoyk, "aldri røykt daglig")
+        Assert.InRange(Risk(), 1, smoker - 1)
+        Assert.Equal("aldri daglig", f.lblRoyk.Caption)
+    End Sub
+
+    <Fact>
+    Public Sub CopyNote_PutsTheJournalNoteOnTheClipboard()
+        Dim f = Open()
+        Pick(f, "ja")
+        Clipboard.Clear()
+        ClickLink(f.LinkKopier)
+        Assert.Contains("Pasienten har samtykket til registrering i diabetesregisteret.", Clipboard.GetText())
+        Assert.Equal(LagNotat("PeldevioDiab"), Clipboard.GetText())
+    End Sub
+
+    <Fact>
+    Public Sub Bekreft_MarksTheFormConfirmed()
+        Dim f = Open()
+        Assert.True(f.btnBekreft.Visible)
+        f.btnBekreft.PerformClick()
+        Assert.Equal(1, BekreftetO)
+        Assert.False(f.btnBekreft.Visible)
+        Assert.False(f.lblBekreft.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub History_ShowsLastYearsFormReadOnly_AndTheFirstItemOrAvbrytRestoresToday()
+        Dim f = Open()
+        Pick(f, "nei")
+        Key(f, Keys.Escape)
+        Assert.Equal(2, f.cmbHistorikk.Items.Count)
+        f.cmbHistorikk.SelectedIndex = 1
+        Application.DoEvents()
+        Assert.True(Historikk)
+        Assert.True(f.lblHistorikk.Visible)
+        Assert.Equal("ja", f.lblSamtykke.Caption)
+        Assert.True(f.txtVekt.ReadOnly)
+        f.cmdAvbryt.PerformClick()
+        Assert.False(Historikk)
+        Assert.Equal("nei", f.lblSamtykke.Caption)
+        Assert.False(f.txtVekt.ReadOnly)
+        Assert.True(f.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub FixedMedicinesAndFerdig_AreSwitchedInTblInnstillinger()
+        Dim f = Open()
+        Assert.Equal("ja", f.lblMet.Caption)
+        Assert.False(f.lblMet.CtlEnabled)
+        f.chkFastMed.Checked = False
+        Assert.True(f.lblMet.CtlEnabled)
+        Assert.Equal("0", HentDbInnstilling("AH", "1001", "AutoFastMed", 0))
+        f.chkFastMed.Checked = True
+        Assert.False(f.lblMet.CtlEnabled)
+        Assert.Equal("1", HentDbInnstilling("AH", "1001", "AutoFastMed", 0))
+        f.chkFerdig.Checked = True
+        Dim ferdig = Rows(Dir, "SELECT BrukerID, Aar, Status FROM tblInnstillinger WHERE Funksjon='Ferdig' AND PasientID='1001'")
+        Assert.Equal({"*", CStr(Today.Year)}, {CStr(ferdig.Single()("BrukerID")), CStr(ferdig.Single()("Status"))})
+        f.chkFerdig.Checked = False
+        Assert.Empty(Rows(Dir, "SELECT * FROM tblInnstillinger WHERE Funksjon='Ferdig'"))
+    End Sub
+
+    <Fact>
+    Public Sub Innstillinger_WritesTheMachineUserAndPatientSwitches()
+        Dim f = Open()
+        Using answers As New Answerer()
+            answers.OnDialog = Sub(d)
+                                   For Each box In AllControls(d).OfType(Of CheckBox)
+                                       box.Checked = True
+                                   Next
+                                   AllControls(d).OfType(Of Button).Single().PerformClick()
+                               End Sub
+            ClickLink(f.linkInnstillinger)
+            Assert.Empty(answers.Messages)
+        End Using
+        Assert.Equal("0", LesIniFile(DormelixIniPath, "VALNEVIK", "AutotriggerThisMachine"))
+        Assert.Equal("0", HentDbInnstilling("AH", 0, "AutoTrigger", 0))
+        Assert.Equal("0", HentDbInnstilling("*", "1001", "AutoTriggerPas", 0))
+        Assert.Equal(1, Rows(Dir, "SELECT * FROM tblInnstillinger WHERE Funksjon LIKE 'AutoTrigger%' AND BrukerID='AH'").Count)
+    End Sub
+
+    <Fact>
+    Public Sub Shortcuts_EscHidesTheList_AltDigitsAndLettersMoveTheFocus()
+        Dim f = Open()
+        Assert.True(f.altList.Visible)
+        Key(f, Keys.Escape)
+        Assert.False(f.altList.Visible)
+        Key(f, Keys.Alt Or Keys.D2)
+        Assert.Same(f.txtBT, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.D6)
+        Assert.Same(f.txtM_HbA1c, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.I)
+        Assert.Same(f.cmdHjelp, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.P)
+        Assert.Same(f.cmdPrint, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.D4)
+        Assert.Equal("lblKost", ctrControl.Name)
+        Assert.True(f.altList.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub PrintScreen_TakesThePictureOfTheFormAndOffersThePrinter()
+        Dim f = Open()
+        Dim offered As Boolean
+        Using answers As New Answerer()
+            answers.OnDialog = Sub(d)
+                                   offered = True
+                                   d.Close()
+                               End Sub
+            f.cmdPrint.PerformClick()
+            Assert.True(offered OrElse answers.Messages.Count > 0)
+        End Using
+        Assert.Equal(f.Size, memoryImage.Size)
+    End Sub
+
+    ' ---- the jobs that end the program (or need the program's own folder), each in a child process ----
+
+    Private Function Job(name As String) As String()
+        Assert.Equal(0, RunClosingJob(name, Dir))
+        Return If(File.Exists(Path.Combine(Dir, "result.txt")), File.ReadAllLines(Path.Combine(Dir, "result.txt")), {})
+    End Function
+
+    ''' <summary>The texts of the message boxes the child process showed.</summary>
+    Private Function Shown() As String()
+        Return If(File.Exists(Path.Combine(Dir, "messages.txt")), File.ReadAllLines(Path.Combine(Dir, "messages.txt")), {})
+    End Function
+
+    <Fact>
+    Public Sub Save_PutsTheNoteOnTheClipboardAndAddsTodaysRow()
+        Job("save")
+        Dim note As String = File.ReadAllText(Path.Combine(Dir, "clipboard.txt"))
+        Assert.StartsWith("Oppsummering fra VALNEVIK diabetesskjema", note)
+        Assert.Contains("vekt 88 kg", note)
+        Dim row = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE PasID='1001' ORDER BY SkjemaID").Last()
+        Assert.Equal(Today, CDate(row("SkjemaLaget")))
+        Assert.Equal({"nei", "aldri daglig", "88#" & Today.ToString("dd.MM.yyyy"), "1", "AH"},
+                     {row("Samtykke"), row("KtrRoyk"), row("KtrVekt"), row("S1"), row("LegeSign")}.Select(Function(v) CStr(v)))
+        ' "Ikke vis meg denne meldingen" was ticked: the operator is kept in tblSkjulDialog.
+        Assert.Equal("AH", CStr(Rows(Dir, "SELECT BrukerID FROM tblSkjulDialog").Single()("BrukerID")))
+    End Sub
+
+    <Fact>
+    Public Sub Avbryt_AsksBeforeLeavingUnsaved_AndSavesNothing()
+        Dim result = Job("avbryt")
+        Assert.Equal("still open after No: True", result(0))
+        Assert.Equal(2, Shown().Count(Function(m) m.StartsWith("Det er gjort endringer i diabetesbildet.")))
+        Assert.Single(Rows(Dir, "SELECT * FROM tblPeldevioDiab"))
+    End Sub
+
+    <Fact>
+    Public Sub RoSa_SavesTheCurrentFormAndTheRoSaAnswersInTheirColumns()
+        Dim result = Job("rosa")
+        Assert.Equal({"RoSa mode: True", "DagensDato: " & Today.ToString("yyyy-MM-dd")}, result.Take(2))
+        Assert.Contains("RoSa skjema ble lagret!", Shown())
+        Dim todays = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget >= '" & Today.ToString("yyyy-MM-dd") & "'")
+        Assert.Single(todays)
+        Dim rosa = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget LIKE '2014-12-31%'").Single()
+        Assert.Equal("ja", CStr(rosa("NDV_HENV_ENDO")))
+    End Sub
+
+    <Fact>
+    Public Sub MineDiabetespasienter_WithoutDiabRapp_GivesTheProgramsMessageAndStays()
+        Assert.Equal({"still open: True"}, Job("mine"))
+        Assert.StartsWith("Om du trykker OK", Shown()(0))
+        Assert.StartsWith("Klarte ikke å starte programmet 'Mine diabetespasienter'.", Shown()(1))
+    End Sub
+
+    <Fact>
+    Public Sub Help_ShowsTheHelpText()
+        Assert.Contains("Informasjon om oppfølgingsskjemaet", Job("help"))
+    End Sub
+
+    <Fact>
+    Public Sub PrintInfo_LoadsTheInformationAndConsentText()
+        Assert.Contains("Informasjon og samtykke", Job("printinfo"))
     End Sub
 
 End Class
