@@ -75,7 +75,7 @@ Public Class frmInnstillinger
     End Sub
 
     Private Sub Button1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Button1.Click
-        Dispose()
+        Close()
     End Sub
 
     Private Sub chkNoAutotriggerThisPatient_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkNoAutotriggerThisPatient.CheckedChanged

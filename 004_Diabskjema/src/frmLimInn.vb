@@ -18,7 +18,7 @@ Public Class frmLimInn
 	End Sub
 
 	Private Sub Button1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Button1.Click
-		Me.Dispose()
+		Me.Close()
 	End Sub
 
     ''' <summary>

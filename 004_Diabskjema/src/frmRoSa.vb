@@ -187,8 +187,9 @@ Public Class frmRoSa
         Dim sMsg As String
         sMsg = "Sjekk at årskontrolldata er registrert"
         MsgBox(sMsg, MsgBoxStyle.Information, "RoSa skjema")
-        ' Hide keeps the form instance and its entered values.
-        Me.Hide()
+        ' Closing a modal form ends the dialog and hides it without disposing it, so the instance
+        ' keeps its entered values.
+        Me.Close()
     End Sub
 
     Private Sub SjekkSkjema()

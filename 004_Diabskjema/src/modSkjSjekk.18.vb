@@ -168,7 +168,8 @@ Start0:
                 Try
                     ' This expects names like ...\Logg\DL20240115...; the eight digits after
                     ' "\Logg\DL" are taken as yyyyMMdd.
-                    DetSoekte = FilNavn.Substring(FilNavn.IndexOf("\Logg\DL") + 8, 8)
+                    FilNavn2 = FilNavn.Replace("/", "\").Replace("\\", "\") ' Mono lists "...\Logg\/DL..." with "/"
+                    DetSoekte = FilNavn2.Substring(FilNavn2.IndexOf("\Logg\DL") + 8, 8)
                     ' Worked example: "20240115" becomes "01/15/2024" before it is parsed with
                     ' nfe.
                     DetSoekte = DetSoekte.Substring(4, 2) & "/" & DetSoekte.Substring(6, 2) & "/" & DetSoekte.Substring(0, 4)

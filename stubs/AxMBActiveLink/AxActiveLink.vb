@@ -87,11 +87,22 @@ Public Class AxActiveLink
         If m_CtlEnabled Then m_Hot = True : Invalidate()
     End Sub
 
+    ' Like the control's own hover tracking, MouseLeaveEvent comes a moment after the pointer has left
+    ' (checked every 50 ms), so the window it moved into, such as the form's choice list, has seen it
+    ' first; not while the pointer is back over the link.
+    Private WithEvents LeaveTimer As New Timer With {.Interval = 50}
+
     Protected Overrides Sub OnMouseLeave(e As EventArgs)
         MyBase.OnMouseLeave(e)
         m_Hot = False
         Invalidate()
-        RaiseEvent MouseLeaveEvent(Me, EventArgs.Empty)
+        LeaveTimer.Start()
+    End Sub
+
+    Private Sub LeaveTimer_Tick(sender As Object, e As EventArgs) Handles LeaveTimer.Tick
+        If Not IsDisposed AndAlso ClientRectangle.Contains(PointToClient(MousePosition)) Then Return
+        LeaveTimer.Stop()
+        If Not IsDisposed Then RaiseEvent MouseLeaveEvent(Me, EventArgs.Empty)
     End Sub
 
     Protected Overrides Sub OnClick(e As EventArgs)

@@ -209,6 +209,7 @@ Public Module FormJobHost
         Public OnDialog As Action(Of Form)
         ''' <summary>A file each message's text is added to as it comes (a child process may end at any time).</summary>
         Public LogFile As String
+        Private ReadOnly Dialogs As New HashSet(Of Form)
         Private ReadOnly Tick As New System.Windows.Forms.Timer With {.Interval = 100}
 
         Public Sub New(ParamArray buttonTexts As String())
@@ -219,17 +220,17 @@ Public Module FormJobHost
 
         Private Sub OnTick(sender As Object, e As EventArgs)
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If LogFile IsNot Nothing Then File.AppendAllText("/tmp/i9/dbg.txt", f.GetType().Name & " vis=" & f.Visible & " modal=" & f.Modal & " " & f.Bounds.ToString() & vbLf) 'DEBUG
                 If Not f.Visible Then Continue For
                 Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                 If text IsNot Nothing Then
                     Messages.Add(CStr(text.GetValue(f)))
-                    If LogFile IsNot Nothing Then File.AppendAllLines(LogFile, {Messages.Last()})
+                    If LogFile IsNot Nothing Then File.AppendAllLines(LogFile, {Messages.Last().Replace(vbCr, "").Replace(vbLf, " ")})
                     Dim want As String = If(Buttons.Count > 0, Buttons.Dequeue(), "")
                     Dim button = AllControls(f).OfType(Of Button).FirstOrDefault(Function(b) String.Equals(b.Text.Replace("&", ""), want, StringComparison.OrdinalIgnoreCase))
                     If button IsNot Nothing Then button.PerformClick() Else f.Close()
-                ElseIf f.Modal AndAlso OnDialog IsNot Nothing Then
-                    OnDialog(f)
+                ElseIf f.Modal AndAlso OnDialog IsNot Nothing AndAlso Dialogs.Add(f) Then
+                    ' Answered after this tick, so that what the answer opens in turn is answered too.
+                    f.BeginInvoke(OnDialog, f)
                 End If
             Next
         End Sub
@@ -272,6 +273,8 @@ Public Module FormJobHost
         ' Closing runs before FormClosing, which saves and ends the program: the note is on the clipboard by then.
         AddHandler f.Closing, Sub() File.WriteAllText(Path.Combine(dir, "clipboard.txt"), If(Clipboard.GetText(), ""))
         Dim answers As New Answerer() With {.LogFile = Path.Combine(dir, "messages.txt")}
+        ' The program's own handler (OnThreadException) swallows errors; they are kept for the test too.
+        AddHandler Application.ThreadException, Sub(o, e) File.AppendAllText(Path.Combine(dir, "errors.txt"), e.Exception.ToString() & vbLf)
         ' The job runs from the message loop, as the user's actions do.
         Dim start As New System.Windows.Forms.Timer With {.Interval = 300}
         AddHandler start.Tick, Sub()

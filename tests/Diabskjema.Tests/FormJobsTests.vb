@@ -24,6 +24,7 @@ Public Class FormJobsTests
         Next
         F?.Dispose()
         Application.DoEvents()
+        Directory.Delete(Dir, True)
     End Sub
 
     <Fact>
@@ -42,7 +43,8 @@ Public Class FormJobsTests
         Assert.True(f.altList.Visible)
         Assert.Equal({"nei", "ja", "vet ikke"}, f.altList.Items.Cast(Of String))
         Assert.Equal(f.picHjerte.Top + f.lblHjerte.Top + 14, f.altList.Top)
-        Assert.InRange(f.altList.Left, f.picHjerte.Left, f.ClientSize.Width - f.altList.Width)
+        ' Beside the link; near the right edge (past 700) on its left side.
+        Assert.Equal(f.picHjerte.Left + f.lblHjerte.Left - f.altList.Width + 3, f.altList.Left)
         Assert.False(f.lblKoronarDebut.CtlEnabled)
         Pick(f, "ja", byMouse:=True)
         Assert.Equal("ja", f.lblHjerte.Caption)
@@ -200,6 +202,7 @@ Public Class FormJobsTests
                                End Sub
             ClickLink(f.linkInnstillinger)
             Assert.Empty(answers.Messages)
+            Assert.True(f.Enabled)
         End Using
         Assert.Equal("0", LesIniFile(DormelixIniPath, "VALNEVIK", "AutotriggerThisMachine"))
         Assert.Equal("0", HentDbInnstilling("AH", 0, "AutoTrigger", 0))

@@ -5,8 +5,9 @@ Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
-''' Diabskjema started as the record system or the doctor starts it: the exe under Mono, beside a stand-in
-''' record-system window (a form of this test carrying Infodoc's titles), in a practice the test makes:
+''' Diabskjema started as the record system or the doctor starts it: the exe under Mono on an X display of the
+''' test's own, beside the stand-in record-system windows (stubs/RecordSystemWindow with Infodoc's titles), in a
+''' practice the test makes:
 ''' Dormelix.ini in WINDIR, Nokl2skj.mdb from Data/Nokl2skj.sql, the record system's server database from
 ''' stubs/InfodocServer/IDSYS.sql. What the program shows is read from the X server's window names
 ''' (xdotool; Mono names each label's window by its text), what it stores from the databases.
@@ -15,8 +16,9 @@ Public Class StartTests
     Implements IDisposable
 
     Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "diab-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly Windows As New List(Of Form)
+    Private ReadOnly Started As New List(Of Process)
     Private Program As Process
+    Private Display As String
     Private Const FormTitle As String = "^VALNEVIK diabetesskjema versjon"
     Private Const PatientWindow As String = "Per Pasient (24.01.1945 12345) Infodoc Plenario Journal"
 
@@ -67,9 +69,9 @@ Public Class StartTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Program IsNot Nothing AndAlso Not Program.HasExited Then Program.Kill()
-        For Each f In Windows
-            f.Dispose()
+        For Each p In Enumerable.Reverse(Started)
+            If Not p.HasExited Then p.Kill()
+            p.WaitForExit()
         Next
         Try
             Directory.Delete(Root, True)
@@ -119,36 +121,61 @@ Public Class StartTests
         Return result
     End Function
 
+    Private Shared ReadOnly Here As String = Path.GetDirectoryName(GetType(StartTests).Assembly.Location)
+
+    ''' <summary>A display of this test's own (Xvfb), so only this test's windows are on it.</summary>
+    Private Sub OpenDisplay()
+        Dim psi As New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1280x1024x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim x As Process = Process.Start(psi)
+        Started.Add(x)
+        Display = ":" & x.StandardOutput.ReadLine().Trim()
+    End Sub
+
+    ''' <summary>Runs a program on this test's display.</summary>
+    Private Function Run(file As String, args As String, Optional env As Dictionary(Of String, String) = Nothing,
+                         Optional output As Boolean = False) As Process
+        If Display Is Nothing Then OpenDisplay()
+        Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .WorkingDirectory = Here, .RedirectStandardOutput = output}
+        psi.EnvironmentVariables("DISPLAY") = Display
+        psi.EnvironmentVariables.Remove("XAUTHORITY")
+        If env IsNot Nothing Then
+            For Each kv In env
+                psi.EnvironmentVariables(kv.Key) = kv.Value
+            Next
+        End If
+        Dim p As Process = Process.Start(psi)
+        If Not output Then Started.Add(p)
+        Return p
+    End Function
+
     ''' <summary>The record system's windows: the open patient's journal and the main window with the user.</summary>
     Private Sub OpenRecordSystem(Optional patientTitle As String = PatientWindow)
-        For Each title In {patientTitle, "Infodoc Plenario [Legekontoret] - Anne Hansen"}
-            Dim f As New Form With {.Text = title, .Width = 300, .Height = 80}
-            f.Show()
-            Windows.Add(f)
-        Next
-        Application.DoEvents()
+        Run("mono", Quote(Path.Combine(Here, "RecordSystemWindow.exe")) & " " & Quote(patientTitle) & " " &
+            Quote("Infodoc Plenario [Legekontoret] - Anne Hansen"))
+        Dim deadline As Date = Now.AddSeconds(60)
+        Do Until WindowNames().Contains(patientTitle) OrElse Now > deadline
+            Thread.Sleep(300)
+        Loop
     End Sub
 
-    ''' <summary>Starts Diabskjema.exe as the README does; a fake date (faketime) sets the program's clock.</summary>
+    Private Shared Function Quote(s As String) As String
+        Return """" & s & """"
+    End Function
+
+    ''' <summary>Starts Diabskjema.exe as the README does; a fake date (libfaketime) sets the program's clock.</summary>
     Private Sub Start(Optional commandLine As String = "", Optional fakeDate As String = Nothing)
-        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(StartTests).Assembly.Location), "Diabskjema.exe")
-        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & commandLine)
+        Dim env As New Dictionary(Of String, String) From {{"LANG", "nb_NO.UTF-8"}, {"MONO_IOMAP", "all"},
+            {"WINDIR", Place("win")}, {"OLEDB_SERVER_DIR", Place("servers")}}
         If fakeDate IsNot Nothing Then
-            psi = New ProcessStartInfo("faketime", "-f ""@" & fakeDate & """ mono """ & exe & """ " & commandLine)
-            psi.EnvironmentVariables("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
+            env("LD_PRELOAD") = "/usr/lib/x86_64-linux-gnu/faketime/libfaketime.so.1"
+            env("FAKETIME") = "@" & fakeDate
+            env("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
         End If
-        psi.UseShellExecute = False
-        psi.WorkingDirectory = Path.GetDirectoryName(exe)
-        psi.EnvironmentVariables("LANG") = "nb_NO.UTF-8"
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("WINDIR") = Place("win")
-        psi.EnvironmentVariables("OLEDB_SERVER_DIR") = Place("servers")
-        Program = Process.Start(psi)
+        Program = Run("mono", Quote(Path.Combine(Here, "Diabskjema.exe")) & " " & commandLine, env)
     End Sub
 
-    Private Shared Function Xdotool(args As String) As String
-        Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(psi)
+    Private Function Xdotool(args As String) As String
+        Using p = Run("xdotool", args, output:=True)
             Dim text As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
             Return text
@@ -156,16 +183,14 @@ Public Class StartTests
     End Function
 
     ''' <summary>The names of all windows on the display, one line each.</summary>
-    Private Shared Function WindowNames() As List(Of String)
+    Private Function WindowNames() As List(Of String)
         Return Xdotool("search --name . getwindowname %@").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(n) n.TrimEnd(ChrW(13))).ToList()
     End Function
 
-    ''' <summary>Waits until a window name matches, pumping this test's own windows; False when the
-    ''' program ends first or the time runs out.</summary>
+    ''' <summary>Waits until a window name matches; False when the program ends first or the time runs out.</summary>
     Private Function WaitForWindow(pattern As String, Optional seconds As Integer = 90) As Boolean
         Dim deadline As Date = Now.AddSeconds(seconds)
         Do
-            Application.DoEvents()
             If WindowNames().Any(Function(n) Regex.IsMatch(n, pattern)) Then Return True
             If Program.HasExited OrElse Now > deadline Then Return False
             Thread.Sleep(500)
@@ -173,17 +198,12 @@ Public Class StartTests
     End Function
 
     Private Function WaitForEnd(Optional seconds As Integer = 90) As Boolean
-        Dim deadline As Date = Now.AddSeconds(seconds)
-        Do Until Program.HasExited OrElse Now > deadline
-            Application.DoEvents()
-            Thread.Sleep(500)
-        Loop
-        Return Program.HasExited
+        Return Program.WaitForExit(seconds * 1000)
     End Function
 
     ''' <summary>Types keys into the first window whose name matches, as the user does.</summary>
-    Private Shared Sub Keys(pattern As String, ParamArray keys As String())
-        Dim id As String = Xdotool("search --name """ & pattern & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).First()
+    Private Sub Keys(pattern As String, ParamArray keys As String())
+        Dim id As String = Xdotool("search --name " & Quote(pattern)).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).First()
         Xdotool("windowfocus " & id)
         For Each k In keys
             Xdotool("key --window " & id & " " & k)
@@ -196,6 +216,9 @@ Public Class StartTests
 
     <Fact>
     Public Sub ManualStart_ShowsTheFormOnThePatientOpenInTheRecordSystem()
+        Dim oldLog As String = Place("prog", "Logg", "DL20200101120000_PC.txt")
+        Directory.CreateDirectory(Place("prog", "Logg"))
+        File.WriteAllText(oldLog, "")
         OpenRecordSystem()
         Start()
         Assert.True(WaitForWindow(FormTitle), Log())
@@ -206,6 +229,8 @@ Public Class StartTests
         Assert.Equal({"AH|1001|" & Today.ToString("yyyy-MM-dd HH:mm:ss")}, Rows(Mdb, "SELECT LegeID, PasID, SistAapnet FROM tblDagensDiabSkjema"))
         Assert.Equal({"1|53", "8|84,0", "9|178", "101|142/86"},
                      Rows(Mdb, "SELECT LabType, LabResTxt FROM tmpLab_AH ORDER BY LabType"))
+        ' Log files more than two days old are deleted.
+        Assert.False(File.Exists(oldLog))
     End Sub
 
     <Theory>
