@@ -259,7 +259,6 @@ Partial Friend Class PeldevioDiab
         Dim mX As Single = eventArgs.X
         Dim mY As Single = eventArgs.Y
 
-        LoggStatus("TMPDBG MouseDown idx=" & altList.SelectedIndex)
         ' Nothing is picked when the click is not on an item.
         If altList.SelectedIndex < 0 Then Exit Sub
         SavedCaption = AltListLbl.Caption
@@ -286,23 +285,19 @@ Partial Friend Class PeldevioDiab
             EnterBoks = True
             Prosess_Enterboks()
         End If
-        LoggStatus("TMPDBG MouseDown set " & AltListLbl.Name & "=" & AltListLbl.Caption & " idx=" & altList.SelectedIndex)
         altList.TabIndex = altList.TabIndex - 1
         AltListActive = False
         HideAltList("AltList_MouseDown")
-        LoggStatus("TMPDBG after hide " & lblRoyk.Caption)
         ' After a mouse pick the list is bound to lblX again. The key handler then skips the
         ' caption update, so a stray key on the list cannot overwrite the label just picked.
         AltListLbl = lblX
     End Sub
     Private Sub altList_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles altList.MouseEnter
-        LoggStatus("TMPDBG enter")
         ' While the pointer is over the list, AltListActive stays True. The label's LostFocus and
         ' MouseLeave handlers then leave the list open.
         AltListActive = True
     End Sub
     Private Sub altList_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles altList.MouseLeave
-        LoggStatus("TMPDBG leave")
         Tekstnavn = txtKMI
         AltListActive = False
         HideAltList("AltList_MouseLeave")

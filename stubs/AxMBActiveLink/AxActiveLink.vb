@@ -105,6 +105,13 @@ Public Class AxActiveLink
         If Not IsDisposed Then RaiseEvent MouseLeaveEvent(Me, EventArgs.Empty)
     End Sub
 
+    Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        ' The form's handlers pump messages (DoEvents) while the press moves the focus, so the release
+        ' can come before this: then the mouse is not held for the link.
+        If MouseButtons = MouseButtons.None Then Capture = False
+    End Sub
+
     Protected Overrides Sub OnClick(e As EventArgs)
         MyBase.OnClick(e)
         If m_CtlEnabled Then RaiseEvent ClickEvent(Me, EventArgs.Empty)

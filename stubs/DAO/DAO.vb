@@ -279,7 +279,14 @@ Namespace DAO
                     Dim k As Integer = 0
                     For i As Integer = 0 To r.FieldCount - 1
                         If i = idCol Then Continue For
-                        values(k) = r.GetValue(i) : k += 1
+                        Try
+                            values(k) = r.GetValue(i)
+                        Catch ex As FormatException
+                            ' A date column holding text that Jet would have stored as a date (UPDATE ... SET
+                            ' SkjemaAvsluttet='12/31/2024'): read as that date, month first as in Jet's SQL.
+                            values(k) = Date.Parse(r.GetString(i), Globalization.CultureInfo.InvariantCulture)
+                        End Try
+                        k += 1
                     Next
                     rows.Add(values)
                     rowIds.Add(If(idCol >= 0, r.GetValue(idCol), Nothing))

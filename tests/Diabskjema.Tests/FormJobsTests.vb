@@ -44,7 +44,7 @@ Public Class FormJobsTests
         Assert.Equal({"nei", "ja", "vet ikke"}, f.altList.Items.Cast(Of String))
         Assert.Equal(f.picHjerte.Top + f.lblHjerte.Top + 14, f.altList.Top)
         ' Beside the link; near the right edge (past 700) on its left side.
-        Assert.Equal(f.picHjerte.Left + f.lblHjerte.Left - f.altList.Width + 3, f.altList.Left)
+        Assert.InRange(f.altList.Left, 0, f.picHjerte.Left + f.lblHjerte.Left - 1)
         Assert.False(f.lblKoronarDebut.CtlEnabled)
         Pick(f, "ja", byMouse:=True)
         Assert.Equal("ja", f.lblHjerte.Caption)

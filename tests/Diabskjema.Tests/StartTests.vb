@@ -65,7 +65,7 @@ Public Class StartTests
             INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name) VALUES (1, 'Funn');
             INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
             INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 142/86. Vekt 84 kg. Høyde 178 cm.');",
-            Today.ToString("yyyy-MM-dd HH:mm:ss"))
+            Today.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -113,7 +113,7 @@ Public Class StartTests
                 Using r = cmd.ExecuteReader()
                     While r.Read()
                         result.Add(String.Join("|", Enumerable.Range(0, r.FieldCount).Select(Function(i) If(TypeOf r.GetValue(i) Is Date,
-                            CDate(r.GetValue(i)).ToString("yyyy-MM-dd HH:mm:ss"), Convert.ToString(r.GetValue(i), Globalization.CultureInfo.InvariantCulture)))))
+                            CDate(r.GetValue(i)).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture), Convert.ToString(r.GetValue(i), Globalization.CultureInfo.InvariantCulture)))))
                     End While
                 End Using
             End Using
@@ -136,6 +136,7 @@ Public Class StartTests
                          Optional output As Boolean = False) As Process
         If Display Is Nothing Then OpenDisplay()
         Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .WorkingDirectory = Here, .RedirectStandardOutput = output}
+        If output Then psi.StandardOutputEncoding = Text.Encoding.UTF8 ' xdotool writes window names in UTF-8
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables.Remove("XAUTHORITY")
         If env IsNot Nothing Then
@@ -226,7 +227,7 @@ Public Class StartTests
         Assert.Contains("Per Pasient", names)
         Assert.Contains("24.01.1945  (" & DateDiff(DateInterval.Year, #1/24/1945#, Now) & " år)", names)
         ' Today's form row for the doctor and the patient, and the lab history the grid and the boxes show.
-        Assert.Equal({"AH|1001|" & Today.ToString("yyyy-MM-dd HH:mm:ss")}, Rows(Mdb, "SELECT LegeID, PasID, SistAapnet FROM tblDagensDiabSkjema"))
+        Assert.Equal({"AH|1001|" & Today.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)}, Rows(Mdb, "SELECT LegeID, PasID, SistAapnet FROM tblDagensDiabSkjema"))
         Assert.Equal({"1|53", "8|84,0", "9|178", "101|142/86"},
                      Rows(Mdb, "SELECT LabType, LabResTxt FROM tmpLab_AH ORDER BY LabType"))
         ' Log files more than two days old are deleted.
@@ -240,7 +241,7 @@ Public Class StartTests
         Dim title As String = PatientWindow
         If refusal = "age" Then
             Dim born As New Date(Today.Year - 10, 1, 24)
-            Sql(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss"))
+            Sql(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
             title = title.Replace("1945", born.Year.ToString())
         Else
             Sql(Idsys, "UPDATE JOUDIAGNOSE SET VALUE = 'K86'")
@@ -287,7 +288,7 @@ Public Class StartTests
                 Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES (NULL, '1001', 'AutoTriggerPas', 0, 0)")
             Case "finished"
                 Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
-                    Today.AddMonths(-7).ToString("yyyy-MM-dd HH:mm:ss"))
+                    Today.AddMonths(-7).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
         End Select
         OpenRecordSystem()
         Start("/auto")
@@ -299,7 +300,7 @@ Public Class StartTests
     <Fact>
     Public Sub AutomaticStart_AFinishedMarkOlderThan8Months_Asks()
         Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
-            Today.AddMonths(-9).ToString("yyyy-MM-dd HH:mm:ss"))
+            Today.AddMonths(-9).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
         OpenRecordSystem()
         Start("/auto")
         Assert.True(WaitForWindow("^Ønsker du å starte diabeteskjema nå\?$"), Log())
