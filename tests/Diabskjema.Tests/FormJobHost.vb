@@ -81,7 +81,7 @@ Public Module FormJobHost
             INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
             INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 150/90. Vekt 92 kg. Høyde 180 cm.');
             INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, RpType, RpFlags) VALUES (701, 'A10BA02', 1, '32');",
-            Today.ToString("yyyy-MM-dd HH:mm:ss"))
+            Today.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture))
         Return dir
     End Function
 
