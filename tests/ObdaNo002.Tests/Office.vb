@@ -13,15 +13,15 @@ Imports Xunit
 ''' with Answer and recorded.
 ''' </summary>
 Friend Class Office
-    Implements IDisposable
+    Inherits MessageBoxes
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "obdano002_" & Guid.NewGuid().ToString("N"))
-    Public ReadOnly Messages As New List(Of String)
-    Public Answer As DialogResult = DialogResult.OK
-    Private WithEvents m_Timer As New Timer With {.Interval = 50}
     Private Shared s_CertDone As Boolean
 
     Public Sub New()
+        ' Answers the message boxes and the printer dialog.
+        MyBase.New(allDialogs:=True)
+        Answer = DialogResult.OK
         Directory.CreateDirectory(Path.Combine(Root, "bin"))
         Directory.CreateDirectory(Path.Combine(Root, "win"))
         Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Data"))
@@ -40,7 +40,6 @@ Friend Class Office
         modValnevikRpt.blnKunNyestePrPas = True
         modValnevikRpt.strKnappeText = "Vis Alle"
         InstallCertificate()
-        m_Timer.Start()
     End Sub
 
     ''' <summary>The program's folder (LocalNOKLUSdir), which holds Bilder\Valnevik.gif.</summary>
@@ -181,22 +180,8 @@ Friend Class Office
         target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
     End Sub
 
-    ' Answers the message boxes and the printer dialog.
-    Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not f.Visible OrElse Not f.Modal Then Continue For
-            If f.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-            Else
-                Messages.Add(f.GetType().Name)
-            End If
-            f.DialogResult = Answer
-            f.Close()
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Timer.Stop()
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next

@@ -13,19 +13,17 @@ Imports Xunit
 ''' shows, answered with Answer and recorded.
 ''' </summary>
 Friend Class Sandbox
-    Implements IDisposable
+    Inherits MessageBoxes
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "obdano008_" & Guid.NewGuid().ToString("N"))
     Public ReadOnly WinDir As String = Path.Combine(Root, "win")
     Public ReadOnly DataDir As String = Path.Combine(Root, "Dormelix", "Data")
-    Public ReadOnly Messages As New List(Of String)
-    ''' <summary>How every message box is answered (OK: not Yes to a Yes/No question).</summary>
-    Public Answer As DialogResult = DialogResult.OK
     ''' <summary>The year the program reports: the previous calendar year.</summary>
     Public ReadOnly Y As Integer = Now.Year - 1
-    Private WithEvents m_Timer As New Timer With {.Interval = 50}
 
     Public Sub New()
+        ' OK: not Yes to a Yes/No question.
+        Answer = DialogResult.OK
         Directory.CreateDirectory(WinDir)
         Directory.CreateDirectory(DataDir)
         Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Bin"))
@@ -43,7 +41,6 @@ Friend Class Sandbox
         RunScript(Path.Combine(Root, "Dormelix", "MDiabRpt.mdb"), Schema("008_ObdaNo/src/MDiabRpt.sql"))
         File.WriteAllBytes(Path.Combine(Root, "servers", "SRV1", "ID00123.db"), New Byte() {})
         RunScript(Infodoc, Schema("stubs/InfodocServer/IDSYS.sql"))
-        m_Timer.Start()
     End Sub
 
     ''' <summary>The program's folder (LocalNOKLUSdir), which holds Bilder\Valnevik.gif.</summary>
@@ -107,18 +104,8 @@ Friend Class Sandbox
         target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
     End Sub
 
-    Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.DialogResult = Answer
-                f.Close()
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Timer.Stop()
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -9,13 +8,11 @@ Imports Xunit
 ''' the message boxes the program shows while it runs, caught and closed.
 ''' </summary>
 Public Class Sandbox
-    Implements IDisposable
+    Inherits MessageBoxes
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "setuptest_" & Guid.NewGuid().ToString("N"))
     Public ReadOnly WinDir As String = Path.Combine(Root, "win")
-    Public ReadOnly Messages As New List(Of String)
     Private ReadOnly m_Shortcuts As New List(Of String)
-    Private WithEvents m_Timer As New Timer With {.Interval = 50}
 
     Public Sub New()
         Directory.CreateDirectory(WinDir)
@@ -23,7 +20,6 @@ Public Class Sandbox
         Environment.SetEnvironmentVariable("WINDIR", WinDir)
         Setup.StartUp.EPRsystem = "" : Setup.StartUp.Project = "" : Setup.StartUp.Caption = "" : Setup.StartUp.Header = ""
         Setup.StartUp.DormelixIni = New IniFile("Dormelix.ini")
-        m_Timer.Start()
     End Sub
 
     Public ReadOnly Property DormelixIni As String
@@ -73,17 +69,8 @@ Public Class Sandbox
         Return False
     End Function
 
-    Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.Close()
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Timer.Stop()
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
         For Each f As String In m_Shortcuts
             File.Delete(f)
             If f.StartsWith(Application.StartupPath) AndAlso Not Directory.EnumerateFileSystemEntries(Path.GetDirectoryName(f)).Any() Then Directory.Delete(Path.GetDirectoryName(f))

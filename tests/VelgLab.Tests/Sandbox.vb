@@ -12,11 +12,9 @@ Imports Xunit
 ''' OLE DB stand-in) holding the office's lab tests, and the message boxes the program shows, closed and recorded.
 ''' </summary>
 Friend Class Sandbox
-    Implements IDisposable
+    Inherits MessageBoxes
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "velglab_" & Guid.NewGuid().ToString("N"))
-    Public ReadOnly Messages As New List(Of String)
-    Private WithEvents m_Timer As New Timer With {.Interval = 50}
 
     Public Sub New()
         Dim winDir As String = Path.Combine(Root, "win")
@@ -33,7 +31,6 @@ Friend Class Sandbox
         modVelgLab.LabGr = 0
         Run(Nokl2skj, Script("Data/Nokl2skj.sql"))
         Run(Server, Script("stubs/W3Server/W3.sql"))
-        m_Timer.Start()
     End Sub
 
     Public ReadOnly Property Nokl2skj As String
@@ -106,17 +103,8 @@ Friend Class Sandbox
         Return result
     End Function
 
-    Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.Close()
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_Timer.Stop()
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next
