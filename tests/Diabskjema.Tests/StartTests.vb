@@ -168,7 +168,8 @@ Public Class StartTests
         Dim env As New Dictionary(Of String, String) From {{"LANG", "nb_NO.UTF-8"}, {"MONO_IOMAP", "all"},
             {"WINDIR", Place("win")}, {"OLEDB_SERVER_DIR", Place("servers")}}
         If fakeDate IsNot Nothing Then
-            env("LD_PRELOAD") = "/usr/lib/x86_64-linux-gnu/faketime/libfaketime.so.1"
+            ' The library lies in the machine's own multiarch folder (x86_64-linux-gnu, aarch64-linux-gnu, ...).
+            env("LD_PRELOAD") = Directory.GetDirectories("/usr/lib").Select(Function(d) Path.Combine(d, "faketime", "libfaketime.so.1")).First(AddressOf File.Exists)
             env("FAKETIME") = "@" & fakeDate
             env("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
         End If
