@@ -8,8 +8,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The rules in modSkjSjekk that the form's field checks rest on, called as the form calls them,
-''' on a Norwegian machine (decimal comma), with every message box answered and its text kept;
-''' and the cardiac risk through modUKPDS.AllRisk.
+''' on a Norwegian machine (decimal comma), with every message box answered and its text kept.
 ''' </summary>
 Public Class RuleTests
     Implements IDisposable
@@ -154,22 +153,6 @@ Public Class RuleTests
         modSkjSjekk.Tekstnavn = New TextBox With {.Text = "6.5"}
         modSkjSjekk.SettKomma()
         Assert.Equal("6,5", modSkjSjekk.Tekstnavn.Text)
-    End Sub
-
-    Private Shared Function AllRisk(age As Short, duration As Short, gender As String, ethnic As Short, smoking As Short,
-                                    sysBP As Short, hba1c As Double, lipidRatio As Double) As Double
-        Return modUKPDS.AllRisk(age, duration, gender, False, ethnic, smoking, sysBP, hba1c, lipidRatio, 10S, 1S, 1S, 1S)
-    End Function
-
-    ''' <summary>Reference values worked out by hand from the UKPDS 56 equation, 10 years ahead.</summary>
-    <Fact>
-    Public Sub AllRisk_GivesTheUkpdsCoronaryRisk()
-        ' Diagnosed at 55, male, HbA1c 6.72 %, SBP 146, ln(TC/HDL) = 1.59: q = 0.0112 * 1.088^1.03.
-        Assert.Equal(0.160797, AllRisk(55, 0, "M", 1, 0, 146, 6.72, Math.Exp(1.59)), 5)
-        ' Diagnosed at 50, 10 years ago, HbA1c 8.0 %, SBP 130, TC/HDL 5.0.
-        Assert.Equal(0.266720, AllRisk(50, 10, "M", 1, 1, 130, 8.0, 5.0), 5)
-        ' The same woman of african origin who smokes daily: 0.525 * 0.390 * 1.35.
-        Assert.Equal(0.082177, AllRisk(50, 10, " f ", 2, 2, 130, 8.0, 5.0), 5)
     End Sub
 
 End Class

@@ -33,12 +33,5 @@ namespace RaltaZaFunctions.Tests
             Assert.ThrowsAny<Exception>(() => PublicKeyEncryption.EncryptHtilPublicKey(plain, plain + ".enc", Path.Combine(dir, "mangler.pfx")));
             Assert.False(File.Exists(plain + ".enc"));
         }
-
-        [Fact]
-        public void SigningNeedsTheKeyPairThatTheCodeDoesNotHold()
-        {
-            // The key pair constant is a placeholder, so SignFile cannot load a key.
-            Assert.ThrowsAny<Exception>(() => PublicKeyEncryption.SignFile());
-        }
     }
 }

@@ -41,7 +41,8 @@ namespace RaltaZaFunctions.Tests
         public void StandingPrescriptionsAreTheOnesOfTypeOne()
         {
             DataTable standing = StandingPrescription.GetStandingPrescriptionData(EPRtypes.Infodoc, Kari, "", From, To, "", Servers.Infodoc(), null, new DataSet()).Tables["StandingPrescription"];
-            Assert.Empty(standing.Rows);
+            // Of Kari's two prescriptions simvastatin is of type 1 (standing), metformin of type 0.
+            Assert.Equal(new[] { "C10AA01" }, standing.Rows.Cast<DataRow>().Select(r => r["ATC"]));
         }
 
         [Fact]

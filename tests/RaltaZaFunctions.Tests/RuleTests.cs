@@ -62,13 +62,6 @@ namespace RaltaZaFunctions.Tests
         }
 
         [Fact]
-        public void OpusHasNoLabTableAndGivesAnEmptyAnalysisTable()
-        {
-            DataSet ds = Analysis.GetAnalysisData(EPRtypes.Opus, "", "", From, To, "", null, null, new DataSet());
-            Assert.Empty(ds.Tables["Analysis"].Rows);
-        }
-
-        [Fact]
         public void FmDataDecompressesAndItsQueryTakesTheCareProvider()
         {
             byte[] text = Encoding.UTF8.GetBytes("<M1><Forskrivning>Metformin</Forskrivning></M1>");

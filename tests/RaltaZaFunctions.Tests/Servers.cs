@@ -76,7 +76,8 @@ INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (7,
 INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (900, 64, 300);
 INSERT INTO SYSSESSION (SysSessionID, User_Id) VALUES (300, 10);
 INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, Name, Form, Strength, QuantityStr, NumberPackages, Paragraph, Reit, ProductNR, SepositDatetm, RpType, DSSN, DeliveryGroup)
-  VALUES (5000, 'A10BA02', 'Metformin', 'Tablett', '500 mg', '100 stk', 1, '2', '3', '123456', NULL, 0, '', 'C');
+  VALUES (5000, 'A10BA02', 'Metformin', 'Tablett', '500 mg', '100 stk', 1, '2', '3', '123456', NULL, 0, '', 'C'),
+         (5000, 'C10AA01', 'Simvastatin', 'Tablett', '20 mg', '28 stk', 1, '2', '3', '654321', NULL, 1, '', 'C');
 INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (5000, 'HBA1C', 'HbA1c', '6,8 %');
 INSERT INTO JOUDIAGNOSE (JouNotat_Id, Value, ValueText, Classification_JouInfType_Id) VALUES (5000, 'T90', 'Diabetes type 2', 33);
 INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name, SortPriority) VALUES (1, 'Status', 1);
