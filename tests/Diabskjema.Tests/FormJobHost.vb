@@ -3,7 +3,6 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Threading
 Imports Diabskjema
-Imports Mono.Data.Sqlite
 
 ''' <summary>
 ''' Makes Diabskjema's main form as Main makes it, on data the tests make: a Nokl2skj.mdb from the shipped
@@ -20,49 +19,26 @@ Public Module FormJobHost
     Public ReadOnly LastYear As Integer = Today.Year - 1
     Public Const Patient As String = "Per Pasient (24.01.1970 12345) Infodoc Plenario Journal"
 
-    Private Function Here(ParamArray parts As String()) As String
-        Return Path.Combine({Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)}.Concat(parts).ToArray())
-    End Function
-
-    Public Sub Sql(db As String, text As String, ParamArray values As Object())
-        Using cn As New SqliteConnection("Data Source=" & db)
-            cn.Open()
-            Using cmd As New SqliteCommand(text, cn)
-                For i = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, values(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>
-    ''' A practice: Dormelix.ini, Nokl2skj.mdb holding last year's form of patient 1001, and the record
-    ''' system's server database with doctor AH and patient 1001 (born 24.01.1970, T90), whose note of
-    ''' today holds HbA1c 58, cholesterol 5,5, HDL 1,1, "BT 150/90. Vekt 92 kg. Høyde 180 cm." and a
-    ''' fixed prescription of metformin (A10BA02).
+    ''' A practice: Dormelix.ini in its Windows folder (win), Nokl2skj.mdb with centre 4711 and the lab group
+    ''' HbA1c, and the record system's server database with doctor AH (Anne Hansen) and patient 1001 (Per
+    ''' Pasient, born on the given day, T90), whose note of today holds the given HbA1c and findings.
     ''' </summary>
-    Public Function MakeData() As String
+    Public Function MakePractice(born As Date, hba1c As String, findings As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "diabjob" & Guid.NewGuid().ToString("N"))
-        For Each d In {"praksis/Dormelix/Data", "prog", "servers/SRV"}
+        For Each d In {"win", "praksis/Dormelix/Data", "prog", "servers/SRV"}
             Directory.CreateDirectory(Path.Combine(dir, d))
         Next
-        File.WriteAllText(Path.Combine(dir, "Dormelix.ini"), "[IDserver]" & vbLf & "ServerDir=" & Path.Combine(dir, "praksis") & vbLf &
+        File.WriteAllText(Path.Combine(dir, "win", "Dormelix.ini"), "[IDserver]" & vbLf & "ServerDir=" & Path.Combine(dir, "praksis") & vbLf &
                           "LocalNOKLUSdir=" & Path.Combine(dir, "prog") & vbLf & "SQLserverName=SRV" & vbLf & "DatabaseName=INFODOC" & vbLf)
-        Sql(Mdb(dir), File.ReadAllText(Here("Nokl2skj.sql")))
-        Sql(Mdb(dir), "INSERT INTO tblSenterInfo (SenterID) VALUES (4711);
-            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (1, 'HbA1c', 'HbA1c');
-            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (3, 'HDL', 'HDL');
-            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (4, 'Kolesterol', 'Kolesterol');
-            INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, SkjemaEndret, SkjemaAvsluttet, LegeSign, Samtykke, DiabType, DiagAar, Hoyde, KtrRoyk)
-              VALUES ('1001', @p0, @p0, @p1, 'AH', 'ja', 'type 2', '2010', '180', 'dagligrøyker');",
-            LastYear & "-06-15 00:00:00", LastYear & "-12-31 00:00:00")
-        Sql(Path.Combine(dir, "servers", "SRV", "INFODOC.db"), "CREATE TABLE Versjon (Nr INTEGER);")
-        Dim idsys As String = Path.Combine(dir, "servers", "SRV", "INFODOC.IDSYS.db")
-        Sql(idsys, File.ReadAllText(Here("IDSYS.sql")))
-        Sql(idsys, "INSERT INTO INFTYPE VALUES (401, 'Pasient');
+        RunScript(Mdb(dir), File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
+        RunScript(Mdb(dir), "INSERT INTO tblSenterInfo (SenterID) VALUES (4711);
+            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (1, 'HbA1c', 'HbA1c');")
+        RunScript(Path.Combine(dir, "servers", "SRV", "INFODOC.db"), "CREATE TABLE Versjon (Nr INTEGER);")
+        RunScript(Idsys(dir), File.ReadAllText(RepoFile("stubs", "InfodocServer", "IDSYS.sql")))
+        RunScript(Idsys(dir), "INSERT INTO INFTYPE (InfTypeID, Beskrivelse) VALUES (401, 'Pasient');
             INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, EtterNavn, ForNavn, MellomNavn, Navn, FodtDato, PersonNummer, Kjonn)
-              VALUES (1001, 401, 'Pasient', 'Per', '', 'Per Pasient', '1970-01-24 00:00:00', '12345', 'M');
+              VALUES (1001, 401, 'Pasient', 'Per', '', 'Per Pasient', @p1, '12345', 'M');
             INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, Navn, Identifikasjon) VALUES (2001, 402, 'Anne Hansen', '1234567');
             INSERT INTO SYSUSER (SysUserID, Signature, RegContact_ID) VALUES (7, 'AH', 2001);
             INSERT INTO JOUKART (JouKartID, RegKontaktID, JourID, Lege) VALUES (1, 1001, 501, 'AH');
@@ -74,15 +50,34 @@ Public Module FormJobHost
             INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (801, 1, 901);
             INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (901, 64, 951);
             INSERT INTO SYSSESSION (SysSessionId, User_Id) VALUES (951, 7);
-            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HbA1c', 'HbA1c', '58');
-            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'Kolesterol', 'Kolesterol', '5,5');
-            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HDL', 'HDL', '1,1');
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HbA1c', 'HbA1c', @p2);
             INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name) VALUES (1, 'Funn');
             INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
-            INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 150/90. Vekt 92 kg. Høyde 180 cm.');
-            INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, RpType, RpFlags) VALUES (701, 'A10BA02', 1, '32');",
-            Today.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture))
+            INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, @p3);",
+            Today, born, hba1c, findings)
         Return dir
+    End Function
+
+    ''' <summary>
+    ''' The practice of the form jobs: patient 1001 born 24.01.1970, last year's form in Nokl2skj.mdb, and a note
+    ''' of today with HbA1c 58, cholesterol 5,5, HDL 1,1, "BT 150/90. Vekt 92 kg. Høyde 180 cm." and a fixed
+    ''' prescription of metformin (A10BA02).
+    ''' </summary>
+    Public Function MakeData() As String
+        Dim dir As String = MakePractice(#1/24/1970#, "58", "BT 150/90. Vekt 92 kg. Høyde 180 cm.")
+        RunScript(Mdb(dir), "INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (3, 'HDL', 'HDL');
+            INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (4, 'Kolesterol', 'Kolesterol');
+            INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, SkjemaEndret, SkjemaAvsluttet, LegeSign, Samtykke, DiabType, DiagAar, Hoyde, KtrRoyk)
+              VALUES ('1001', @p0, @p0, @p1, 'AH', 'ja', 'type 2', '2010', '180', 'dagligrøyker');",
+            LastYear & "-06-15 00:00:00", LastYear & "-12-31 00:00:00")
+        RunScript(Idsys(dir), "INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'Kolesterol', 'Kolesterol', '5,5');
+            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HDL', 'HDL', '1,1');
+            INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, RpType, RpFlags) VALUES (701, 'A10BA02', 1, '32');")
+        Return dir
+    End Function
+
+    Public Function Idsys(dir As String) As String
+        Return Path.Combine(dir, "servers", "SRV", "INFODOC.IDSYS.db")
     End Function
 
     Public Function Mdb(dir As String) As String
@@ -100,14 +95,14 @@ Public Module FormJobHost
     ''' </summary>
     Friend Function OpenForm(dir As String) As PeldevioDiab
         Thread.CurrentThread.CurrentCulture = New CultureInfo("nb-NO")
-        Dim boxes As New Answerer()
+        Dim boxes As New MessageBoxes()
         Environment.SetEnvironmentVariable("OLEDB_SERVER_DIR", Path.Combine(dir, "servers"))
         For Each title In {Patient, "Infodoc Plenario [Legekontoret] - Anne Hansen"}
             Dim w As New Form With {.Text = title, .Width = 300, .Height = 80}
             w.Show()
         Next
         Application.DoEvents()
-        DormelixIniPath = Path.Combine(dir, "Dormelix.ini")
+        DormelixIniPath = Path.Combine(dir, "win", "Dormelix.ini")
         AutoTrigget = False : Historikk = False : blnRosaModus = False : ValueError = False
         LoadedForms = 0 : FeilTeller = 0 : BekreftetO = 0 : Avtale = "" : OperatorSign = ""
         CurrentControl = Nothing : ctrControl = Nothing
@@ -126,23 +121,6 @@ Public Module FormJobHost
         boxes.Dispose()
         If boxes.Messages.Count > 0 Then Throw New InvalidOperationException("The start showed: " & String.Join(" | ", boxes.Messages))
         Return f
-    End Function
-
-    Public Function Rows(dir As String, sql As String) As List(Of Dictionary(Of String, Object))
-        Dim list As New List(Of Dictionary(Of String, Object))
-        Using cn As New SqliteConnection("Data Source=" & Mdb(dir))
-            cn.Open()
-            Using cmd As New SqliteCommand(sql, cn), rd = cmd.ExecuteReader()
-                While rd.Read()
-                    Dim row As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-                    For i = 0 To rd.FieldCount - 1
-                        row(rd.GetName(i)) = rd.GetValue(i)
-                    Next
-                    list.Add(row)
-                End While
-            End Using
-        End Using
-        Return list
     End Function
 
     ' ---- the user's actions ----
@@ -197,50 +175,6 @@ Public Module FormJobHost
         Application.DoEvents()
     End Sub
 
-    ''' <summary>
-    ''' Answers the message boxes and dialogs that open while it runs: a message box gets its text
-    ''' kept and the next of the given button texts clicked (else it is closed); any other dialog is
-    ''' handed to OnDialog.
-    ''' </summary>
-    Public Class Answerer
-        Implements IDisposable
-        Public ReadOnly Messages As New List(Of String)
-        Public ReadOnly Buttons As New Queue(Of String)
-        Public OnDialog As Action(Of Form)
-        ''' <summary>A file each message's text is added to as it comes (a child process may end at any time).</summary>
-        Public LogFile As String
-        Private ReadOnly Dialogs As New HashSet(Of Form)
-        Private ReadOnly Tick As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New(ParamArray buttonTexts As String())
-            For Each b In buttonTexts : Buttons.Enqueue(b) : Next
-            AddHandler Tick.Tick, AddressOf OnTick
-            Tick.Start()
-        End Sub
-
-        Private Sub OnTick(sender As Object, e As EventArgs)
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                If Not f.Visible Then Continue For
-                Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                If text IsNot Nothing Then
-                    Messages.Add(CStr(text.GetValue(f)))
-                    If LogFile IsNot Nothing Then File.AppendAllLines(LogFile, {Messages.Last().Replace(vbCr, "").Replace(vbLf, " ")})
-                    Dim want As String = If(Buttons.Count > 0, Buttons.Dequeue(), "")
-                    Dim button = AllControls(f).OfType(Of Button).FirstOrDefault(Function(b) String.Equals(b.Text.Replace("&", ""), want, StringComparison.OrdinalIgnoreCase))
-                    If button IsNot Nothing Then button.PerformClick() Else f.Close()
-                ElseIf f.Modal AndAlso OnDialog IsNot Nothing AndAlso Dialogs.Add(f) Then
-                    ' Answered after this tick, so that what the answer opens in turn is answered too.
-                    f.BeginInvoke(OnDialog, f)
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Tick.Stop()
-            Tick.Dispose()
-        End Sub
-    End Class
-
     Public Function AllControls(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
@@ -253,7 +187,7 @@ Public Module FormJobHost
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("LANG") = "nb_NO.UTF-8"
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("WINDIR") = dir
+        psi.EnvironmentVariables("WINDIR") = Path.Combine(dir, "win")
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
             Dim out = p.StandardOutput.ReadToEndAsync()
@@ -272,7 +206,7 @@ Public Module FormJobHost
         Dim result As String = Path.Combine(dir, "result.txt")
         ' Closing runs before FormClosing, which saves and ends the program: the note is on the clipboard by then.
         AddHandler f.Closing, Sub() File.WriteAllText(Path.Combine(dir, "clipboard.txt"), If(Clipboard.GetText(), ""))
-        Dim answers As New Answerer() With {.LogFile = Path.Combine(dir, "messages.txt")}
+        Dim answers As New MessageBoxes() With {.LogFile = Path.Combine(dir, "messages.txt")}
         ' The program's own handler (OnThreadException) swallows errors; they are kept for the test too.
         AddHandler Application.ThreadException, Sub(o, e) File.AppendAllText(Path.Combine(dir, "errors.txt"), e.Exception.ToString() & vbLf)
         ' The job runs from the message loop, as the user's actions do.
@@ -285,7 +219,7 @@ Public Module FormJobHost
         Application.Run()
     End Sub
 
-    Private Sub RunJob(job As String, dir As String, f As PeldevioDiab, answers As Answerer, result As String)
+    Private Sub RunJob(job As String, dir As String, f As PeldevioDiab, answers As MessageBoxes, result As String)
         Select Case job
             Case "save"
                 ' frmLimInn: tick "Ikke vis meg denne meldingen" and close with OK.

@@ -51,7 +51,7 @@ Public Class FormJobsTests
         Assert.False(f.altList.Visible)
         Assert.True(f.lblKoronarDebut.CtlEnabled)
         ' A year asked for: the entry box opens; a year before birth is refused with the program's message.
-        Using answers As New Answerer()
+        Using answers As New MessageBoxes()
             Click(f.lblKoronarDebut)
             Pick(f, "årstall (åååå)")
             Assert.True(f.etxtEnter.Visible)
@@ -66,7 +66,7 @@ Public Class FormJobsTests
     Public Sub TypedValues_AreCheckedAsTyped_BmiComputedAndTheDateStamped()
         Dim f = Open()
         Key(f, Keys.Escape)
-        Using answers As New Answerer()
+        Using answers As New MessageBoxes()
             TypeIn(f.txtVekt, "400")
             Assert.Equal({"Urimelig verdi for vekt!"}, answers.Messages)
             TypeIn(f.txtVekt, "81.0")
@@ -90,7 +90,7 @@ Public Class FormJobsTests
     Public Sub TreatmentTargets_AreCheckedAgainstTheirRanges()
         Dim f = Open()
         Key(f, Keys.Escape)
-        Using answers As New Answerer()
+        Using answers As New MessageBoxes()
             TypeIn(f.txtM_HbA1c, "250")
             TypeIn(f.txtM_HbA1c, "53")
             TypeIn(f.txtM_KolRatio, "12")
@@ -184,16 +184,16 @@ Public Class FormJobsTests
         Assert.False(f.lblMet.CtlEnabled)
         Assert.Equal("1", HentDbInnstilling("AH", "1001", "AutoFastMed", 0))
         f.chkFerdig.Checked = True
-        Dim ferdig = Rows(Dir, "SELECT BrukerID, Aar, Status FROM tblInnstillinger WHERE Funksjon='Ferdig' AND PasientID='1001'")
+        Dim ferdig = Table(Mdb(Dir), "SELECT BrukerID, Aar, Status FROM tblInnstillinger WHERE Funksjon='Ferdig' AND PasientID='1001'")
         Assert.Equal({"*", CStr(Today.Year)}, {CStr(ferdig.Single()("BrukerID")), CStr(ferdig.Single()("Status"))})
         f.chkFerdig.Checked = False
-        Assert.Empty(Rows(Dir, "SELECT * FROM tblInnstillinger WHERE Funksjon='Ferdig'"))
+        Assert.Empty(Table(Mdb(Dir), "SELECT * FROM tblInnstillinger WHERE Funksjon='Ferdig'"))
     End Sub
 
     <Fact>
     Public Sub Innstillinger_WritesTheMachineUserAndPatientSwitches()
         Dim f = Open()
-        Using answers As New Answerer()
+        Using answers As New MessageBoxes()
             answers.OnDialog = Sub(d)
                                    For Each box In AllControls(d).OfType(Of CheckBox)
                                        box.Checked = True
@@ -207,7 +207,7 @@ Public Class FormJobsTests
         Assert.Equal("0", LesIniFile(DormelixIniPath, "VALNEVIK", "AutotriggerThisMachine"))
         Assert.Equal("0", HentDbInnstilling("AH", 0, "AutoTrigger", 0))
         Assert.Equal("0", HentDbInnstilling("*", "1001", "AutoTriggerPas", 0))
-        Assert.Equal(1, Rows(Dir, "SELECT * FROM tblInnstillinger WHERE Funksjon LIKE 'AutoTrigger%' AND BrukerID='AH'").Count)
+        Assert.Equal(1, Table(Mdb(Dir), "SELECT * FROM tblInnstillinger WHERE Funksjon LIKE 'AutoTrigger%' AND BrukerID='AH'").Count)
     End Sub
 
     <Fact>
@@ -233,7 +233,7 @@ Public Class FormJobsTests
     Public Sub PrintScreen_TakesThePictureOfTheFormAndOffersThePrinter()
         Dim f = Open()
         Dim offered As Boolean
-        Using answers As New Answerer()
+        Using answers As New MessageBoxes()
             answers.OnDialog = Sub(d)
                                    offered = True
                                    d.Close()
@@ -262,12 +262,12 @@ Public Class FormJobsTests
         Dim note As String = File.ReadAllText(Path.Combine(Dir, "clipboard.txt"))
         Assert.StartsWith("Oppsummering fra VALNEVIK diabetesskjema", note)
         Assert.Contains("vekt 88 kg", note)
-        Dim row = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE PasID='1001' ORDER BY SkjemaID").Last()
+        Dim row = Table(Mdb(Dir), "SELECT * FROM tblPeldevioDiab WHERE PasID='1001' ORDER BY SkjemaID").Last()
         Assert.Equal(Today, CDate(row("SkjemaLaget")))
         Assert.Equal({"nei", "aldri daglig", "88#" & Today.ToString("dd.MM.yyyy"), "1", "AH"},
                      {row("Samtykke"), row("KtrRoyk"), row("KtrVekt"), row("S1"), row("LegeSign")}.Select(Function(v) CStr(v)))
         ' "Ikke vis meg denne meldingen" was ticked: the operator is kept in tblSkjulDialog.
-        Assert.Equal("AH", CStr(Rows(Dir, "SELECT BrukerID FROM tblSkjulDialog").Single()("BrukerID")))
+        Assert.Equal("AH", CStr(Table(Mdb(Dir), "SELECT BrukerID FROM tblSkjulDialog").Single()("BrukerID")))
     End Sub
 
     <Fact>
@@ -275,7 +275,7 @@ Public Class FormJobsTests
         Dim result = Job("avbryt")
         Assert.Equal("still open after No: True", result(0))
         Assert.Equal(2, Shown().Count(Function(m) m.StartsWith("Det er gjort endringer i diabetesbildet.")))
-        Assert.Single(Rows(Dir, "SELECT * FROM tblPeldevioDiab"))
+        Assert.Single(Table(Mdb(Dir), "SELECT * FROM tblPeldevioDiab"))
     End Sub
 
     <Fact>
@@ -283,9 +283,9 @@ Public Class FormJobsTests
         Dim result = Job("rosa")
         Assert.Equal({"RoSa mode: True", "DagensDato: " & Today.ToString("yyyy-MM-dd")}, result.Take(2))
         Assert.Contains("RoSa skjema ble lagret!", Shown())
-        Dim todays = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget >= '" & Today.ToString("yyyy-MM-dd") & "'")
+        Dim todays = Table(Mdb(Dir), "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget >= '" & Today.ToString("yyyy-MM-dd") & "'")
         Assert.Single(todays)
-        Dim rosa = Rows(Dir, "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget LIKE '2014-12-31%'").Single()
+        Dim rosa = Table(Mdb(Dir), "SELECT * FROM tblPeldevioDiab WHERE SkjemaLaget LIKE '2014-12-31%'").Single()
         Assert.Equal("ja", CStr(rosa("NDV_HENV_ENDO")))
     End Sub
 

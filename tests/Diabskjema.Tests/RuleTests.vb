@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.Reflection
 Imports System.Threading
 Imports Diabskjema
 Imports Xunit
@@ -26,23 +25,13 @@ Public Class RuleTests
 
     ''' <summary>Runs a check, closing each message box it shows and keeping the box's text.</summary>
     Private Function Answered(Of T)(check As Func(Of T)) As T
-        Dim answer As New System.Windows.Forms.Timer With {.Interval = 50}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If f.Modal Then
-                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                                            Messages.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
-                                            f.Close()
-                                        End If
-                                    Next
-                                End Sub
-        answer.Start()
-        Try
-            Return check()
-        Finally
-            answer.Stop()
-            answer.Dispose()
-        End Try
+        Using boxes As New MessageBoxes(allDialogs:=True)
+            Try
+                Return check()
+            Finally
+                Messages.AddRange(boxes.Messages)
+            End Try
+        End Using
     End Function
 
     Private Sub AssertRefused(result As String, message As String)

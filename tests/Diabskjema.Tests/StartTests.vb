@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports System.Threading
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
@@ -15,7 +14,9 @@ Imports Xunit
 Public Class StartTests
     Implements IDisposable
 
-    Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "diab-" & Guid.NewGuid().ToString("N"))
+    ''' <summary>A practice with one doctor (AH, Anne Hansen) and one patient (1001, born 24.01.1945, T90),
+    ''' whose note of today holds HbA1c 53 and the findings "BT 142/86. Vekt 84 kg. Høyde 178 cm."</summary>
+    Private ReadOnly Root As String = MakePractice(#1/24/1945#, "53", "BT 142/86. Vekt 84 kg. Høyde 178 cm.")
     Private ReadOnly Started As New List(Of Process)
     Private Program As Process
     Private Display As String
@@ -34,40 +35,6 @@ Public Class StartTests
         End Get
     End Property
 
-    ''' <summary>A practice with one doctor (AH, Anne Hansen) and one patient (1001, born 24.01.1945, T90),
-    ''' whose note of today holds HbA1c 53 and the findings "BT 142/86. Vekt 84 kg. Høyde 178 cm."</summary>
-    Public Sub New()
-        For Each d In {"win", "prog", "praksis/Dormelix/Data", "servers/SRV"}
-            Directory.CreateDirectory(Place(d))
-        Next
-        File.WriteAllText(Place("win", "Dormelix.ini"), "[IDserver]" & vbLf & "ServerDir=" & Place("praksis") & vbLf &
-                          "LocalNOKLUSdir=" & Place("prog") & vbLf & "SQLserverName=SRV" & vbLf & "DatabaseName=INFODOC" & vbLf)
-        Sql(Mdb, File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
-        Sql(Mdb, "INSERT INTO tblSenterInfo (SenterID) VALUES (4711); " &
-                 "INSERT INTO tblValgGruppeLab (Labgruppe, Navn, ProveID) VALUES (1, 'HbA1c', 'HbA1c');")
-        Sql(Place("servers", "SRV", "INFODOC.db"), "CREATE TABLE Versjon (Nr INTEGER);")
-        Sql(Idsys, File.ReadAllText(RepoFile("stubs", "InfodocServer", "IDSYS.sql")))
-        Sql(Idsys, "INSERT INTO INFTYPE VALUES (401, 'Pasient');
-            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, EtterNavn, ForNavn, MellomNavn, Navn, FodtDato, PersonNummer, Kjonn)
-              VALUES (1001, 401, 'Pasient', 'Per', '', 'Per Pasient', '1945-01-24 00:00:00', '12345', 'M');
-            INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, Navn, Identifikasjon) VALUES (2001, 402, 'Anne Hansen', '1234567');
-            INSERT INTO SYSUSER (SysUserID, Signature, RegContact_ID) VALUES (7, 'AH', 2001);
-            INSERT INTO JOUKART (JouKartID, RegKontaktID, JourID, Lege) VALUES (1, 1001, 501, 'AH');
-            INSERT INTO JOUKARTA (JouKartID, PAL) VALUES (1, 'AH');
-            INSERT INTO INFCONTACT (InfContactID, Name) VALUES (1, 'Konsultasjon');
-            INSERT INTO JOUHEND (JouHendID, Jou_Id, HendDateTm, ConsType_InfContact_Id) VALUES (601, 501, @p0, 1);
-            INSERT INTO JOUNOTAT (JouNotatId, JouHend_Id, Jou_Id, Local_Id, System_Id, NotatDateTm) VALUES (701, 601, 501, 801, 1, @p0);
-            INSERT INTO JOUDIAGNOSE (JouNotat_Id, VALUE, ValueText, Classification_JouInfType_Id) VALUES (701, 'T90', 'Diabetes type 2', 1);
-            INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (801, 1, 901);
-            INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (901, 64, 951);
-            INSERT INTO SYSSESSION (SysSessionId, User_Id) VALUES (951, 7);
-            INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (701, 'HbA1c', 'HbA1c', '53');
-            INSERT INTO JOUCHAPTERDEFINITION (JouChapterDefinitionID, Name) VALUES (1, 'Funn');
-            INSERT INTO JOUCHAPTERSINDEFINITION (JouChaptersInDefinitionId, JouChapterDefinition_Id) VALUES (11, 1);
-            INSERT INTO JOUTEXT (JouNotat_Id, JouChaptersInDefinition_Id, tekst) VALUES (701, 11, 'BT 142/86. Vekt 84 kg. Høyde 178 cm.');",
-            Today.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p In Enumerable.Reverse(Started)
             If Not p.HasExited Then p.Kill()
@@ -81,44 +48,6 @@ Public Class StartTests
 
     Private Function Place(ParamArray parts As String()) As String
         Return Path.Combine({Root}.Concat(parts).ToArray())
-    End Function
-
-    Private Shared Function RepoFile(ParamArray parts As String()) As String
-        Dim dir As String = Path.GetDirectoryName(GetType(StartTests).Assembly.Location)
-        Do Until File.Exists(Path.Combine({dir}.Concat(parts).ToArray()))
-            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
-        Loop
-        Return Path.Combine({dir}.Concat(parts).ToArray())
-    End Function
-
-    Private Shared Sub Sql(db As String, text As String, ParamArray values As Object())
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = text
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, values(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
-    Private Shared Function Rows(db As String, query As String) As List(Of String)
-        Dim result As New List(Of String)
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = query
-                Using r = cmd.ExecuteReader()
-                    While r.Read()
-                        result.Add(String.Join("|", Enumerable.Range(0, r.FieldCount).Select(Function(i) If(TypeOf r.GetValue(i) Is Date,
-                            CDate(r.GetValue(i)).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture), Convert.ToString(r.GetValue(i), Globalization.CultureInfo.InvariantCulture)))))
-                    End While
-                End Using
-            End Using
-        End Using
-        Return result
     End Function
 
     Private Shared ReadOnly Here As String = Path.GetDirectoryName(GetType(StartTests).Assembly.Location)
@@ -242,10 +171,10 @@ Public Class StartTests
         Dim title As String = PatientWindow
         If refusal = "age" Then
             Dim born As New Date(Today.Year - 10, 1, 24)
-            Sql(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
+            RunScript(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
             title = title.Replace("1945", born.Year.ToString())
         Else
-            Sql(Idsys, "UPDATE JOUDIAGNOSE SET VALUE = 'K86'")
+            RunScript(Idsys, "UPDATE JOUDIAGNOSE SET VALUE = 'K86'")
         End If
         OpenRecordSystem(title)
         Start()
@@ -284,11 +213,11 @@ Public Class StartTests
             Case "machine"
                 File.AppendAllText(Place("win", "Dormelix.ini"), "[VALNEVIK]" & vbLf & "AutotriggerThisMachine=0" & vbLf)
             Case "user"
-                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES ('AH', '0', 'AutoTrigger', 0, 0)")
+                RunScript(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES ('AH', '0', 'AutoTrigger', 0, 0)")
             Case "patient"
-                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES (NULL, '1001', 'AutoTriggerPas', 0, 0)")
+                RunScript(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status) VALUES (NULL, '1001', 'AutoTriggerPas', 0, 0)")
             Case "finished"
-                Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
+                RunScript(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
                     Today.AddMonths(-7).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
         End Select
         OpenRecordSystem()
@@ -300,7 +229,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub AutomaticStart_AFinishedMarkOlderThan8Months_Asks()
-        Sql(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
+        RunScript(Mdb, "INSERT INTO tblInnstillinger (BrukerID, PasientID, Funksjon, Aar, Status, Dato) VALUES ('*', '1001', 'Ferdig', 0, 1, @p0)",
             Today.AddMonths(-9).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
         OpenRecordSystem()
         Start("/auto")
@@ -309,7 +238,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutACentreNumber_AsksForItBeforeTheForm()
-        Sql(Mdb, "DELETE FROM tblSenterInfo")
+        RunScript(Mdb, "DELETE FROM tblSenterInfo")
         OpenRecordSystem()
         Start()
         Assert.True(WaitForWindow("^VALNEVIK diabetesskjema - VALNEVIK-ID$"), Log())
@@ -324,7 +253,7 @@ Public Class StartTests
     <Fact>
     Public Sub AtTheTurnOfTheYear_ClosesTheYearAndRemindsOfTheReport()
         Dim year As Integer = Today.Year
-        Sql(Mdb, "INSERT INTO tblGjeldendeAar (GjeldendeAar) VALUES (@p0); " &
+        RunScript(Mdb, "INSERT INTO tblGjeldendeAar (GjeldendeAar) VALUES (@p0); " &
                  "INSERT INTO tblsatsdiab (SkjemaAvsluttet, LegeSign) VALUES (NULL, 'ah'), ('2020-05-05 00:00:00', 'XY');", year.ToString())
         OpenRecordSystem()
         Start("", (year + 1) & "-02-01 10:00:00")

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 Imports ObdaNo
 Imports Xunit
 
@@ -32,9 +31,9 @@ Friend Class Office
         File.WriteAllText(Path.Combine(Root, "Dormelix.ini"),
             "[SXserver]" & vbLf & "ServerDir=" & Root & vbLf & "LocalNOKLUSdir=" & ProgramDir() & vbLf &
             "DBFil=" & Root & "/sx/SX.gdb" & vbLf)
-        RunScript(Nokl2skj, Shipped("Data/Nokl2skj.sql"))
-        RunScript(Path.Combine(Root, "Dormelix", "MDiabRpt.mdb"), Shipped("008_ObdaNo/src/MDiabRpt.sql"))
-        RunScript(SX, Shipped("stubs/SystemXServer/SX.sql"))
+        RunScript(Nokl2skj, File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
+        RunScript(Path.Combine(Root, "Dormelix", "MDiabRpt.mdb"), File.ReadAllText(RepoFile("008_ObdaNo", "src", "MDiabRpt.sql")))
+        RunScript(SX, File.ReadAllText(RepoFile("stubs", "SystemXServer", "SX.sql")))
         modFellesRappInnsend.DormelixIniPath = "Dormelix.ini"
         modValnevikRpt.frmSpreadPeker = Nothing
         modValnevikRpt.blnKunNyestePrPas = True
@@ -59,22 +58,10 @@ Friend Class Office
         End Get
     End Property
 
-    Private Shared Function RepoPath(ByVal name As String) As String
-        Dim dir As String = ProgramDir()
-        Do Until File.Exists(Path.Combine(dir, "Suite.sln"))
-            dir = Path.GetDirectoryName(dir)
-        Loop
-        Return Path.Combine(dir, name)
-    End Function
-
-    Private Shared Function Shipped(ByVal name As String) As String
-        Return File.ReadAllText(RepoPath(name))
-    End Function
-
     ''' <summary>The stand-in for the smart card (002_ObdaNo/testcert), put in once and taken away at the end.</summary>
     Private Shared Sub InstallCertificate()
         If s_CertDone Then Return
-        Dim script As String = RepoPath("002_ObdaNo/testcert/testcert.sh")
+        Dim script As String = RepoFile("002_ObdaNo", "testcert", "testcert.sh")
         RunBash(script, "install")
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() RunBash(script, "remove")
         s_CertDone = True
@@ -85,21 +72,6 @@ Friend Class Office
                 .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
             p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-        End Using
-    End Sub
-
-    Public Shared Sub RunScript(ByVal db As String, ByVal sql As String, ParamArray values() As Object)
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = sql
-                For i As Integer = 0 To values.Length - 1
-                    Dim v As Object = values(i)
-                    If TypeOf v Is Date Then v = CDate(v).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
-                    cmd.Parameters.AddWithValue("@p" & i, If(v, DBNull.Value))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
         End Using
     End Sub
 

@@ -10,12 +10,12 @@ Friend Module Office
 
     ''' <summary>The office (SenterID 123, customer 123 = DatabaseName ID00123), doctors AB (HPR 1111111) and CD (HPR 2222222), HbA1c linked to group 1.</summary>
     Public Sub AddOffice(ByVal box As Sandbox)
-        Sandbox.RunScript(box.Nokl2skj,
+        RunScript(box.Nokl2skj,
             "INSERT INTO tblSenterInfo (SenterID) VALUES ('123');" &
             "INSERT INTO tblVersjon (Versjon) VALUES ('7.1');" &
             "INSERT INTO tblValgGruppeLab (LabGruppe, ProveID) VALUES (1, 'HbA1c');" &
             "INSERT INTO tblLabtxt (ProveID, Navn) VALUES ('HbA1c', 'HbA1c'), ('U-ALB', 'U-Albumin');")
-        Sandbox.RunScript(box.Infodoc,
+        RunScript(box.Infodoc,
             "INSERT INTO INFTYPE (InfTypeID, Beskrivelse) VALUES (1, 'Pasient');" &
             "INSERT INTO SYSINSTALLATION (SysInstallationID, CustomerNr) VALUES (1, 123);" &
             "INSERT INTO SYSINSTALLATIONSETTINGS (SysInstallation_Id, InstallationKey, InstallationValue) VALUES (1, 'DisplayName', 'Testlegene');" &
@@ -26,36 +26,36 @@ Friend Module Office
 
     ''' <summary>A patient in the record system, with AB as listed GP.</summary>
     Public Sub AddPatient(ByVal box As Sandbox, ByVal id As Integer, ByVal born As Date, ByVal pnr As String, ByVal sex As String)
-        Sandbox.RunScript(box.Infodoc,
+        RunScript(box.Infodoc,
             "INSERT INTO REGKONTAKT (RegKontaktID, InfTypeID, EtterNavn, ForNavn, MellomNavn, FodtDato, PersonNummer, Kjonn) VALUES (@p0, 1, 'Pasient', 'Test', '', @p1, @p2, @p3);" &
             "INSERT INTO JOUKART (JouKartID, RegKontaktID, JourID, Lege) VALUES (@p0, @p0, @p0, 'AB'); INSERT INTO JOUKARTA (JouKartID, PAL) VALUES (@p0, 'AB');", id, born, pnr, sex)
     End Sub
 
     ''' <summary>A journal note of the patient at that time, written by the user (10 = AB, 11 = CD); returns its id.</summary>
     Private Function AddNote(ByVal box As Sandbox, ByVal id As Integer, ByVal at As Date, ByVal user As Integer) As Integer
-        Dim n As Integer = CInt(Sandbox.Query(box.Infodoc, "SELECT COUNT(*) FROM JOUNOTAT")) + 1
-        Sandbox.RunScript(box.Infodoc,
+        Dim n As Integer = CInt(Query(box.Infodoc, "SELECT COUNT(*) FROM JOUNOTAT")) + 1
+        RunScript(box.Infodoc,
             "INSERT INTO JOUHEND (JouHendID, Jou_Id, HendDateTm) VALUES (@p0, @p1, @p2); INSERT INTO JOUNOTAT (JouNotatId, JouHend_Id, Jou_Id, Local_Id, System_Id, NotatDateTm) VALUES (@p0, @p0, @p1, @p0, 1, @p2);" &
             "INSERT INTO SYSEVENT (SysEventID, SysEventType, SysSession_Id) VALUES (@p0, 64, @p3); INSERT INTO SYSEVENTLINK (EventLocal_Id, EventSystem_Id, SysEvent_Id) VALUES (@p0, 1, @p0);", n, id, at, user)
         Return n
     End Function
 
     Public Sub AddDiagnosis(ByVal box As Sandbox, ByVal id As Integer, ByVal code As String, ByVal at As Date)
-        Sandbox.RunScript(box.Infodoc, "INSERT INTO JOUDIAGNOSE (JouNotat_Id, VALUE) VALUES (@p0, @p1);", AddNote(box, id, at, 10), code)
+        RunScript(box.Infodoc, "INSERT INTO JOUDIAGNOSE (JouNotat_Id, VALUE) VALUES (@p0, @p1);", AddNote(box, id, at, 10), code)
     End Sub
 
     Public Sub AddLab(ByVal box As Sandbox, ByVal id As Integer, ByVal name As String, ByVal result As String, ByVal at As Date, ByVal user As Integer)
-        Sandbox.RunScript(box.Infodoc, "INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (@p0, @p1, @p1, @p2);", AddNote(box, id, at, user), name, result)
+        RunScript(box.Infodoc, "INSERT INTO JOULABSAMPLE (JouNotat_Id, SampleName, DisplayName, Result) VALUES (@p0, @p1, @p1, @p2);", AddNote(box, id, at, user), name, result)
     End Sub
 
     Public Sub AddPrescription(ByVal box As Sandbox, ByVal id As Integer, ByVal atc As String, ByVal name As String, ByVal at As Date, ByVal user As Integer)
-        Sandbox.RunScript(box.Infodoc, "INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, Name, Paragraph, RpType) VALUES (@p0, @p1, @p2, '', 1);",
+        RunScript(box.Infodoc, "INSERT INTO JOURPPRESCRIPTION (JouNotat_Id, ATC, Name, Paragraph, RpType) VALUES (@p0, @p1, @p2, '', 1);",
             AddNote(box, id, at, user), atc, name)
     End Sub
 
     ''' <summary>A diabetes form for the patient, made and last changed on that day.</summary>
     Public Sub AddForm(ByVal box As Sandbox, ByVal id As Integer, ByVal made As Date, ByVal consent As String, Optional ByVal changed As Object = Nothing)
-        Sandbox.RunScript(box.Nokl2skj,
+        RunScript(box.Nokl2skj,
             "INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, SkjemaEndret, Samtykke, LegeSign, HPRnr, DiabType, ktrBT, ktrVekt) " &
             "VALUES (@p0, @p1, @p2, @p3, 'AB', '1111111', '2', '140/85#', '82,5');", id, made, If(changed, made), consent)
     End Sub

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 Imports ObdaNo
 Imports Xunit
 
@@ -37,10 +36,10 @@ Friend Class Sandbox
         File.WriteAllText(Path.Combine(WinDir, "Dormelix.ini"),
             "[IDserver]" & vbLf & "ServerDir=" & Root & vbLf & "LocalNOKLUSdir=" & ProgramDir() & vbLf &
             "SQLserverName=SRV1" & vbLf & "DatabaseName=ID00123" & vbLf)
-        RunScript(Nokl2skj, Schema("Data/Nokl2skj.sql"))
-        RunScript(Path.Combine(Root, "Dormelix", "MDiabRpt.mdb"), Schema("008_ObdaNo/src/MDiabRpt.sql"))
+        RunScript(Nokl2skj, File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
+        RunScript(Path.Combine(Root, "Dormelix", "MDiabRpt.mdb"), File.ReadAllText(RepoFile("008_ObdaNo", "src", "MDiabRpt.sql")))
         File.WriteAllBytes(Path.Combine(Root, "servers", "SRV1", "ID00123.db"), New Byte() {})
-        RunScript(Infodoc, Schema("stubs/InfodocServer/IDSYS.sql"))
+        RunScript(Infodoc, File.ReadAllText(RepoFile("stubs", "InfodocServer", "IDSYS.sql")))
     End Sub
 
     ''' <summary>The program's folder (LocalNOKLUSdir), which holds Bilder\Valnevik.gif.</summary>
@@ -59,38 +58,6 @@ Friend Class Sandbox
             Return Path.Combine(Root, "servers", "SRV1", "ID00123.IDSYS.db")
         End Get
     End Property
-
-    ''' <summary>A schema script the suite ships (a path in the repository).</summary>
-    Private Shared Function Schema(ByVal name As String) As String
-        Dim dir As String = ProgramDir()
-        Do Until File.Exists(Path.Combine(dir, "Suite.sln"))
-            dir = Path.GetDirectoryName(dir)
-        Loop
-        Return File.ReadAllText(Path.Combine(dir, name))
-    End Function
-
-    Public Shared Sub RunScript(ByVal db As String, ByVal sql As String, ParamArray values() As Object)
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = sql
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, If(TypeOf values(i) Is Date, CDate(values(i)).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture), values(i)))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
-    Public Shared Function Query(ByVal db As String, ByVal sql As String) As Object
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = sql
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
-    End Function
 
     ''' <summary>The form as the program starts it (the default instance, which SkrivStatus writes to), loaded and shown.</summary>
     Public Function StartForm() As frmFenlaLor

@@ -40,7 +40,7 @@ Public Class SenderJobTests
             Dim docs = ReadZip(zipFile)
             Assert.Equal({"XMLDA_.xml", "XMLDD_.xml", "XMLDF_.xml", "XMLDK_.xml", "XMLDL_.xml"}, docs.Keys.OrderBy(Function(k) k).ToArray())
             Assert.Equal("140360" & "12345", CStr(docs("XMLDK_.xml").Descendants("konsultasjon").Single().Attribute("pasientid")))
-            Assert.Equal(Now.Date, CDate(Sandbox.Query(box.Nokl2skj, "SELECT DatoRapp FROM tblAarsRapp")).Date)
+            Assert.Equal(Now.Date, CDate(Query(box.Nokl2skj, "SELECT DatoRapp FROM tblAarsRapp")).Date)
             Assert.True(File.Exists(Path.Combine(box.DataDir, "Lager", zipName)))
             Assert.Empty(Directory.GetFiles(box.DataDir, "XMLD*"))
             Assert.False(File.Exists(Path.Combine(box.DataDir, "MDR_.mdb")))
@@ -93,7 +93,7 @@ Public Class SenderJobTests
             AddDiagnosis(box, 1, "T90", #5/10/2013 10:00:00 AM#)
             AddForm(box, 1, #12/31/2014#, "nei")
             AddForm(box, 1, #5/5/2013#, "ja")
-            Sandbox.RunScript(box.Nokl2skj, "UPDATE tblPeldevioDiab SET NDV_HENV_ENDO = 'ja'")
+            RunScript(box.Nokl2skj, "UPDATE tblPeldevioDiab SET NDV_HENV_ENDO = 'ja'")
             Dim f As frmFenlaLor = box.StartForm()
             PressShift(f, Keys.F11)
 
@@ -115,7 +115,7 @@ Public Class SenderJobTests
     Public Sub SecondSendInTheSameYear_WarnsAndStopsUnlessYes()
         Using box As New Sandbox()
             AddOffice(box)
-            Sandbox.RunScript(box.Nokl2skj, "INSERT INTO tblAarsRapp (GjeldendeAar, DatoRapp) VALUES (@p0, @p1)", CStr(Now.Year), Now.Date.AddDays(-3))
+            RunScript(box.Nokl2skj, "INSERT INTO tblAarsRapp (GjeldendeAar, DatoRapp) VALUES (@p0, @p1)", CStr(Now.Year), Now.Date.AddDays(-3))
             Dim f As frmFenlaLor = box.StartForm()
             box.Answer = DialogResult.No
 
@@ -124,7 +124,7 @@ Public Class SenderJobTests
             Assert.Equal(1, box.Messages.Count)
             Assert.Contains("er tatt ut " & Now.Date.AddDays(-3).ToString("dd.MM.yyyy"), box.Messages(0))
             Assert.False(File.Exists(Path.Combine(box.DataDir, "MDR_.mdb")))
-            Assert.Equal(1L, Sandbox.Query(box.Nokl2skj, "SELECT COUNT(*) FROM tblAarsRapp"))
+            Assert.Equal(1L, Query(box.Nokl2skj, "SELECT COUNT(*) FROM tblAarsRapp"))
         End Using
     End Sub
 

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 Imports VelgLab
 Imports Xunit
 
@@ -29,8 +28,8 @@ Friend Class Sandbox
             "[W3server]" & vbLf & "ServerDir=" & Root & vbLf & "SQLserverName=SRV1" & vbLf & "DatabaseName=W3DB" & vbLf)
         modAFAdm.DormelixIniPath = "Dormelix.ini"
         modVelgLab.LabGr = 0
-        Run(Nokl2skj, Script("Data/Nokl2skj.sql"))
-        Run(Server, Script("stubs/W3Server/W3.sql"))
+        RunScript(Nokl2skj, File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
+        RunScript(Server, File.ReadAllText(RepoFile("stubs", "W3Server", "W3.sql")))
     End Sub
 
     Public ReadOnly Property Nokl2skj As String
@@ -47,9 +46,9 @@ Friend Class Sandbox
 
     ''' <summary>A lab test of the record system: its name and the dates it was taken.</summary>
     Public Sub AddTest(ByVal id As String, ByVal name As String, ParamArray taken() As Date)
-        Run(Server, "INSERT INTO AnalyseName (AnalysisId, AnalysisName) VALUES (@p0, @p1)", id, name)
+        RunScript(Server, "INSERT INTO AnalyseName (AnalysisId, AnalysisName) VALUES (@p0, @p1)", id, name)
         For Each d As Date In taken
-            Run(Server, "INSERT INTO Analyses (analysisId, Date) VALUES (@p0, @p1)", id, d.ToString("yyyyMMdd"))
+            RunScript(Server, "INSERT INTO Analyses (analysisId, Date) VALUES (@p0, @p1)", id, d.ToString("yyyyMMdd"))
         Next
     End Sub
 
@@ -64,43 +63,6 @@ Friend Class Sandbox
     ''' <summary>The links in tblValgGruppeLab, as "ProveID=Labgruppe" by ProveID.</summary>
     Public Function Links() As List(Of String)
         Return Rows(Nokl2skj, "SELECT ProveID || '=' || Labgruppe FROM tblValgGruppeLab ORDER BY ProveID")
-    End Function
-
-    Private Shared Function Script(ByVal relative As String) As String
-        Dim dir As String = Path.GetDirectoryName(GetType(Sandbox).Assembly.Location)
-        Do Until File.Exists(Path.Combine(dir, "Suite.sln"))
-            dir = Path.GetDirectoryName(dir)
-        Loop
-        Return File.ReadAllText(Path.Combine(dir, relative))
-    End Function
-
-    Public Shared Sub Run(ByVal db As String, ByVal sql As String, ParamArray values() As Object)
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = sql
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, values(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
-    Public Shared Function Rows(ByVal db As String, ByVal sql As String) As List(Of String)
-        Dim result As New List(Of String)
-        Using c As New SqliteConnection("Data Source=" & db)
-            c.Open()
-            Using cmd As SqliteCommand = c.CreateCommand()
-                cmd.CommandText = sql
-                Using r As SqliteDataReader = cmd.ExecuteReader()
-                    While r.Read()
-                        result.Add(Convert.ToString(r.GetValue(0)))
-                    End While
-                End Using
-            End Using
-        End Using
-        Return result
     End Function
 
     Public Overrides Sub Dispose()

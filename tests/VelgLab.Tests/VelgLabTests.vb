@@ -35,11 +35,11 @@ Public Class VelgLabTests
             box.AddTest("104", "Natrium", Recent)
             box.AddTest("105", "Gammel prøve", Today.AddYears(-3))
             box.AddTest("107", "Et navn som er lengre enn tretti tegn")
-            Sandbox.Run(box.Nokl2skj, "INSERT INTO tblBrukerAnalyser (Signatur, ProveID, Antall) VALUES (' ', '999', 5)")
+            RunScript(box.Nokl2skj, "INSERT INTO tblBrukerAnalyser (Signatur, ProveID, Antall) VALUES (' ', '999', 5)")
             box.Start()
-            Assert.Equal({"101=2", "104=1"}, Sandbox.Rows(box.Nokl2skj, "SELECT ProveID || '=' || Antall FROM tblBrukerAnalyser ORDER BY ProveID"))
+            Assert.Equal({"101=2", "104=1"}, Rows(box.Nokl2skj, "SELECT ProveID || '=' || Antall FROM tblBrukerAnalyser ORDER BY ProveID"))
             Assert.Equal({"0=UKJENT", "101=HbA1c", "104=Natrium", "105=Gammel prøve", "107=Et navn som er lengre enn tret"},
-                         Sandbox.Rows(box.Nokl2skj, "SELECT ProveID || '=' || Navn FROM tblLabTxt ORDER BY ProveID"))
+                         Rows(box.Nokl2skj, "SELECT ProveID || '=' || Navn FROM tblLabTxt ORDER BY ProveID"))
         End Using
     End Sub
 
@@ -77,7 +77,7 @@ Public Class VelgLabTests
             For i As Integer = 0 To names.Length - 1
                 box.AddTest(CStr(200 + i), names(i), Recent)
             Next
-            Sandbox.Run(box.Nokl2skj, "INSERT INTO tblValgGruppeLab (Labgruppe, Signatur, Navn, ProveID) VALUES (7, ' ', 'B-Glukose', '214')")
+            RunScript(box.Nokl2skj, "INSERT INTO tblValgGruppeLab (Labgruppe, Signatur, Navn, ProveID) VALUES (7, ' ', 'B-Glukose', '214')")
             box.Start()
             Assert.Equal({"200=1", "201=3", "202=4", "203=6", "204=7", "205=8", "206=9", "207=10", "208=13", "214=7"}, box.Links())
         End Using

@@ -2,7 +2,6 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports System.Threading
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -60,44 +59,17 @@ Public Class W2convertTests
 
     ''' <summary>Shows Form1 (Form1_Load runs) and clicks a button, answering every message box.</summary>
     Private Sub StartAndClick(Optional button As String = Nothing)
-        Dim answer As New System.Windows.Forms.Timer With {.Interval = 50}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If f.Modal Then
-                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                                            Messages.Add(f.Text & ": " & If(text Is Nothing, "", CStr(text.GetValue(f))))
-                                            f.Close()
-                                        End If
-                                    Next
-                                End Sub
-        answer.Start()
-        Try
-            Form = New W2convert.Form1()
-            Form.Show()
-            Application.DoEvents()
-            If button IsNot Nothing Then Control(Of Button)(button).PerformClick()
-        Finally
-            answer.Stop()
-        End Try
-    End Sub
-
-    ''' <summary>Runs SQL on a SQLite file (made when missing); gives the first column of the last statement's rows.</summary>
-    Private Shared Function Sql(file As String, ParamArray statements As String()) As List(Of String)
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        Dim rows As New List(Of String)
-        Using conn As New SqliteConnection("Data Source=" & file)
-            conn.Open()
-            For Each statement In statements
-                rows.Clear()
-                Using cmd As New SqliteCommand(statement, conn), reader = cmd.ExecuteReader()
-                    While reader.Read()
-                        rows.Add(Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture))
-                    End While
-                End Using
-            Next
+        Using boxes As New MessageBoxes(allDialogs:=True) With {.WithTitles = True}
+            Try
+                Form = New W2convert.Form1()
+                Form.Show()
+                Application.DoEvents()
+                If button IsNot Nothing Then Control(Of Button)(button).PerformClick()
+            Finally
+                Messages.AddRange(boxes.Messages)
+            End Try
         End Using
-        Return rows
-    End Function
+    End Sub
 
     ''' <summary>
     ''' A practice moving from System X to WinMed3: Dormelix.ini, the old and the new NOKL2skj.mdb (the new
@@ -109,21 +81,21 @@ Public Class W2convertTests
         File.WriteAllText(Place("Dormelix.ini"), "[SXserver]" & vbLf & "LocalNOKLUSdir=C:\Dormelix" & vbLf & "ServerDir=" & Place("sx") & vbLf &
                           "DBFIL=sxhost:D:\SystemX\Data\SX.gdb" & vbLf & "[W3server]" & vbLf & "ServerDir=" & Place("w3") & vbLf &
                           "SQLserverName=w3srv" & vbLf & "DatabaseName=WinMedValnevik" & vbLf)
-        Sql(Place("sx", "Dormelix", "Data", "NOKL2skj.mdb"),
-            "CREATE TABLE tblPeldevioDiab (ID INTEGER PRIMARY KEY AUTOINCREMENT, PasID INTEGER, SenterID INTEGER, SkjemaLaget DATETIME, HbA1c DOUBLE, Insulin BIT, Kommentar VARCHAR(250), Fkort VARCHAR(10), GLP1 VARCHAR(10))",
+        RunScript(Place("sx", "Dormelix", "Data", "NOKL2skj.mdb"),
+            "CREATE TABLE tblPeldevioDiab (ID INTEGER PRIMARY KEY AUTOINCREMENT, PasID INTEGER, SenterID INTEGER, SkjemaLaget DATETIME, HbA1c DOUBLE, Insulin BIT, Kommentar VARCHAR(250), Fkort VARCHAR(10), GLP1 VARCHAR(10)); " &
             "INSERT INTO tblPeldevioDiab (PasID, SenterID, SkjemaLaget, HbA1c, Insulin, Kommentar, Fkort, GLP1) VALUES " &
             "(101, 7, '2020-12-31 00:00:00', 5.3, 1, 'Pasientens ''egen'' måling', 'A', NULL), (102, 7, '2021-01-02 00:00:00', 6.1, 0, NULL, NULL, NULL), " &
             "(103, 7, '2021-01-03 00:00:00', 7.0, 0, NULL, NULL, NULL), (NULL, 7, '2021-01-04 00:00:00', 8.0, 0, NULL, NULL, NULL)")
-        Sql(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"),
-            "CREATE TABLE tblPeldevioDiab (ID INTEGER PRIMARY KEY AUTOINCREMENT, PasID VARCHAR(50), SenterID INTEGER, SkjemaLaget DATETIME, HbA1c DOUBLE, Insulin BIT, Kommentar VARCHAR(250))",
+        RunScript(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"),
+            "CREATE TABLE tblPeldevioDiab (ID INTEGER PRIMARY KEY AUTOINCREMENT, PasID VARCHAR(50), SenterID INTEGER, SkjemaLaget DATETIME, HbA1c DOUBLE, Insulin BIT, Kommentar VARCHAR(250)); " &
             "CREATE TABLE tblInnstillinger (Navn VARCHAR(50))")
         If withSystemX Then
-            Sql(Place("servers", "sxhost", "SX.db"),
-                "CREATE TABLE KARTOTEK (ID INTEGER, FDATO DATE, PERSNR VARCHAR(5))",
+            RunScript(Place("servers", "sxhost", "SX.db"),
+                "CREATE TABLE KARTOTEK (ID INTEGER, FDATO DATE, PERSNR VARCHAR(5)); " &
                 "INSERT INTO KARTOTEK VALUES (101, '1972-12-12', '12345'), (102, '1980-01-02', '54321')")
         End If
-        Sql(Place("servers", "w3srv", "WinMedValnevik.db"),
-            "CREATE TABLE Patients (patientId UNIQUEIDENTIFIER, birthDate DATETIME, personalID VARCHAR(5))",
+        RunScript(Place("servers", "w3srv", "WinMedValnevik.db"),
+            "CREATE TABLE Patients (patientId UNIQUEIDENTIFIER, birthDate DATETIME, personalID VARCHAR(5)); " &
             "INSERT INTO Patients VALUES ('" & W3Id & "', '1972-12-12 00:00:00', '12345'), ('0d4e8f3a-5b6c-4d7e-8f90-a1b2c3d4e5f6', '1980-01-03 00:00:00', '54321')")
     End Sub
 
@@ -144,7 +116,7 @@ Public Class W2convertTests
         Assert.Equal("Ferdig! 1 rader er overført til den nye VALNEVIK databasen.", Control(Of Label)("Label1").Text)
         Assert.True(Control(Of Button)("Button1").Enabled)
         Assert.Equal({W3Id & "|2020-12-31 00:00:00|5.3|1|Pasientens 'egen' måling|A|"},
-                     Sql(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"),
+                     Rows(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"),
                          "SELECT PasID || '|' || SkjemaLaget || '|' || HbA1c || '|' || Insulin || '|' || Kommentar || '|' || Fkort || '|' || ifnull(GLP1, '') FROM tblPeldevioDiab"))
     End Sub
 
@@ -155,7 +127,7 @@ Public Class W2convertTests
         Assert.Single(Messages, Function(m) m.StartsWith("VALNEVIK: "))
         Assert.True(Control(Of Button)("Button1").Enabled)
         Assert.False(Control(Of Button)("Button2").Enabled)
-        Assert.Empty(Sql(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"), "SELECT PasID FROM tblPeldevioDiab"))
+        Assert.Empty(Rows(Place("w3", "Dormelix", "Data", "NOKL2skj.mdb"), "SELECT PasID FROM tblPeldevioDiab"))
     End Sub
 
     <Fact>
