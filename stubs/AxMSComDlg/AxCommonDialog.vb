@@ -1,8 +1,8 @@
 ' Stand-in for the common dialog ActiveX control (AxMSComDlg.AxCommonDialog), which is not to be had here:
 ' only its printer dialog, which the report viewer (002) calls late-bound. ShowPrinter shows the Windows
 ' Forms PrintDialog; with CancelError set, Cancel raises error 32755 as the control does. The chosen
-' printer becomes the default printer of this program (PRINTER, which the printing system reads) when
-' PrinterDefault is set, so that what prints next goes to it.
+' printer becomes the default printer of this program (PRINTER, which the printing system reads), as the
+' control's PrinterDefault (True unless set otherwise) makes it, so that what prints next goes to it.
 Imports System.ComponentModel
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
@@ -32,7 +32,6 @@ Namespace AxMSComDlg
 
         Public Property Flags As Integer
         Public Property CancelError As Boolean
-        Public Property PrinterDefault As Boolean = True
         Public Property Copies As Short = 1
         ''' <summary>A Windows device context; there is none here.</summary>
         Public ReadOnly Property hDC As Integer
@@ -42,11 +41,11 @@ Namespace AxMSComDlg
         End Property
 
         ''' <summary>The printer and copies chosen in the last ShowPrinter.</summary>
-        Public ReadOnly Property PrinterSettings As New PrinterSettings()
+        Private ReadOnly chosen As New PrinterSettings()
 
         Public Sub ShowPrinter()
             Using dlg As New PrintDialog()
-                dlg.PrinterSettings = PrinterSettings
+                dlg.PrinterSettings = chosen
                 dlg.PrinterSettings.Copies = Copies
                 dlg.AllowSelection = False
                 dlg.AllowPrintToFile = (Flags And cdlPDHidePrintToFile) = 0
@@ -56,7 +55,7 @@ Namespace AxMSComDlg
                     Return
                 End If
                 Copies = dlg.PrinterSettings.Copies
-                If PrinterDefault AndAlso Not String.IsNullOrEmpty(dlg.PrinterSettings.PrinterName) Then
+                If Not String.IsNullOrEmpty(dlg.PrinterSettings.PrinterName) Then
                     Environment.SetEnvironmentVariable("PRINTER", dlg.PrinterSettings.PrinterName)
                 End If
             End Using

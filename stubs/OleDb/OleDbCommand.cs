@@ -31,8 +31,7 @@ namespace System.Data.OleDb
         protected override DbParameterCollection DbParameterCollection { get { return parameters; } }
         protected override DbTransaction DbTransaction { get; set; }
 
-        public new OleDbParameter CreateParameter() { return new OleDbParameter(); }
-        protected override DbParameter CreateDbParameter() { return CreateParameter(); }
+        protected override DbParameter CreateDbParameter() { return new OleDbParameter(); }
 
         SqliteCommand Prepared()
         {

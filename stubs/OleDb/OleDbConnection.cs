@@ -79,8 +79,7 @@ namespace System.Data.OleDb
             return Inner.BeginTransaction(isolationLevel);
         }
 
-        public new OleDbCommand CreateCommand() { return new OleDbCommand("", this); }
-        protected override DbCommand CreateDbCommand() { return CreateCommand(); }
+        protected override DbCommand CreateDbCommand() { return new OleDbCommand("", this); }
 
         public object Clone() { return new OleDbConnection(connectionString); }
 

@@ -51,7 +51,6 @@ namespace WinSCP
 
         public IEnumerable<TransferEventArgs> Transfers { get { return transfers; } }
         public IEnumerable<Exception> Failures { get { return failures; } }
-        public bool IsSuccess { get { return failures.Count == 0; } }
 
         internal void Add(TransferEventArgs transfer)
         {

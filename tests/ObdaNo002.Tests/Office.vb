@@ -58,10 +58,10 @@ Friend Class Office
         End Get
     End Property
 
-    ''' <summary>The stand-in for the smart card (002_ObdaNo/testcert), put in once and taken away at the end.</summary>
+    ''' <summary>The stand-in for the smart card (stubs/SmartCard/testcert.sh), put in once and taken away at the end.</summary>
     Private Shared Sub InstallCertificate()
         If s_CertDone Then Return
-        Dim script As String = RepoFile("002_ObdaNo", "testcert", "testcert.sh")
+        Dim script As String = RepoFile("stubs", "SmartCard", "testcert.sh")
         RunBash(script, "install")
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() RunBash(script, "remove")
         s_CertDone = True

@@ -3,14 +3,18 @@
 # key usage non-repudiation, with its private key) and puts it in Mono's CurrentUser\My store, its CA among the
 # user's trusted roots. No code passes the program's check; the check finds this certificate.
 #   testcert.sh install [folder]   (folder for the files made; default a temporary one)
-#   testcert.sh remove
+#   testcert.sh remove             (takes away all that install put in: the certificate, its key pair, the CA)
 # Install takes away an earlier test certificate first: with two, the program would ask which to use.
 set -euo pipefail
 mono_dir="${XDG_CONFIG_HOME:-$HOME/.config}/.mono"
 remove() {
   for f in "$mono_dir"/certs/My/*.cer "$mono_dir"/certs/Trust/*.cer; do
     [ -e "$f" ] || continue
-    if openssl x509 -inform DER -in "$f" -noout -issuer 2>/dev/null | grep -q "Buypass Class 3 Test CA"; then rm -f "$f"; fi
+    openssl x509 -inform DER -in "$f" -noout -issuer 2>/dev/null | grep -q "Buypass Class 3 Test CA" || continue
+    # The private key that certmgr -importKey put among Mono's key pairs: the one with the certificate's modulus.
+    modulus=$(openssl x509 -inform DER -in "$f" -noout -modulus | cut -d= -f2 | basenc --base16 -d | base64 -w0)
+    grep -lF "<Modulus>$modulus</Modulus>" "$mono_dir"/keypairs/*.xml 2>/dev/null | xargs -r -d '\n' rm -f || true
+    rm -f "$f"
   done
   for f in "$mono_dir"/new-certs/Trust/*; do
     [ -e "$f" ] || continue
