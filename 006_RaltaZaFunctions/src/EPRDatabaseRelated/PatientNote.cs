@@ -201,11 +201,11 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 string oldPatientID = "";
                 string oldPatientInitials= "";
                 int rowCount = 0;
+                DataRow dr2 = null;
 
                 foreach (DataRow dr in dt.Rows)
                 {
                     DataRow dr1 = PatientNoteTable.NewRow();
-                    DataRow dr2 = PatientNoteTable.NewRow();
 
                     DateTime xDate = new DateTime();
 
@@ -216,7 +216,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     {
                         xDate = (DateTime)dr["xDate"];
                         if (rowCount == 0)
-                            oldDate = xDate;
+                        { oldDate = xDate; oldPatientID = dr["PatientID"].ToString(); }
                         dr1["Date"] = xDate.ToString("yyyyMMdd HH:mm:ss");
                     }
                  
@@ -258,7 +258,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             }
                         }
 
-                        // If there is more than one note at the same time, they are being concatenated
+                        // If there is more than one note at the same time, they are being concatenated into the row of their contact (dr2: the row before)
                         if (EPRsystem == EPRtypes.Infodoc || EPRsystem==EPRtypes.WinMed3)
                         {
                             if (xDate != oldDate || dr["PatientID"].ToString() != oldPatientID || rowCount == dt.Rows.Count - 1)
@@ -272,14 +272,14 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 }
                                 else if (xDate == oldDate && dr["PatientID"].ToString() == oldPatientID && rowCount == dt.Rows.Count - 1)
                                 {
-                                    dr1["Note"] = (oldPatientInitials + "<BR>" + TempString).Replace("<BR><BR>", "<BR>");
+                                    dr1["Note"] = (oldPatientInitials == "" ? TempString : oldPatientInitials + "<BR>" + TempString).Replace("<BR><BR>", "<BR>");
                                     PatientNoteTable.Rows.Add(dr1);
 
                                 }
                                 else
                                 {
-                                    dr1["Note"] = oldPatientInitials.Replace("<BR><BR>", "<BR>");
-                                    PatientNoteTable.Rows.Add(dr1);
+                                    dr2["Note"] = oldPatientInitials.Replace("<BR><BR>", "<BR>");
+                                    PatientNoteTable.Rows.Add(dr2);
                                     oldPatientInitials = "";
                                 }
                             }
@@ -320,7 +320,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                     oldDate = xDate;
                     oldPatientID = dr["PatientID"].ToString();
-                    dr2.ItemArray = dr1.ItemArray;
+                    dr2 = dr1;
                     rowCount += 1;
                 }
 
