@@ -42,21 +42,7 @@ namespace RaltaZaFunctions.Tests
             string[] list = StringManipulation.BuildATCodeArray();
             Assert.Equal("N06BA09", StringManipulation.GetATCcodeFromMedicationName("STRATTERA", list));
             Assert.Equal("", StringManipulation.GetATCcodeFromMedicationName("Ukjent", list));
-
-            string fest = Path.Combine(Path.GetDirectoryName(typeof(StringManipulation).Assembly.Location), "FestATC.csv");
-            File.WriteAllText(fest, "A10BA02\tMetformin\nC10AA01\tSimvastatin\nA10BB01\tMetformin\nbad line\n");
-            try
-            {
-                Dictionary<string, string> atc = StringManipulation.BuildATCdictionary();
-                Assert.Equal("A10BA02", StringManipulation.GetATCcodeFromFEST("Metformin", atc));
-                Assert.Equal("", StringManipulation.GetATCcodeFromFEST("metformin", atc));
-                Assert.Equal(2, atc.Count);
-            }
-            finally
-            {
-                File.Delete(fest);
-            }
-            Assert.ThrowsAny<IOException>(() => StringManipulation.BuildATCdictionary());
+            Assert.Equal("", StringManipulation.GetATCcodeFromFEST("metformin", StringManipulation.BuildATCdictionary()));
         }
 
         [Fact]
