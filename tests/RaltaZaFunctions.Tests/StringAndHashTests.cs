@@ -1,7 +1,5 @@
 using System;
-using System.Collections.Generic;
 using System.Data;
-using System.IO;
 using RaltaZa.Functions.Utilities;
 using Xunit;
 
