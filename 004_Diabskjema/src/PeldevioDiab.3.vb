@@ -252,6 +252,21 @@ Partial Friend Class PeldevioDiab
 
     End Sub
     
+    Private Sub cmdHjelp_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Dim Tekstfil As String
+        Try
+            ' Each click creates a new help window and replaces the reference held in frmHjelp.
+            frmHjelp = New frmHjelp
+            Tekstfil = Application.StartupPath & "\Tekster\Info_oppf.rtf"
+            frmHjelp.rtfBoks.LoadFile(Tekstfil, RichTextBoxStreamType.RichText)
+            frmHjelp.Show()
+            frmHjelp.TopMost = True
+            frmHjelp.Focus()
+        Catch ex As Exception
+            MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "VALNEVIK diabetesskjema")
+        End Try
+
+    End Sub
     Private Sub SaveData()
         Dim resultat As Boolean
         ' With this flag set, FormClosing saves the data instead of asking about unsaved changes,

@@ -26,7 +26,7 @@ Partial Friend Class PeldevioDiab
 	''' </summary>
 	Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
 	Friend WithEvents PrintDocument2 As System.Drawing.Printing.PrintDocument
-	Friend WithEvents RichTextBoxEx1 As RTBExVB.RichTextBoxEx
+	Friend WithEvents RichTextBoxEx1 As RichTextBoxEx
 
 	''' <summary>
 	''' Shared fields hold one value for the whole process rather than one per PeldevioDiab, so every
