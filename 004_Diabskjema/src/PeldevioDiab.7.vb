@@ -241,6 +241,9 @@ Partial Friend Class PeldevioDiab
         If strControl = "lblEtnisk" Then
             ' With chkFastMed checked, the lblKost block is skipped and entry goes on at
             ' lblHjerte.
+            ' The move above (altList_Leave focuses the form's new active control) may already have
+            ' opened that field's list: a second activation of the same label would close it.
+            CurrentControl = lblX
             If chkFastMed.CheckState = CheckState.Checked Then
                 lblHjerte.Focus()
             Else

@@ -63,6 +63,21 @@ Public Class FormJobsTests
     End Sub
 
     <Fact>
+    Public Sub LastPickOfSectionC_OpensTheNextFieldsList_WithFixedMedicinesOffAndOn()
+        Dim f = Open()
+        ' The pointer rests off the form, so no list opens or moves under it.
+        Cursor.Position = Point.Empty
+        f.chkFastMed.Checked = False
+        Answer(f, f.lblEtnisk, "vet ikke")
+        Assert.Equal("lblKost", ctrControl.Name)
+        Assert.True(f.altList.Visible)
+        f.chkFastMed.Checked = True
+        Answer(f, f.lblEtnisk, "annen")
+        Assert.Equal("lblHjerte", ctrControl.Name)
+        Assert.True(f.altList.Visible)
+    End Sub
+
+    <Fact>
     Public Sub TypedValues_AreCheckedAsTyped_BmiComputedAndTheDateStamped()
         Dim f = Open()
         Key(f, Keys.Escape)
