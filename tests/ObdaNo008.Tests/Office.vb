@@ -71,10 +71,8 @@ Friend Module Office
         Using z As New ZipFile(zipFile)
             z.Password = "ZIP_PASSWORD_PLACEHOLDER"
             For Each e As ZipEntry In z
-                ' Mono's FileOpen/PrintLine write UTF-8 whatever the declaration says (the README tells of it).
-                Using r As New StreamReader(z.GetInputStream(e), Text.Encoding.UTF8)
-                    docs(e.Name) = XDocument.Parse(r.ReadToEnd())
-                End Using
+                ' Read in the encoding the file declares (ISO-8859-1).
+                docs(e.Name) = XDocument.Load(z.GetInputStream(e))
             Next
         End Using
         Return docs

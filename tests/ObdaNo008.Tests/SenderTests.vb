@@ -40,6 +40,7 @@ Public Class SenderJobTests
             Dim docs = ReadZip(zipFile)
             Assert.Equal({"XMLDA_.xml", "XMLDD_.xml", "XMLDF_.xml", "XMLDK_.xml", "XMLDL_.xml"}, docs.Keys.OrderBy(Function(k) k).ToArray())
             Assert.Equal("140360" & "12345", CStr(docs("XMLDK_.xml").Descendants("konsultasjon").Single().Attribute("pasientid")))
+            Assert.Single(docs("XMLDD_.xml").Descendants("kjønn"))
             Assert.Equal(Now.Date, CDate(Sandbox.Query(box.Nokl2skj, "SELECT DatoRapp FROM tblAarsRapp")).Date)
             Assert.True(File.Exists(Path.Combine(box.DataDir, "Lager", zipName)))
             Assert.Empty(Directory.GetFiles(box.DataDir, "XMLD*"))
