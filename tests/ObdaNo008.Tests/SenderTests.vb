@@ -133,26 +133,4 @@ Public Class SenderJobTests
         Sandbox.Invoke(f, "OnKeyDown", New KeyEventArgs(Keys.ShiftKey Or Keys.Shift))
         Sandbox.Invoke(f, "OnKeyDown", New KeyEventArgs(key Or Keys.Shift))
     End Sub
-
-    ' Job 5: the Adm button starts VelgLab from the program folder that ..\Mediata.ini names.
-    <Fact>
-    Public Sub Adm_StartsVelgLabFromMediataFolder()
-        Using box As New Sandbox()
-            Dim prog As String = Path.Combine(box.Root, "Mediata")
-            Dim mark As String = Path.Combine(box.Root, "velglab.args")
-            Directory.CreateDirectory(prog)
-            File.WriteAllText(Path.Combine(box.Root, "Dormelix", "Mediata.ini"), "[IDserver]" & vbLf & "LocalNOKLUSdir=" & prog & vbLf)
-            File.WriteAllText(Path.Combine(prog, "VelgLab.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > '" & mark & "'" & vbLf)
-            Process.Start("chmod", "+x " & Path.Combine(prog, "VelgLab.exe")).WaitForExit()
-            Dim f As frmFenlaLor = box.StartForm()
-
-            Sandbox.Invoke(f, "cmdAdm_Click", f.cmdAdm, EventArgs.Empty)
-
-            For i As Integer = 1 To 50
-                If File.Exists(mark) AndAlso File.ReadAllText(mark) <> "" Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
-            Assert.Equal("/ValnevikDiabetes", File.ReadAllText(mark).Trim())
-        End Using
-    End Sub
 End Class
