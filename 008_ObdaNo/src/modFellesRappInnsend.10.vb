@@ -480,7 +480,7 @@ Partial Module modFellesRappInnsend
 
     End Function
 
-    Public Function SX_BrukerNR(ByVal IBrSign As String) As String
+    Public Function SX_BrukerNR(ByVal IBrSign As String, Optional ByVal UtenDollar As Boolean = False) As String
         'IB returnerer textstreng av type ",kode,kode,"
 
         'Denne er like som i SQLServerRapp.  Finner brukerkoden basert på initialene.
@@ -521,8 +521,9 @@ Partial Module modFellesRappInnsend
                     Init = UCase(SjkTxt(IBkomm("INIT")))
                     Nr = 0
                     ' IBrSign is compared exactly to the upper-cased INIT, so it must be given in
-                    ' upper case.
-                    If Init = IBrSign Then Nr = SjkNum(IBkomm("USERID"))
+                    ' upper case. With UtenDollar, INIT is compared with "$" removed and trimmed, as
+                    ' SXHentDiagnose and HentPasNavnFdato do.
+                    If If(UtenDollar, Init.Replace("$", "").Trim, Init) = IBrSign Then Nr = SjkNum(IBkomm("USERID"))
                     If Nr <> 0 Then strKoder = strKoder & Nr & ","
                 Catch
                     'Gjør ingenting.  Hopper bare over rader med uforståelige verdier i de aktuelle feltene.

@@ -239,7 +239,7 @@ Partial Module modFellesRappInnsend
             FinnesSign = True
             Exit Function
         End If
-        If InterbaseAdr <> "" Then Return SX_BrukerNR(BrSign) <> " "
+        If InterbaseAdr <> "" Then Return SX_BrukerNR(BrSign, True) <> " "
         Dim Msg As String
         Dim EndreDatabasenavn, OKknapp, Tomdatabase, FinnesFilen As Boolean
         Dim Params As String, recParams As DAO.Recordset, tdfParams As DAO.TableDef

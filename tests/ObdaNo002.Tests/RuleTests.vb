@@ -32,6 +32,16 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ListPatients_OfADoctorWhoseInitialsEndInDollar_AreFoundByTheInitialsWithoutIt()
+        Using o As New Office()
+            o.User(20, "DEF$")
+            o.Patient(1, 20, "Nordmann", "Ola", #6/15/1950#, "M")
+            o.Diagnosis(1, Today.AddMonths(-3), "T90", 20)
+            Assert.Equal({"NORDMANN, OLA"}, Names(o.Report(o.Start(), "DEF", 1), 2))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FormsTable_TakesThePeriod_AndTheSignaturesOwnListOrSignedForms()
         Using o As New Office()
             ' Doctor 1's INIT carries a "$"; ABC signs in as user 5.
