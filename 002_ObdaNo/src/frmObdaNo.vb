@@ -222,6 +222,7 @@ Friend Class frmObdaNo
                     MsgBox(SignMeld, , "Ukjent signatur")
                     cmdVisRapport.Enabled = True
                     txtSign.Focus()
+                    System.IO.File.Delete(strRappDBNavn)
                     Exit Sub
                 End If
                 Me.Cursor = System.Windows.Forms.Cursors.AppStarting

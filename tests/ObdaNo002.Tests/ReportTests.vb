@@ -66,6 +66,7 @@ Public Class ReportTests
             o.Messages.Clear()
             Assert.Null(o.Report(f, "QQ", 1))
             Assert.Equal({"Finner ikke signaturen QQ" & vbCrLf & "i databasen. Tast OK og prøv igjen!"}, o.Messages)
+            Assert.False(File.Exists(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Dormelix", "MDR_QQ.mdb")))
         End Using
     End Sub
 
