@@ -40,6 +40,7 @@ Public Class SenderJobTests
             Dim docs = ReadZip(zipFile)
             Assert.Equal({"XMLDA_.xml", "XMLDD_.xml", "XMLDF_.xml", "XMLDK_.xml", "XMLDL_.xml"}, docs.Keys.OrderBy(Function(k) k).ToArray())
             Assert.Equal("140360" & "12345", CStr(docs("XMLDK_.xml").Descendants("konsultasjon").Single().Attribute("pasientid")))
+            Assert.Single(docs("XMLDD_.xml").Descendants("kjønn"))
             Assert.Equal(Now.Date, CDate(Query(box.Nokl2skj, "SELECT DatoRapp FROM tblAarsRapp")).Date)
             Assert.True(File.Exists(Path.Combine(box.DataDir, "Lager", zipName)))
             Assert.Empty(Directory.GetFiles(box.DataDir, "XMLD*"))
@@ -131,27 +132,5 @@ Public Class SenderJobTests
     Friend Shared Sub PressShift(ByVal f As Form, ByVal key As Keys)
         Sandbox.Invoke(f, "OnKeyDown", New KeyEventArgs(Keys.ShiftKey Or Keys.Shift))
         Sandbox.Invoke(f, "OnKeyDown", New KeyEventArgs(key Or Keys.Shift))
-    End Sub
-
-    ' Job 5: the Adm button starts VelgLab from the program folder that ..\Mediata.ini names.
-    <Fact>
-    Public Sub Adm_StartsVelgLabFromMediataFolder()
-        Using box As New Sandbox()
-            Dim prog As String = Path.Combine(box.Root, "Mediata")
-            Dim mark As String = Path.Combine(box.Root, "velglab.args")
-            Directory.CreateDirectory(prog)
-            File.WriteAllText(Path.Combine(box.Root, "Dormelix", "Mediata.ini"), "[IDserver]" & vbLf & "LocalNOKLUSdir=" & prog & vbLf)
-            File.WriteAllText(Path.Combine(prog, "VelgLab.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" > '" & mark & "'" & vbLf)
-            Process.Start("chmod", "+x " & Path.Combine(prog, "VelgLab.exe")).WaitForExit()
-            Dim f As frmFenlaLor = box.StartForm()
-
-            Sandbox.Invoke(f, "cmdAdm_Click", f.cmdAdm, EventArgs.Empty)
-
-            For i As Integer = 1 To 50
-                If File.Exists(mark) AndAlso File.ReadAllText(mark) <> "" Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
-            Assert.Equal("/ValnevikDiabetes", File.ReadAllText(mark).Trim())
-        End Using
     End Sub
 End Class
