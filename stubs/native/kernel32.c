@@ -88,7 +88,7 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     char path[MAXLINE], line[MAXLINE];
     const char *value = def ? def : "";
     char found[MAXLINE];
-    int in = 0;
+    int in = 0, chars = 0;
     size_t len;
     FILE *f;
     if (!ret || size <= 0) return 0;
@@ -114,7 +114,9 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     if ((int)len > size - 1) len = size - 1;
     memcpy(ret, value, len);
     ret[len] = 0;
-    return (int)len;
+    /* the characters copied, as the caller counts them (UTF-8 continuation bytes are no characters) */
+    for (value = ret; *value; value++) chars += ((unsigned char)*value & 0xC0) != 0x80;
+    return chars;
 }
 
 /* value NULL deletes the key, key NULL the whole section */

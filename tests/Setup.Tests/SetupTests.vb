@@ -33,7 +33,7 @@ Public Class SetupJobTests
     <Fact>
     Public Sub SetupMenu_ChooseSystemAndContinue_ConfiguresAndCloses()
         Using box As New Sandbox()
-            File.WriteAllText(box.DormelixIni, "[W3server]" & vbLf & "SQLserverName=w3srv" & vbLf & "DatabaseName=W3DB" & vbLf)
+            File.WriteAllText(box.DormelixIni, "[W3server]" & vbLf & "SQLserverName=LEGEKONTOR-ÅS" & vbLf & "DatabaseName=W3DB" & vbLf)
             Dim started As String = box.AddProgram("CGM\NOKklnt.exe")
             Dim menu As New Setup.SetupMenu()
             menu.Show()
@@ -52,7 +52,7 @@ Public Class SetupJobTests
             menu.Button1.PerformClick()
 
             Assert.True(menu.IsDisposed OrElse Not menu.Visible)
-            Assert.Equal("\\w3srv\DormelixData", New IniFile("Dormelix.ini").GetString("W3server", "ServerDir", ""))
+            Assert.Equal("\\LEGEKONTOR-ÅS\DormelixData", New IniFile("Dormelix.ini").GetString("W3server", "ServerDir", ""))
             Assert.True(Sandbox.WaitFor(started))
         End Using
     End Sub
