@@ -3,7 +3,8 @@
 //   Jet/ACE (Provider=Microsoft.Jet.OLEDB...;Data Source=x.mdb): the file x.mdb itself, a SQLite database.
 //   Any other provider (SQLOLEDB, Lcpi.IBPROVIDER, VFPOLEDB, ...): $OLEDB_SERVER_DIR/<server>/<catalog>.db,
 //   where <server> is the Data Source (the host before ':' for InterBase's host:path, "local" for a plain
-//   path) and <catalog> the Initial Catalog (else the file or folder name of the path, without extension).
+//   path; SQL Server's named instance SRV\INSTANCE is the folder SRV/INSTANCE) and <catalog> the Initial
+//   Catalog (else the file or folder name of the path, without extension).
 //   Files <catalog>.<schema>.db beside it are attached as <schema> (IDSYS.TABLE).
 // User names, passwords and integrated security are not checked. A missing file fails Open, as a missing
 // server or .mdb does.
@@ -107,10 +108,10 @@ namespace System.Data.OleDb
             string server = source, path = "";
             var hostPath = Text.RegularExpressions.Regex.Match(source, @"^([^:\\/]{2,}):(.+)$");
             if (hostPath.Success) { server = hostPath.Groups[1].Value; path = hostPath.Groups[2].Value; }
-            else if (source.IndexOfAny(new[] { '\\', '/', ':' }) >= 0 || dialect == SqlDialect.Kind.FoxPro) { server = "local"; path = source; }
+            else if (dialect != SqlDialect.Kind.SqlServer && source.IndexOfAny(new[] { '\\', '/', ':' }) >= 0 || dialect == SqlDialect.Kind.FoxPro) { server = "local"; path = source; }
             if (string.IsNullOrEmpty(catalog))
                 catalog = Path.GetFileNameWithoutExtension(path.Replace('\\', '/').TrimEnd('/'));
-            var dir = Path.Combine(ServerDir(), server.Replace('\\', '_').Replace('/', '_'));
+            var dir = Path.Combine(ServerDir(), server.Replace('\\', '/'));
             var file = Path.Combine(dir, catalog + ".db");
             if (Directory.Exists(dir))
                 attach = Directory.GetFiles(dir, catalog + ".*.db");

@@ -8,8 +8,9 @@ Imports Xunit
 
 ''' <summary>
 ''' One office for one test: the Windows folder with Dormelix.ini, ServerDir\Dormelix\Data\Nokl2skj.mdb made from
-''' the schema the suite ships, the record system's SQL Server database (servers\SRV1\W3DB.db, read through the
-''' OLE DB stand-in) holding the office's lab tests, and the message boxes the program shows, closed and recorded.
+''' the schema the suite ships, the record system's SQL Server database (the instance SRV1\SQLEXPRESS:
+''' servers\SRV1\SQLEXPRESS\W3DB.db, read through the OLE DB stand-in) holding the office's lab tests, and the
+''' message boxes the program shows, closed and recorded.
 ''' </summary>
 Friend Class Sandbox
     Inherits MessageBoxes
@@ -20,13 +21,13 @@ Friend Class Sandbox
         Dim winDir As String = Path.Combine(Root, "win")
         Directory.CreateDirectory(winDir)
         Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Data"))
-        Directory.CreateDirectory(Path.Combine(Root, "servers", "SRV1"))
+        Directory.CreateDirectory(Path.Combine(Root, "servers", "SRV1", "SQLEXPRESS"))
         Directory.CreateDirectory(Path.Combine(Root, "Dormelix", "Bin"))
         Environment.CurrentDirectory = Path.Combine(Root, "Dormelix", "Bin")
         Environment.SetEnvironmentVariable("WINDIR", winDir)
         Environment.SetEnvironmentVariable("OLEDB_SERVER_DIR", Path.Combine(Root, "servers"))
         File.WriteAllText(Path.Combine(winDir, "Dormelix.ini"),
-            "[W3server]" & vbLf & "ServerDir=" & Root & vbLf & "SQLserverName=SRV1" & vbLf & "DatabaseName=W3DB" & vbLf)
+            "[W3server]" & vbLf & "ServerDir=" & Root & vbLf & "SQLserverName=SRV1\SQLEXPRESS" & vbLf & "DatabaseName=W3DB" & vbLf)
         modAFAdm.DormelixIniPath = "Dormelix.ini"
         modVelgLab.LabGr = 0
         Run(Nokl2skj, Script("Data/Nokl2skj.sql"))
@@ -41,7 +42,7 @@ Friend Class Sandbox
 
     Public ReadOnly Property Server As String
         Get
-            Return Path.Combine(Root, "servers", "SRV1", "W3DB.db")
+            Return Path.Combine(Root, "servers", "SRV1", "SQLEXPRESS", "W3DB.db")
         End Get
     End Property
 
