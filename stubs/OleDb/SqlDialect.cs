@@ -77,6 +77,9 @@ namespace System.Data.OleDb
             Func<string, string> keep = lit => { lits.Add(lit); return Open + (lits.Count - 1).ToString() + Shut; };
             var text = new StringBuilder();
             bool jetLike = kind == Kind.Jet || kind == Kind.FoxPro || kind == Kind.Dao;
+            // Jet and SQL Server compare and sort text without regard to case: literals, parameters and sort terms
+            // take that collation (not in a table's definition, which the sqlite3 tool then could not read)
+            var collate = (kind == Kind.Jet || kind == Kind.Dao || kind == Kind.SqlServer) && !Regex.IsMatch(sql, @"^\s*(CREATE|ALTER)\b", RegexOptions.IgnoreCase) ? " COLLATE OLEDB_NOCASE" : "";
             for (int i = 0; i < sql.Length; i++)
             {
                 char ch = sql[i];
@@ -108,7 +111,7 @@ namespace System.Data.OleDb
                         str = DateText(dJet);
                     if (kind == Kind.Dao && Regex.IsMatch(text.ToString(), @"\bLIKE\s*$", RegexOptions.IgnoreCase))
                         str = str.Replace('*', '%').Replace('?', '_'); // DAO's Jet wildcards
-                    text.Append(keep("'" + str.Replace("'", "''") + "'"));
+                    text.Append(keep("'" + str.Replace("'", "''") + "'" + collate));
                     i = j;
                 }
                 else if (ch == '#' && (kind == Kind.Jet || kind == Kind.Dao) && sql.IndexOf('#', i + 1) > i)
@@ -124,7 +127,7 @@ namespace System.Data.OleDb
                     i = j;
                 }
                 else if (ch == '?')
-                    text.Append(nextParam());
+                    text.Append(nextParam() + collate);
                 else if (ch == '[')
                 {
                     int j = sql.IndexOf(']', i);
@@ -160,6 +163,7 @@ namespace System.Data.OleDb
             if (alter.Success) // Jet adds several columns in one ALTER TABLE t ADD a T, b T; SQLite one a statement
                 s = string.Join(" ", Regex.Split(alter.Groups[2].Value, @",(?![^(]*\))").Select(c => "ALTER TABLE " + alter.Groups[1].Value + " ADD COLUMN " + c.Trim() + ";"));
             s = TopToLimit(s);
+            if (collate.Length > 0) s = CollateTerms(s, collate);
             return Regex.Replace(s, Open + @"(\d+)" + Shut, m => lits[int.Parse(m.Groups[1].Value)]);
         }
 
@@ -180,6 +184,29 @@ namespace System.Data.OleDb
                 var limit = m.Groups[3].Success ? "" : " LIMIT " + m.Groups[2].Value;
                 s = s.Substring(0, m.Index) + "SELECT" + m.Groups[1].Value + " " + s.Substring(m.Index + m.Length, end - m.Index - m.Length).TrimEnd() + limit + (end < s.Length && s[end] == ')' ? "" : " ") + s.Substring(end);
             }
+            return s;
+        }
+
+        /// <summary>Each term of ORDER BY and GROUP BY with the given COLLATE, before its ASC or DESC.</summary>
+        static string CollateTerms(string s, string collate)
+        {
+            var by = new Regex(@"\b(ORDER|GROUP)\s+BY\s", RegexOptions.IgnoreCase);
+            var stop = new Regex(@"\G\s*(\b(HAVING|ORDER|LIMIT|UNION|EXCEPT|INTERSECT)\b|[);]|$)", RegexOptions.IgnoreCase);
+            for (var m = by.Match(s); m.Success; m = by.Match(s, m.Index + m.Length))
+                for (int i = m.Index + m.Length, start = i, depth = 0; i <= s.Length; i++)
+                {
+                    bool end = depth == 0 && stop.Match(s, i).Success;
+                    if (end || depth == 0 && s[i] == ',')
+                    {
+                        var term = Regex.Replace(s.Substring(start, i - start), @"^(.*?)(\s+(ASC|DESC))?\s*$", "$1" + collate + "$2", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+                        s = s.Substring(0, start) + term + s.Substring(i);
+                        if (end) break;
+                        i = start + term.Length;
+                        start = i + 1;
+                    }
+                    else if (s[i] == '(') depth++;
+                    else if (s[i] == ')') depth--;
+                }
             return s;
         }
 
@@ -216,6 +243,9 @@ namespace System.Data.OleDb
 
         [SqliteFunction(Name = "NOW", Arguments = 0, FuncType = FunctionType.Scalar)]
         class NowFn : SqliteFunction { public override object Invoke(object[] a) { return DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture); } }
+
+        [SqliteFunction(Name = "OLEDB_NOCASE", FuncType = FunctionType.Collation)]
+        class NoCaseCollation : SqliteFunction { public override int Compare(string x, string y) { return string.Compare(x, y, CultureInfo.GetCultureInfo("nb-NO"), CompareOptions.IgnoreCase); } }
 
         [SqliteFunction(Name = "OLEDB_ISNULL", Arguments = -1, FuncType = FunctionType.Scalar)]
         class IsNullFn : SqliteFunction { public override object Invoke(object[] a) { return a.Length == 1 ? (object)(Null(a[0]) ? 1 : 0) : Null(a[0]) ? a[1] : a[0]; } }

@@ -59,8 +59,9 @@ Public Class VelgLabTests
         Using box As New Sandbox()
             box.AddTest("104", "Natrium", Recent)
             box.AddTest("101", "HbA1c", Recent, Recent)
+            box.AddTest("102", "HDL-kolesterol", Recent)
             Dim f As frmVelgLab = box.Start()
-            Assert.Equal({"HbA1c" & vbTab & "(2)", "Natrium" & vbTab & "(1)"}, Shown(f.lstLabTxt))
+            Assert.Equal({"HbA1c" & vbTab & "(2)", "HDL-kolesterol" & vbTab & "(1)", "Natrium" & vbTab & "(1)"}, Shown(f.lstLabTxt))
             Assert.Equal({"HbA1c 1", "Kolesterol 4", "HDL-kolesterol 3", "LDL-kolesterol 10", "Triglyserider 7", "Kreatinin 6",
                           "U-albumin/kreatinin-ratio 13", "Vekt 8", "Høyde 9"},
                          f.lstLabGr.Items.Cast(Of String).Select(Function(s) String.Join(" ", s.Split({" "c}, StringSplitOptions.RemoveEmptyEntries))))
