@@ -12,6 +12,7 @@ namespace System.Data.OleDb
         readonly SqliteCommand cmd;
 
         readonly Collections.Generic.HashSet<string> dateColumns;
+        DataTable schema; // built once for the current result: callers ask for it column by column, row by row
 
         internal OleDbDataReader(SqliteDataReader reader, SqliteCommand command) { r = reader; cmd = command; dateColumns = DateColumns(command.CommandText); }
 
@@ -39,10 +40,11 @@ namespace System.Data.OleDb
         public override bool IsClosed { get { return r.IsClosed; } }
         public override int RecordsAffected { get { return r.RecordsAffected; } }
         public override bool Read() { return r.Read(); }
-        public override bool NextResult() { return r.NextResult(); }
+        public override bool NextResult() { schema = null; return r.NextResult(); }
         public override void Close() { r.Close(); cmd.Dispose(); }
         public override DataTable GetSchemaTable()
         {
+            if (schema != null) return schema;
             // in OLE DB's column order, as callers read it by index (001: Rows(i)(0) = ColumnName, Rows(i)(5) = DataType)
             var t = r.GetSchemaTable();
             foreach (DataRow row in t.Rows)
@@ -50,7 +52,7 @@ namespace System.Data.OleDb
             string[] order = { "ColumnName", "ColumnOrdinal", "ColumnSize", "NumericPrecision", "NumericScale", "DataType", "ProviderType" };
             for (int i = 0; i < order.Length; i++)
                 if (t.Columns.Contains(order[i])) t.Columns[order[i]].SetOrdinal(i);
-            return t;
+            return schema = t;
         }
         public override IEnumerator GetEnumerator() { return new DbEnumerator(this, false); }
 
