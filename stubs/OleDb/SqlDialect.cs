@@ -75,6 +75,8 @@ namespace System.Data.OleDb
         {
             var lits = new List<string>();
             Func<string, string> keep = lit => { lits.Add(lit); return Open + (lits.Count - 1).ToString() + Shut; };
+            var dates = new HashSet<int>(); // the literals read as dates
+            Func<DateTime, string> date = d => { dates.Add(lits.Count); return DateText(d); };
             var text = new StringBuilder();
             bool jetLike = kind == Kind.Jet || kind == Kind.FoxPro || kind == Kind.Dao;
             for (int i = 0; i < sql.Length; i++)
@@ -90,22 +92,26 @@ namespace System.Data.OleDb
                         lit.Append(sql[j]);
                     }
                     var str = lit.ToString();
-                    DateTime d8; // SQL Server reads 'yyyyMMdd[ HH:mm:ss]' as a date: compare it as the stored date text
+                    DateTime d8; // SQL Server reads 'yyyyMMdd[ HH:mm:ss]' as a date
                     if (kind == Kind.SqlServer && Regex.IsMatch(str, @"^\d{8}( \d\d:\d\d(:\d\d)?)?$") && DateTime.TryParseExact(str,
                         new[] { "yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out d8))
-                        str = DateText(d8);
+                        str = date(d8);
                     DateTime dMdy; // ... and, with its default (us_english) date order, 'MM/dd/yyyy' too
                     if (kind == Kind.SqlServer && Regex.IsMatch(str, @"^\d{1,2}/\d{1,2}/\d{4}$") && DateTime.TryParseExact(str,
                         "M/d/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out dMdy))
-                        str = DateText(dMdy);
-                    DateTime dIb; // InterBase reads 'dd.MM.yyyy' as a date: compare it as the stored date text
+                        str = date(dMdy);
+                    DateTime dIb; // InterBase reads 'dd.MM.yyyy' as a date
                     if (kind == Kind.InterBase && Regex.IsMatch(str, @"^\d{1,2}\.\d{1,2}\.\d{4}$") && DateTime.TryParseExact(str,
                         "d.M.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out dIb))
-                        str = DateText(dIb);
+                        str = date(dIb);
+                    DateTime dIso; // both read 'yyyy-MM-dd[ HH:mm[:ss]]' as a date as well
+                    if ((kind == Kind.SqlServer || kind == Kind.InterBase) && Regex.IsMatch(str, @"^\d{4}-\d\d-\d\d( \d\d:\d\d(:\d\d)?)?$") && DateTime.TryParseExact(str,
+                        new[] { "yyyy-MM-dd", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out dIso))
+                        str = date(dIso);
                     DateTime dJet; // Jet reads 'yyyy/MM/dd' (001's insert of a form) into a date column as that date
                     if (kind == Kind.Jet && Regex.IsMatch(str, @"^\d{4}/\d{1,2}/\d{1,2}$") && DateTime.TryParseExact(str,
                         "yyyy/M/d", CultureInfo.InvariantCulture, DateTimeStyles.None, out dJet))
-                        str = DateText(dJet);
+                        str = date(dJet);
                     if (kind == Kind.Dao && Regex.IsMatch(text.ToString(), @"\bLIKE\s*$", RegexOptions.IgnoreCase))
                         str = str.Replace('*', '%').Replace('?', '_'); // DAO's Jet wildcards
                     text.Append(keep("'" + str.Replace("'", "''") + "'"));
@@ -114,13 +120,13 @@ namespace System.Data.OleDb
                 else if (ch == '#' && (kind == Kind.Jet || kind == Kind.Dao) && sql.IndexOf('#', i + 1) > i)
                 {
                     int j = sql.IndexOf('#', i + 1);
-                    text.Append(keep("'" + DateText(JetDate(sql.Substring(i + 1, j - i - 1))) + "'"));
+                    text.Append(keep("'" + date(JetDate(sql.Substring(i + 1, j - i - 1))) + "'"));
                     i = j;
                 }
                 else if (ch == '{' && kind == Kind.FoxPro && sql.IndexOf('}', i + 1) > i)
                 {
                     int j = sql.IndexOf('}', i + 1);
-                    text.Append(keep("'" + DateText(JetDate(sql.Substring(i + 1, j - i - 1).TrimStart('^'))) + "'"));
+                    text.Append(keep("'" + date(JetDate(sql.Substring(i + 1, j - i - 1).TrimStart('^'))) + "'"));
                     i = j;
                 }
                 else if (ch == '?')
@@ -159,6 +165,9 @@ namespace System.Data.OleDb
             var alter = kind == Kind.Jet ? Regex.Match(s, @"^\s*ALTER\s+TABLE\s+(\S+)\s+ADD\s+(?:COLUMN\s+)?(.*?)[\s;]*$", I | RegexOptions.Singleline) : Match.Empty;
             if (alter.Success) // Jet adds several columns in one ALTER TABLE t ADD a T, b T; SQLite one a statement
                 s = string.Join(" ", Regex.Split(alter.Groups[2].Value, @",(?![^(]*\))").Select(c => "ALTER TABLE " + alter.Groups[1].Value + " ADD COLUMN " + c.Trim() + ";"));
+            if (dates.Count > 0) // a column compared with a date compares as a date, however its rows' dates were written
+                s = Regex.Replace(s, @"(?<=\b(?:WHERE|AND|OR|ON|HAVING|WHEN|NOT)\s+|\(\s*)((?:\w+|" + lit1 + @")(?:\.(?:\w+|" + lit1 + @"))*)(\s*(?:[<>]=?|<>|=|\bBETWEEN\b)\s*" + Open + @"(\d+)" + Shut + ")",
+                    m => dates.Contains(int.Parse(m.Groups[3].Value)) ? "OLEDB_DATE(" + m.Groups[1].Value + ")" + m.Groups[2].Value : m.Value, I);
             s = TopToLimit(s);
             return Regex.Replace(s, Open + @"(\d+)" + Shut, m => lits[int.Parse(m.Groups[1].Value)]);
         }
@@ -216,6 +225,9 @@ namespace System.Data.OleDb
 
         [SqliteFunction(Name = "NOW", Arguments = 0, FuncType = FunctionType.Scalar)]
         class NowFn : SqliteFunction { public override object Invoke(object[] a) { return DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture); } }
+
+        [SqliteFunction(Name = "OLEDB_DATE", Arguments = 1, FuncType = FunctionType.Scalar)]
+        class DateFn : SqliteFunction { public override object Invoke(object[] a) { try { return Null(a[0]) ? a[0] : DateText(ToDate(a[0])); } catch (FormatException) { return a[0]; } } }
 
         [SqliteFunction(Name = "OLEDB_ISNULL", Arguments = -1, FuncType = FunctionType.Scalar)]
         class IsNullFn : SqliteFunction { public override object Invoke(object[] a) { return a.Length == 1 ? (object)(Null(a[0]) ? 1 : 0) : Null(a[0]) ? a[1] : a[0]; } }

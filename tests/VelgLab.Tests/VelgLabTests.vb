@@ -33,7 +33,7 @@ Public Class VelgLabTests
         Using box As New Sandbox()
             box.AddTest("101", "HbA1c", Recent, Today.AddYears(-1))
             box.AddTest("104", "Natrium", Recent)
-            box.AddTest("105", "Gammel prøve", Today.AddYears(-3))
+            box.AddTest("105", "Gammel prøve", Today.AddYears(-3), Today.AddYears(-2).AddDays(-1))
             box.AddTest("107", "Et navn som er lengre enn tretti tegn")
             Sandbox.Run(box.Nokl2skj, "INSERT INTO tblBrukerAnalyser (Signatur, ProveID, Antall) VALUES (' ', '999', 5)")
             box.Start()

@@ -124,7 +124,7 @@ Public Class W2convertTests
         End If
         Sql(Place("servers", "w3srv", "WinMedValnevik.db"),
             "CREATE TABLE Patients (patientId UNIQUEIDENTIFIER, birthDate DATETIME, personalID VARCHAR(5))",
-            "INSERT INTO Patients VALUES ('" & W3Id & "', '1972-12-12 00:00:00', '12345'), ('0d4e8f3a-5b6c-4d7e-8f90-a1b2c3d4e5f6', '1980-01-03 00:00:00', '54321')")
+            "INSERT INTO Patients VALUES ('" & W3Id & "', '1972-12-12', '12345'), ('0d4e8f3a-5b6c-4d7e-8f90-a1b2c3d4e5f6', '1980-01-03 00:00:00', '54321')")
     End Sub
 
     <Fact>
