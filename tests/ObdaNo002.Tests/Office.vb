@@ -104,22 +104,22 @@ Friend Class Office
     End Sub
 
     Public Sub User(ByVal id As Integer, ByVal init As String)
-        RunScript(SX, "INSERT INTO BRUKERE VALUES (@p0, @p1)", id, init)
+        RunScript(SX, "INSERT INTO BRUKERE (USERID, INIT) VALUES (@p0, @p1)", id, init)
     End Sub
 
     Public Sub Patient(ByVal id As Integer, ByVal docId As Integer, ByVal surname As String, ByVal first As String,
                        ByVal born As Date, ByVal sex As String, Optional ByVal flege As String = "")
-        RunScript(SX, "INSERT INTO KARTOTEK VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, '12345')", id, docId, flege, surname, first, born, sex)
+        RunScript(SX, "INSERT INTO KARTOTEK (ID, DOC_ID, FLEGE, ENAVN, FNAVN, FDATO, KJOENN, PERSNR) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, '12345')", id, docId, flege, surname, first, born, sex)
     End Sub
 
     Public Sub Diagnosis(ByVal id As Integer, ByVal day As Date, ByVal icpc As String, ByVal docId As Integer)
-        RunScript(SX, "INSERT INTO DIAGNOSE VALUES (@p0, @p1, @p2, @p3)", id, day, icpc, docId)
+        RunScript(SX, "INSERT INTO DIAGNOSE (ID, DATO, ICPCNR, DOC_ID) VALUES (@p0, @p1, @p2, @p3)", id, day, icpc, docId)
     End Sub
 
     Public Sub Lab(ByVal id As Integer, ByVal test As Integer, ByVal result As String, ByVal day As Date)
         Static reknr As Integer = 1000
         reknr += 1
-        RunScript(SX, "INSERT INTO LABREQ VALUES (@p0, 'ABC', 1); INSERT INTO LABANA VALUES (@p1, @p0, @p2, @p3, @p4)", reknr, id, test, result, day)
+        RunScript(SX, "INSERT INTO LABREQ (REKNR, INIT, DOC_ID) VALUES (@p0, 'ABC', 1); INSERT INTO LABANA (ID, REKNR, ANANR, ANARESULT, DATO) VALUES (@p1, @p0, @p2, @p3, @p4)", reknr, id, test, result, day)
     End Sub
 
     ''' <summary>A lab test of one of the register's groups (1 HbA1c, 3 HDL, 4 cholesterol, 6 creatinine ...).</summary>

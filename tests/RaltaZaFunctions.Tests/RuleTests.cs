@@ -21,12 +21,10 @@ namespace RaltaZaFunctions.Tests
         {
             string catalog = "W3";
             if (!File.Exists(Path.Combine(Servers.Root, "SRVW3", catalog + ".db")))
-                Servers.Create("SRVW3", catalog, null, @"
-                    CREATE TABLE Analyses(patientId INTEGER, date DATETIME, analysisId TEXT, analysisName TEXT, result TEXT, signature TEXT);
-                    CREATE TABLE Diagnoses(patientId INTEGER, date DATETIME, diagnoseCode TEXT, diagnoseName TEXT, diagnoseType TEXT, usersign TEXT, signature TEXT, contactId INTEGER);
-                    INSERT INTO Analyses VALUES (1, '2020-05-02 08:00:00', 'HBA1C', 'HbA1c', '7,1', 'AB'), (1, '2019-05-02 08:00:00', 'HBA1C', 'HbA1c', '8,0', 'AB'),
+                Servers.Create("SRVW3", catalog, null, Servers.Schema("W3Server/W3.sql") + @"
+                    INSERT INTO Analyses (patientId, date, analysisId, analysisName, result, signature) VALUES (1, '2020-05-02 08:00:00', 'HBA1C', 'HbA1c', '7,1', 'AB'), (1, '2019-05-02 08:00:00', 'HBA1C', 'HbA1c', '8,0', 'AB'),
                         (2, '2020-06-01 08:00:00', 'KOL', 'Kolesterol', '5,2', 'CD');
-                    INSERT INTO Diagnoses VALUES (1, '2020-05-02 08:00:00', 'T90', 'Diabetes', 'icpc-2', 'AB', 'AB', 11), (2, '2020-06-01 08:00:00', 'R74', 'Forkjølelse', 'icpc-2', 'CD', 'CD', 12);");
+                    INSERT INTO Diagnoses (patientId, date, diagnoseCode, diagnoseName, diagnoseType, usersign, signature, contactId) VALUES (1, '2020-05-02 08:00:00', 'T90', 'Diabetes', 'icpc-2', 'AB', 'AB', 11), (2, '2020-06-01 08:00:00', 'R74', 'Forkjølelse', 'icpc-2', 'CD', 'CD', 12);");
             return Servers.SqlServer("SRVW3", catalog);
         }
 
@@ -44,6 +42,27 @@ namespace RaltaZaFunctions.Tests
             Assert.Equal("ICPC-2", diagnoses.Rows[0]["DiagVersion"]);
             Assert.True(Diagnose.PatientHasDiabetes(EPRtypes.WinMed3, "PatientID = 1", WinMed3()));
             Assert.False(Diagnose.PatientHasDiabetes(EPRtypes.WinMed3, "PatientID = 2", WinMed3()));
+        }
+
+        /// <summary>A patient's records, every read of the library, on each record system's stand-in server schema.</summary>
+        [Theory]
+        [InlineData(EPRtypes.WinMed3, "W3Server/W3.sql", "SRVW3R", "W3R", "SRVW3R", "W3R", @"
+            INSERT INTO Patients (patientId, Lastname, Firstname, birthDate, personalId) VALUES ('1', 'Nordmann', 'Kari', '1950-03-01', '12345');
+            INSERT INTO Diagnoses (patientId, Date, diagnoseCode, diagnoseType, signature) VALUES ('1', '20200502', 'T90', 'icpc-2', 'AB');
+            INSERT INTO Analyses (patientId, Date, analysisId, analysisName, result) VALUES ('1', '2020-05-02 08:00:00', 'HBA1C', 'HbA1c', '7,1');")]
+        [InlineData(EPRtypes.SystemX, "SystemXServer/SX.sql", "sxsrv", "SX", "", @"sxsrv:D:\SystemX\SX.gdb", @"
+            INSERT INTO BRUKERE (USERID, INIT) VALUES (7, 'AB');
+            INSERT INTO KARTOTEK (ID, ENAVN, FNAVN, FDATO, PERSNR) VALUES (1, 'Nordmann', 'Kari', '1950-03-01', '12345');
+            INSERT INTO DIAGNOSE (ID, DATO, ICPCNR, VER, USERID, INIT) VALUES (1, '2020-12-31 00:00:00', 'T90', 2, 7, 'AB');
+            INSERT INTO LABANA (ID, DATO, ANANR, ANALYSIS, ANARESULT) VALUES (1, '2020-05-02', 101, 'HbA1c', '7,1');")]
+        public void PatientRecordsAreReadFromEachRecordSystemsServerSchema(EPRtypes system, string schema, string server, string catalog, string location, string name, string rows)
+        {
+            Servers.Create(server, catalog, null, Servers.Schema(schema) + rows);
+            DataSet records = Generic.GetPatientRecords(system, "PatientID = 1", "", "", From, To, "", location, name, "", "");
+            Assert.Equal(15, records.Tables.Count);
+            Assert.Equal("Nordmann", records.Tables["Patient"].Rows[0]["LastName"]);
+            Assert.Single(records.Tables["Diagnose"].Rows);
+            Assert.Single(records.Tables["Analysis"].Rows);
         }
 
         [Fact]

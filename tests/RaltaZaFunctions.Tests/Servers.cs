@@ -45,19 +45,19 @@ namespace RaltaZaFunctions.Tests
             lock (Root)
                 if (!File.Exists(Path.Combine(Root, "SRVID", "PLENARIO.db")))
                 {
-                    Create("SRVID", "PLENARIO", "IDSYS", InfodocSchema() + InfodocRows);
+                    Create("SRVID", "PLENARIO", "IDSYS", Schema("InfodocServer/IDSYS.sql") + InfodocRows);
                     Create("SRVID", "PLENARIO", null, "");
                 }
             return SqlServer("SRVID", "PLENARIO");
         }
 
-        /// <summary>The repository's stand-in schema of Infodoc's IDSYS tables.</summary>
-        private static string InfodocSchema()
+        /// <summary>A stand-in schema of the repository (stubs/&lt;file&gt;).</summary>
+        public static string Schema(string file)
         {
             DirectoryInfo dir = new DirectoryInfo(Path.GetDirectoryName(typeof(Servers).Assembly.Location));
             while (!File.Exists(Path.Combine(dir.FullName, "Suite.sln")))
                 dir = dir.Parent;
-            return File.ReadAllText(Path.Combine(dir.FullName, "stubs", "InfodocServer", "IDSYS.sql"));
+            return File.ReadAllText(Path.Combine(dir.FullName, "stubs", file));
         }
 
         private const string InfodocRows = @"
