@@ -124,13 +124,11 @@ Public Class W2convertTests
     <Fact>
     Public Sub StartOverforing_CopiesTwentyFormsOfTheShippedSchemaInSeconds()
         MakePractice()
-        Dim dir As String = Path.GetDirectoryName(GetType(W2convertTests).Assembly.Location)
-        Do Until File.Exists(Path.Combine(dir, "Suite.sln")) : dir = Path.GetDirectoryName(dir) : Loop
         For Each side In {"sx", "w3"}
             File.Delete(Place(side, "Dormelix", "Data", "NOKL2skj.mdb"))
-            Sql(Place(side, "Dormelix", "Data", "NOKL2skj.mdb"), File.ReadAllText(Path.Combine(dir, "Data", "Nokl2skj.sql")))
+            RunScript(Place(side, "Dormelix", "Data", "NOKL2skj.mdb"), File.ReadAllText(RepoFile("Data", "Nokl2skj.sql")))
         Next
-        Sql(Place("sx", "Dormelix", "Data", "NOKL2skj.mdb"), "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 20) " &
+        RunScript(Place("sx", "Dormelix", "Data", "NOKL2skj.mdb"), "WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 20) " &
             "INSERT INTO tblPeldevioDiab (PasID, SkjemaLaget, LegeSign) SELECT '101', '2021-01-01 00:00:00', 'AH' FROM n")
         Dim watch As Stopwatch = Stopwatch.StartNew()
         StartAndClick("Button2")
