@@ -95,26 +95,23 @@ namespace System.Data.OleDb
                         lit.Append(sql[j]);
                     }
                     var str = lit.ToString();
-                    DateTime d8; // SQL Server reads 'yyyyMMdd[ HH:mm:ss]' as a date
-                    if (kind == Kind.SqlServer && Regex.IsMatch(str, @"^\d{8}( \d\d:\d\d(:\d\d)?)?$") && DateTime.TryParseExact(str,
-                        new[] { "yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out d8))
-                        str = date(d8);
-                    DateTime dMdy; // ... and, with its default (us_english) date order, 'MM/dd/yyyy' too
-                    if (kind == Kind.SqlServer && Regex.IsMatch(str, @"^\d{1,2}/\d{1,2}/\d{4}$") && DateTime.TryParseExact(str,
-                        "M/d/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out dMdy))
-                        str = date(dMdy);
-                    DateTime dIb; // InterBase reads 'dd.MM.yyyy' as a date
-                    if (kind == Kind.InterBase && Regex.IsMatch(str, @"^\d{1,2}\.\d{1,2}\.\d{4}$") && DateTime.TryParseExact(str,
-                        "d.M.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out dIb))
-                        str = date(dIb);
-                    DateTime dIso; // both read 'yyyy-MM-dd[ HH:mm[:ss]]' as a date as well
-                    if ((kind == Kind.SqlServer || kind == Kind.InterBase) && Regex.IsMatch(str, @"^\d{4}-\d\d-\d\d( \d\d:\d\d(:\d\d)?)?$") && DateTime.TryParseExact(str,
-                        new[] { "yyyy-MM-dd", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out dIso))
-                        str = date(dIso);
-                    DateTime dJet; // Jet reads 'yyyy/MM/dd' (001's insert of a form) into a date column as that date
-                    if (kind == Kind.Jet && Regex.IsMatch(str, @"^\d{4}/\d{1,2}/\d{1,2}$") && DateTime.TryParseExact(str,
-                        "yyyy/M/d", CultureInfo.InvariantCulture, DateTimeStyles.None, out dJet))
-                        str = date(dJet);
+                    // a literal that the dialect reads as a date (it fits the pattern and one of the formats) becomes the date text
+                    void AsDate(bool reads, string pattern, params string[] formats)
+                    {
+                        DateTime d;
+                        if (reads && Regex.IsMatch(str, pattern) && DateTime.TryParseExact(str, formats, CultureInfo.InvariantCulture, DateTimeStyles.None, out d))
+                            str = date(d);
+                    }
+                    // SQL Server reads 'yyyyMMdd[ HH:mm:ss]' as a date ...
+                    AsDate(kind == Kind.SqlServer, @"^\d{8}( \d\d:\d\d(:\d\d)?)?$", "yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss");
+                    // ... and, with its default (us_english) date order, 'MM/dd/yyyy' too
+                    AsDate(kind == Kind.SqlServer, @"^\d{1,2}/\d{1,2}/\d{4}$", "M/d/yyyy");
+                    // InterBase reads 'dd.MM.yyyy' as a date
+                    AsDate(kind == Kind.InterBase, @"^\d{1,2}\.\d{1,2}\.\d{4}$", "d.M.yyyy");
+                    // both read 'yyyy-MM-dd[ HH:mm[:ss]]' as a date as well
+                    AsDate(kind == Kind.SqlServer || kind == Kind.InterBase, @"^\d{4}-\d\d-\d\d( \d\d:\d\d(:\d\d)?)?$", "yyyy-MM-dd", "yyyy-MM-dd HH:mm", "yyyy-MM-dd HH:mm:ss");
+                    // Jet reads 'yyyy/MM/dd' (001's insert of a form) into a date column as that date
+                    AsDate(kind == Kind.Jet, @"^\d{4}/\d{1,2}/\d{1,2}$", "yyyy/M/d");
                     if (kind == Kind.Dao && Regex.IsMatch(text.ToString(), @"\bLIKE\s*$", RegexOptions.IgnoreCase))
                         str = str.Replace('*', '%').Replace('?', '_'); // DAO's Jet wildcards
                     text.Append(keep("'" + str.Replace("'", "''") + "'" + collate));
@@ -254,7 +251,11 @@ namespace System.Data.OleDb
         class NowFn : SqliteFunction { public override object Invoke(object[] a) { return DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture); } }
 
         [SqliteFunction(Name = "OLEDB_NOCASE", FuncType = FunctionType.Collation)]
-        class NoCaseCollation : SqliteFunction { public override int Compare(string x, string y) { return string.Compare(x, y, CultureInfo.GetCultureInfo("nb-NO"), CompareOptions.IgnoreCase); } }
+        class NoCaseCollation : SqliteFunction
+        {
+            static readonly CompareInfo Norwegian = CultureInfo.GetCultureInfo("nb-NO").CompareInfo; // looked up once, not at each comparison of a sort
+            public override int Compare(string x, string y) { return Norwegian.Compare(x, y, CompareOptions.IgnoreCase); }
+        }
 
         [SqliteFunction(Name = "OLEDB_DATE", Arguments = 1, FuncType = FunctionType.Scalar)]
         class DateFn : SqliteFunction { public override object Invoke(object[] a) { try { return Null(a[0]) ? a[0] : DateText(ToDate(a[0])); } catch (FormatException) { return a[0]; } } }
