@@ -1,5 +1,8 @@
 using System;
 using System.IO;
+using System.Runtime.InteropServices;
+using System.Security.Cryptography.X509Certificates;
+using System.Threading;
 using RaltaZa.Functions.Utilities;
 using Xunit;
 
@@ -63,10 +66,25 @@ namespace RaltaZaFunctions.Tests
     
 
         [Fact]
-        public void LogonFindsTheCardCertificate()
+        public void LoginGivesTheCardCredentialAsUserNameAndThePinAsPassword()
         {
-            // The logon itself (PIN dialog, Windows credential, relaunch) needs Windows; its certificate lookup runs here.
-            Assert.Contains("CN=PER HANSEN", SmartCard.GetPKIcertificate().Subject);
+            // The PIN as b_Click leaves it. A box (Login's catch) would block its thread, so the test waits a while only.
+            SmartCard.pin = "4711";
+            X509Certificate2 cert = SmartCard.GetClientCertificate();
+            SmartCard.UserLoginInfo login = new SmartCard.UserLoginInfo();
+            Thread logon = new Thread(() => login = new SmartCard().Login(cert)) { IsBackground = true };
+            logon.Start();
+            Assert.True(logon.Join(TimeSpan.FromSeconds(30)), "Login showed a box");
+            Assert.Contains(cert.GetCertHashString(), login.username);
+            IntPtr password = Marshal.SecureStringToGlobalAllocUnicode(login.password);
+            try
+            {
+                Assert.Equal("4711", Marshal.PtrToStringUni(password));
+            }
+            finally
+            {
+                Marshal.ZeroFreeGlobalAllocUnicode(password);
+            }
         }
     }
 }
