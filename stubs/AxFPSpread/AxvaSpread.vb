@@ -702,7 +702,11 @@ Namespace AxFPSpread
                     Sub(sender As Object, e As PrintPageEventArgs)
                         pageNo += 1
                         Dim g = e.Graphics
-                        Dim area = e.MarginBounds
+                        ' Drawn in points, the margin bounds (hundredths of an inch) turned into points: Mono's
+                        ' printer graphics lays out and draws text in points whatever the page unit.
+                        g.PageUnit = GraphicsUnit.Point
+                        Dim m = e.MarginBounds
+                        Dim area = Rectangle.Round(New RectangleF(m.X * 0.72F, m.Y * 0.72F, m.Width * 0.72F, m.Height * 0.72F))
                         Dim y As Single = area.Top
                         y = DrawCodedText(g, PrintHeader, area, y, pageNo, -1)
                         Dim footerHeight = MeasureCodedText(g, PrintFooter)
@@ -740,7 +744,7 @@ Namespace AxFPSpread
             Dim h = RowPrintHeight(g, r)
             Dim x = left
             For Each c In cols
-                Dim w = CSng(CharsToPixels(ColWidth(c)) * 100 / 96)
+                Dim w = CSng(CharsToPixels(ColWidth(c)) * 72 / 96)
                 Dim rect = New RectangleF(x, y, w, h)
                 Dim cl = GetCell(c, r, False)
                 If cl IsNot Nothing Then

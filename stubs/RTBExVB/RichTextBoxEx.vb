@@ -22,16 +22,23 @@ Public Class RichTextBoxEx
             m_Format.FormatFlags = StringFormatFlags.LineLimit
             m_Format.Trimming = StringTrimming.Word
         End If
-        Dim area As Rectangle = e.MarginBounds
+        ' Laid out in points, the margin bounds (hundredths of an inch) turned into points: Mono's
+        ' printer graphics lays out and draws text in points whatever the page unit.
+        Dim g As Graphics = e.Graphics
+        Dim unit As GraphicsUnit = g.PageUnit
+        g.PageUnit = GraphicsUnit.Point
+        Dim m As Rectangle = e.MarginBounds
+        Dim area As New RectangleF(m.X * 0.72F, m.Y * 0.72F, m.Width * 0.72F, m.Height * 0.72F)
         Dim part As String = txt.Substring(charFrom, charTo - charFrom)
         Dim fitted, lines As Integer
-        e.Graphics.MeasureString(part, Font, New SizeF(area.Width, area.Height), m_Format, fitted, lines)
+        g.MeasureString(part, Font, area.Size, m_Format, fitted, lines)
         If fitted <= 0 Then fitted = part.Length
         If Not measureOnly Then
             Using b As New SolidBrush(ForeColor)
-                e.Graphics.DrawString(part.Substring(0, fitted), Font, b, area, m_Format)
+                g.DrawString(part.Substring(0, fitted), Font, b, area, m_Format)
             End Using
         End If
+        g.PageUnit = unit
         Return charFrom + fitted
     End Function
 
