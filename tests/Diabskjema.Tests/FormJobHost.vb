@@ -261,7 +261,7 @@ Public Module FormJobHost
                 File.WriteAllLines(result, {help.rtfBoks.Text})
                 Environment.Exit(0)
             Case "printinfo"
-                answers.OnDialog = Sub(d) d.Close()
+                answers.OnDialog = AddressOf ClickOK
                 ClickLink(f.LinkLblSamtykke)
                 File.WriteAllLines(result, {f.RichTextBoxEx1.Text})
                 Environment.Exit(0)

@@ -245,18 +245,18 @@ Public Class FormJobsTests
     End Sub
 
     <Fact>
-    Public Sub PrintScreen_TakesThePictureOfTheFormAndOffersThePrinter()
+    Public Sub PrintScreen_PrintsThePictureOfTheForm()
         Dim f = Open()
-        Dim offered As Boolean
+        Dim since As DateTime = DateTime.UtcNow
         Using answers As New MessageBoxes()
-            answers.OnDialog = Sub(d)
-                                   offered = True
-                                   d.Close()
-                               End Sub
+            answers.OnDialog = AddressOf ClickOK
             f.cmdPrint.PerformClick()
-            Assert.True(offered OrElse answers.Messages.Count > 0)
+            Assert.Empty(answers.Messages)
         End Using
         Assert.Equal(f.Size, memoryImage.Size)
+        ' The page holds the picture (pdfimages -list: "page num type width height ...").
+        Dim picture As String = "^\s*1\s+\d+\s+image\s+" & f.Width & "\s+" & f.Height & "\s"
+        Printed(since, Function(pdf) Text.RegularExpressions.Regex.IsMatch(Poppler("pdfimages", "-list", pdf), picture, Text.RegularExpressions.RegexOptions.Multiline))
     End Sub
 
     ' ---- the jobs that end the program (or need the program's own folder), each in a child process ----
@@ -317,8 +317,13 @@ Public Class FormJobsTests
     End Sub
 
     <Fact>
-    Public Sub PrintInfo_LoadsTheInformationAndConsentText()
-        Assert.Contains("Informasjon og samtykke", Job("printinfo"))
+    Public Sub PrintInfo_PrintsTheWholeInformationAndConsentText()
+        Dim since As DateTime = DateTime.UtcNow
+        Dim consent As String = String.Join(" ", Job("printinfo"))
+        Assert.Contains("Informasjon og samtykke", consent)
+        Assert.Empty(Shown())
+        consent = Text.RegularExpressions.Regex.Replace(consent, "\s+", " ").Trim()
+        Printed(since, Function(pdf) PdfText(pdf) = consent)
     End Sub
 
 End Class

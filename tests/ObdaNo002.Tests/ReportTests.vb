@@ -160,10 +160,14 @@ Public Class ReportTests
             Office.Invoke(g, "SpreadArk_ClickEvent", g.SpreadArk, New AxFPSpread._DSpreadEvents_ClickEvent(9, 1))
             Assert.Equal({"HANSEN, KARI", "NORDMANN, OLA", "BERG, PER"}, Enumerable.Range(2, 3).Select(Function(r) Office.Cell(g, 2, r)))
 
-            o.Answer = DialogResult.Cancel
+            ' Print, OK in the printer dialog: the page lists the patients in the grid's order, with the page footer.
+            Dim since As DateTime = DateTime.UtcNow
+            o.OnDialog = AddressOf ClickOK
             g.cmdPrint.PerformClick()
-            Assert.Equal(1, o.Messages.Count)
-            o.Messages.Clear()
+            o.OnDialog = Nothing
+            Assert.Empty(o.Messages)
+            Dim page As String = PdfText(Printed(since, Function(pdf) PdfText(pdf).Contains("NORDMANN, OLA")))
+            Assert.Matches("HANSEN, KARI .*NORDMANN, OLA .*BERG, PER .*VALNEVIK Diabetesrapport Side 1 av 1", page)
 
             modValnevikRpt.strExcelPath = o.Root
             modValnevikRpt.strExcelNavn = "diabetesliste"
