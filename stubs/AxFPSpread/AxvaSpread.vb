@@ -757,7 +757,17 @@ Namespace AxFPSpread
                         sf.Alignment = AlignmentOf(cl)
                         sf.LineAlignment = StringAlignment.Center
                         If AllowCellOverflow AndAlso sf.Alignment = StringAlignment.Near Then
+                            ' It runs on over the empty cells to its right, as on screen, and no further.
+                            Dim run = w
+                            For Each c2 In cols.Skip(cols.IndexOf(c) + 1)
+                                Dim nx = GetCell(c2, r, False)
+                                If nx IsNot Nothing AndAlso nx.Text <> "" Then Exit For
+                                run += CSng(CharsToPixels(ColWidth(c2)) * 72 / 96)
+                            Next
+                            Dim state = g.Save()
+                            g.SetClip(New RectangleF(x, y, run, 2 + g.MeasureString(cl.Text, CellFont(cl)).Height))
                             g.DrawString(cl.Text, CellFont(cl), Brushes.Black, New PointF(x + 1, y + 2))
+                            g.Restore(state)
                         Else
                             g.DrawString(cl.Text, CellFont(cl), Brushes.Black, rect, sf)
                         End If
