@@ -188,14 +188,19 @@ Public Module FormJobHost
         psi.EnvironmentVariables("LANG") = "nb_NO.UTF-8"
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("WINDIR") = Path.Combine(dir, "win")
+        ' Mono keeps the settings (SaveSetting) under HOME/.mono/registry: the job's own, not the user's.
+        psi.EnvironmentVariables("HOME") = dir
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
             Dim out = p.StandardOutput.ReadToEndAsync()
             Dim ended As Boolean = p.WaitForExit(60000)
             If Not ended Then p.Kill()
             p.WaitForExit()
-            File.WriteAllText(Path.Combine(dir, "child.log"), out.Result & err.Result)
-            If Not ended Then Throw New TimeoutException(job & ": " & out.Result & err.Result)
+            ' A program that the job started (the report program) may still hold the output open: what came so far.
+            Tasks.Task.WaitAll({err, out}, 5000)
+            Dim log As String = If(out.IsCompleted, out.Result, "") & If(err.IsCompleted, err.Result, "")
+            File.WriteAllText(Path.Combine(dir, "child.log"), log)
+            If Not ended Then Throw New TimeoutException(job & ": " & log)
             Return p.ExitCode
         End Using
     End Function
@@ -252,6 +257,7 @@ Public Module FormJobHost
                 f.btnSave.PerformClick()
             Case "mine"
                 answers.Buttons.Enqueue("OK")
+                answers.Buttons.Enqueue("Yes")
                 f.cmdMineDiabetespasienter.PerformClick()
                 File.WriteAllLines(result, {"still open: " & f.Visible})
                 Environment.Exit(0)

@@ -305,10 +305,33 @@ Public Class FormJobsTests
     End Sub
 
     <Fact>
-    Public Sub MineDiabetespasienter_WithoutDiabRapp_GivesTheProgramsMessageAndStays()
-        Assert.Equal({"still open: True"}, Job("mine"))
-        Assert.StartsWith("Om du trykker OK", Shown()(0))
-        Assert.StartsWith("Klarte ikke å starte programmet 'Mine diabetespasienter'.", Shown()(1))
+    Public Sub MineDiabetespasienter_StartsTheReportProgramWhichTakesTheKey_AndTheFormCloses()
+        ' Installed in the form's LocalNOKLUSdir (ProgramOmr), as the build puts it beside Diabskjema.exe.
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(FormJobsTests).Assembly.Location), "DiabRapp.exe"), Path.Combine(Dir, "prog", "DiabRapp.exe"))
+        Dim result As String() = Nothing
+        Dim started As New List(Of String())
+        Try
+            result = Job("mine")
+        Finally
+            ' The stand-in, found by this test's folder in its command line, is ended here.
+            For Each proc In Directory.GetDirectories("/proc")
+                Try
+                    Dim args As String() = File.ReadAllText(Path.Combine(proc, "cmdline")).TrimEnd(ChrW(0)).Split(ChrW(0))
+                    If Not args.Any(Function(a) a.StartsWith(Dir) AndAlso a.EndsWith("DiabRapp.exe")) Then Continue For
+                    started.Add(args)
+                    Process.GetProcessById(CInt(Path.GetFileName(proc))).Kill()
+                Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is ArgumentException ' ended meanwhile
+                End Try
+            Next
+        End Try
+        ' The form ended the program (no "still open"): after the button's box only its closing question about
+        ' unsaved changes, answered Yes, and no "Klarte ikke å starte programmet".
+        Assert.Empty(result)
+        Assert.Collection(Shown(), Sub(m) Assert.StartsWith("Om du trykker OK", m),
+                          Sub(m) Assert.StartsWith("Det er gjort endringer i diabetesbildet.", m))
+        ' The stand-in was started from the path the form builds, with the hex-coded signature, and took the key.
+        Assert.Equal({Path.Combine(Dir, "prog") & "\DiabRapp.exe"}, started.Select(Function(a) a(1)))
+        Assert.Matches("^/([0-9A-F]{4})+$", started.Single()(2))
     End Sub
 
     <Fact>
