@@ -5,7 +5,8 @@ Imports System.Threading
 ''' The pages a print gives: the default printer is the CUPS PDF printer that .ci/run sets up (cups-pdf), which
 ''' writes each job in the background as a PDF into ~/PDF of the printing user. Mono gives every job the title
 ''' "Untitled", so a test knows its own PDF by time and content: Printed waits for a PDF written since the test
-''' started printing that the test's check accepts. Linked into the Visual Basic test projects.
+''' started printing that the test's check accepts, and takes it, so that another run printing the same at the same
+''' time finds its own. Linked into the Visual Basic test projects.
 ''' </summary>
 Public Module PrintedPdfs
 
@@ -25,7 +26,15 @@ Public Module PrintedPdfs
         Do
             If Directory.Exists(folder) Then
                 For Each pdf In Directory.GetFiles(folder, "*.pdf")
-                    If File.GetLastWriteTimeUtc(pdf) >= since AndAlso accept(pdf) Then Return pdf
+                    If File.GetLastWriteTimeUtc(pdf) >= since AndAlso accept(pdf) Then
+                        ' Taken by renaming it out of "*.pdf": a run that prints the same at the same time takes the other.
+                        Dim taken As String = pdf & "." & Guid.NewGuid().ToString("N") & ".taken"
+                        Try
+                            File.Move(pdf, taken)
+                            Return taken
+                        Catch ex As IOException
+                        End Try
+                    End If
                 Next
             End If
             Thread.Sleep(500)
