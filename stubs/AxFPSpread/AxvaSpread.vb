@@ -740,11 +740,16 @@ Namespace AxFPSpread
             Return If(h = 0, Font.GetHeight(g), h) + 4
         End Function
 
+        ' A column's printed width, in points.
+        Private Function ColPrintWidth(ByVal c As Integer) As Single
+            Return CSng(CharsToPixels(ColWidth(c)) * 72 / 96)
+        End Function
+
         Private Function DrawRow(ByVal g As Graphics, ByVal r As Integer, ByVal cols As List(Of Integer), ByVal left As Single, ByVal y As Single) As Single
             Dim h = RowPrintHeight(g, r)
             Dim x = left
             For Each c In cols
-                Dim w = CSng(CharsToPixels(ColWidth(c)) * 72 / 96)
+                Dim w = ColPrintWidth(c)
                 Dim rect = New RectangleF(x, y, w, h)
                 Dim cl = GetCell(c, r, False)
                 If cl IsNot Nothing Then
@@ -762,7 +767,7 @@ Namespace AxFPSpread
                             For Each c2 In cols.Skip(cols.IndexOf(c) + 1)
                                 Dim nx = GetCell(c2, r, False)
                                 If nx IsNot Nothing AndAlso nx.Text <> "" Then Exit For
-                                run += CSng(CharsToPixels(ColWidth(c2)) * 72 / 96)
+                                run += ColPrintWidth(c2)
                             Next
                             Dim state = g.Save()
                             g.SetClip(New RectangleF(x, y, run, 2 + g.MeasureString(cl.Text, CellFont(cl)).Height))
