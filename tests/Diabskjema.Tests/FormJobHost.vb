@@ -175,10 +175,6 @@ Public Module FormJobHost
         Application.DoEvents()
     End Sub
 
-    Public Function AllControls(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
-    End Function
-
     ' ---- the child process, for the jobs that end the program ----
 
     ''' <summary>Runs a closing job in a child process and waits for it to end.</summary>

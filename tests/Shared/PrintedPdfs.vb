@@ -12,11 +12,12 @@ Public Module PrintedPdfs
 
     ''' <summary>Answers the printer dialog with its OK button.</summary>
     Public Sub ClickOK(ByVal dialog As Form)
-        AllButtons(dialog).First(Function(b) b.Text = "OK").PerformClick()
+        AllControls(dialog).OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
     End Sub
 
-    Private Function AllButtons(ByVal c As Control) As IEnumerable(Of Button)
-        Return c.Controls.OfType(Of Button).Concat(c.Controls.Cast(Of Control).SelectMany(Function(x) AllButtons(x)))
+    ''' <summary>A control's controls, and theirs, all the way down.</summary>
+    Public Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
     End Function
 
     ''' <summary>The first PDF in ~/PDF written since the given time (UTC) that accept takes, waited for up to a minute.</summary>
