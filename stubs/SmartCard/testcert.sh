@@ -27,7 +27,16 @@ dir="${2:-$(mktemp -d)}"
 mkdir -p "$dir" && cd "$dir"
 openssl req -x509 -newkey rsa:2048 -nodes -keyout ca.key -out ca.crt -days 30 \
   -subj "/C=NO/O=Test/CN=Buypass Class 3 Test CA" 2>/dev/null
-openssl req -newkey rsa:2048 -nodes -keyout user.key -out user.csr \
+# Mono's store loses a key whose private exponent is shorter in bytes than the modulus, or a prime or CRT value
+# shorter than half of it: such a key is made again.
+full_length() {
+  openssl rsa -in "$1" -noout -text | awk '/^[a-zA-Z]/ {f = $1} /^ +[0-9a-f][0-9a-f](:|$)/ {gsub(/[ :]/, ""); h[f] = h[f] $0}
+    END {for (f in h) {sub(/^00/, "", h[f]); n[f] = length(h[f]) / 2}; m = n["modulus:"]
+         exit !(n["privateExponent:"] == m && n["prime1:"] == m / 2 && n["prime2:"] == m / 2 &&
+                n["exponent1:"] == m / 2 && n["exponent2:"] == m / 2 && n["coefficient:"] == m / 2)}'
+}
+until openssl genrsa -out user.key 2048 2>/dev/null && full_length user.key; do :; done
+openssl req -new -key user.key -out user.csr \
   -subj "/C=NO/O=Testpraksis/CN=Lege Test/serialNumber=9578-4050-000000001" 2>/dev/null
 printf "keyUsage=critical,nonRepudiation,digitalSignature\n" > ext.cnf
 openssl x509 -req -in user.csr -CA ca.crt -CAkey ca.key -CAcreateserial -out user.crt -days 30 -extfile ext.cnf 2>/dev/null

@@ -54,10 +54,16 @@ namespace RaltaZaFunctions.Tests
         /// <summary>A stand-in schema of the repository (stubs/&lt;file&gt;).</summary>
         public static string Schema(string file)
         {
+            return File.ReadAllText(StubFile(file));
+        }
+
+        /// <summary>The path of a stand-in file of the repository (stubs/&lt;file&gt;).</summary>
+        public static string StubFile(string file)
+        {
             DirectoryInfo dir = new DirectoryInfo(Path.GetDirectoryName(typeof(Servers).Assembly.Location));
             while (!File.Exists(Path.Combine(dir.FullName, "Suite.sln")))
                 dir = dir.Parent;
-            return File.ReadAllText(Path.Combine(dir.FullName, "stubs", file));
+            return Path.Combine(dir.FullName, "stubs", file);
         }
 
         private const string InfodocRows = @"

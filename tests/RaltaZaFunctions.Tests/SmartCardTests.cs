@@ -9,8 +9,9 @@ using Xunit;
 namespace RaltaZaFunctions.Tests
 {
     /// <summary>
-    /// The smart card is stood in for by a certificate with its key in Mono's CurrentUser\My store (the tests'
-    /// own store: XDG_CONFIG_HOME in the runsettings), issued by a test CA that the store trusts.
+    /// The smart card is stood in for by the suite's test certificate (stubs/SmartCard/testcert.sh) with its key in
+    /// Mono's CurrentUser\My store (the tests' own store: XDG_CONFIG_HOME in the runsettings), issued by a test CA
+    /// that the store trusts.
     /// </summary>
     public sealed class CardStore
     {
@@ -22,18 +23,8 @@ namespace RaltaZaFunctions.Tests
             Assert.False(string.IsNullOrEmpty(config), "runsettings set no store of the tests' own");
             if (Directory.Exists(config))
                 Directory.Delete(config, true);
-            string dir = Tools.TempDir();
-            Func<string, string> openssl = args => Tools.Run("openssl", args.Replace("$D", dir));
-            openssl("req -x509 -newkey rsa:2048 -nodes -days 30 -keyout $D/ca.key -out $D/ca.crt -subj \"/C=NO/O=Test/CN=Buypass Class 3 Test CA\"");
-            openssl("req -newkey rsa:2048 -nodes -keyout $D/card.key -out $D/card.csr -subj \"/C=NO/CN=PER HANSEN/serialNumber=9578-4050-000001234\"");
-            File.WriteAllText(Path.Combine(dir, "ext.cnf"), "keyUsage=critical,nonRepudiation\n");
-            openssl("x509 -req -in $D/card.csr -CA $D/ca.crt -CAkey $D/ca.key -CAcreateserial -days 30 -out $D/card.cer -outform DER -extfile $D/ext.cnf");
-            openssl("x509 -in $D/card.cer -inform DER -out $D/card.pem");
-            openssl("pkcs12 -export -legacy -macalg sha1 -out $D/card.p12 -inkey $D/card.key -in $D/card.pem -passout pass:kort");
-            Tools.Run("cert-sync", "--quiet --user " + dir + "/ca.crt");
-            Tools.Run("certmgr", "-add -c My " + dir + "/card.cer");
-            Tools.Run("certmgr", "-importKey -c -p kort My " + dir + "/card.p12");
-            Dir = dir;
+            Dir = Tools.TempDir();
+            Tools.Run("bash", "\"" + Servers.StubFile("SmartCard/testcert.sh") + "\" install " + Dir);
         }
     }
 
@@ -55,7 +46,7 @@ namespace RaltaZaFunctions.Tests
             {
                 string[] parts = SmartcardSign.GetSmartcardSignature().Split(',');
                 Assert.True(parts.Length >= 3, string.Join(",", parts));
-                Assert.Contains(parts, p => p.Trim() == "CN=PER HANSEN");
+                Assert.Contains(parts, p => p.Trim() == "CN=Lege Test");
                 Assert.Contains("<Signature", File.ReadAllText(Path.Combine(dir, "signedExample.xml")));
             }
             finally
