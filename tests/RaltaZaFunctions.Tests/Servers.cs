@@ -16,6 +16,10 @@ namespace RaltaZaFunctions.Tests
         static Servers()
         {
             Environment.SetEnvironmentVariable("OLEDB_SERVER_DIR", Root);
+            // The OLE DB stand-in registers its SQL functions with Mono.Data.Sqlite in the static constructor of its
+            // SqlDialect; a file opened here meanwhile, by a test running beside, fails ("Collection was modified"), so
+            // that registration comes first.
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(OleDbConnection).Assembly.GetType("System.Data.OleDb.SqlDialect").TypeHandle);
         }
 
         /// <summary>Creates &lt;server&gt;/&lt;catalog&gt;[.&lt;schema&gt;].db and runs the SQL in it.</summary>

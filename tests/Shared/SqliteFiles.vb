@@ -9,6 +9,13 @@ Imports Mono.Data.Sqlite
 ''' </summary>
 Public Module SqliteFiles
 
+    ''' <summary>The OLE DB stand-in registers its SQL functions with Mono.Data.Sqlite in the static constructor of its
+    ''' SqlDialect; a file opened here meanwhile, by a test running beside, fails ("Collection was modified"), so that
+    ''' registration comes first.</summary>
+    Sub New()
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(System.Data.OleDb.OleDbConnection).Assembly.GetType("System.Data.OleDb.SqlDialect").TypeHandle)
+    End Sub
+
     ''' <summary>A file of the repository, found above the folder of the test assembly.</summary>
     Public Function RepoFile(ByVal ParamArray parts() As String) As String
         Dim dir As String = Path.GetDirectoryName(GetType(SqliteFiles).Assembly.Location)
