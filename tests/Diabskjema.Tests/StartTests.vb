@@ -52,16 +52,12 @@ Public Class StartTests
 
     Private Shared ReadOnly Here As String = Path.GetDirectoryName(GetType(StartTests).Assembly.Location)
 
-    ''' <summary>A display of this test's own (Xvfb), so only this test's windows are on it. Now and then a server
-    ''' takes no client on the display number that the test before freed: it is left to Dispose, and another started.</summary>
+    ''' <summary>A display of this test's own (Xvfb), so only this test's windows are on it.</summary>
     Private Sub OpenDisplay()
-        For attempt As Integer = 1 To 3
-            Dim psi As New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1280x1024x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-            Dim x As Process = Process.Start(psi)
-            Started.Add(x)
-            Display = ":" & x.StandardOutput.ReadLine().Trim()
-            If Xdotool("getdisplaygeometry").Trim() <> "" Then Return
-        Next
+        Dim psi As New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1280x1024x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim x As Process = Process.Start(psi)
+        Started.Add(x)
+        Display = ":" & x.StandardOutput.ReadLine().Trim()
     End Sub
 
     ''' <summary>Runs a program on this test's display.</summary>
