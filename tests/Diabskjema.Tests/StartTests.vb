@@ -78,14 +78,19 @@ Public Class StartTests
         Return p
     End Function
 
-    ''' <summary>The record system's windows: the open patient's journal and the main window with the user.</summary>
+    ''' <summary>The record system's windows: the open patient's journal and the main window with the user. Now and then
+    ''' the stand-in ends at once with "Could not open display" on the test's own display: then on another one.</summary>
     Private Sub OpenRecordSystem(Optional patientTitle As String = PatientWindow)
-        Run("mono", Quote(Path.Combine(Here, "RecordSystemWindow.exe")) & " " & Quote(patientTitle) & " " &
-            Quote("Infodoc Plenario [Legekontoret] - Anne Hansen"))
-        Dim deadline As Date = Now.AddSeconds(60)
-        Do Until WindowNames().Contains(patientTitle) OrElse Now > deadline
-            Thread.Sleep(300)
-        Loop
+        For attempt As Integer = 1 To 3
+            Dim windows As Process = Run("mono", Quote(Path.Combine(Here, "RecordSystemWindow.exe")) & " " & Quote(patientTitle) & " " &
+                Quote("Infodoc Plenario [Legekontoret] - Anne Hansen"))
+            Dim deadline As Date = Now.AddSeconds(60)
+            Do Until WindowNames().Contains(patientTitle) OrElse windows.HasExited OrElse Now > deadline
+                Thread.Sleep(300)
+            Loop
+            If Not windows.HasExited Then Return
+            Display = Nothing
+        Next
     End Sub
 
     Private Shared Function Quote(s As String) As String
