@@ -222,6 +222,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             DateTime dtTo = System.DateTime.Today;
             DataSet dsTemp = new DataSet();
 
+            if (EPRsystem != EPRtypes.WinMed3 && EPRsystem != EPRtypes.Infodoc && EPRsystem != EPRtypes.Vision) return "";
             DataSet ds = GetContactData(EPRsystem, "", "", dtFrom, dtTo, "ContactID='" + (ContactID ?? "").Replace("'", "''") + "'", connOleDb, null, dsTemp);
             string retString = "";
 
@@ -249,7 +250,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             System.Collections.Generic.Dictionary<string, string> dicYearMonth = new System.Collections.Generic.Dictionary<string, string>();
             DataSet dsEPR = new DataSet();
-            dsEPR = Contact.GetContactData(EPRsystem, "", "", FromDate, ToDate, Argument,
+            dsEPR = Contact.GetContactData(EPRsystem, PatientID ?? "", CareProviderID ?? "", FromDate, ToDate, Argument,
                                 connOleDb, connOdbc, dsEPR);
 
             string key = "";
