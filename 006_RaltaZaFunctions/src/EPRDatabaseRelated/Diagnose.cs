@@ -256,7 +256,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         // denne metoden returnerer en ordbok med pid / diagosedato / diagnosekode som nøkkel
             Dictionary<string, string> PatientDiagnoses = new Dictionary<string, string>();
             DataSet dsDiagnoseData = new System.Data.DataSet();
-            dsDiagnoseData = GetDiagnoseData(EPRsystem, "", "", FromDate, ToDate, Argument, connOleDb, connOdbc, dsDiagnoseData);
+            dsDiagnoseData = GetDiagnoseData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, dsDiagnoseData);
             string strPID = "";
             
             foreach (DataRow rw in dsDiagnoseData.Tables[0].Rows)
