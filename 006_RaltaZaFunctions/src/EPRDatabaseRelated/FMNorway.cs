@@ -465,7 +465,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                             //Get Date
 
-                            if (FNR.Substring(6, 1) == "5" | FNR.Substring(6, 1) == "6" | FNR.Substring(6, 1) == "7" | FNR.Substring(6, 1) == "8" | FNR.Substring(6, 1) == "9")
+                            if ((FNR.Substring(6, 1) == "5" | FNR.Substring(6, 1) == "6" | FNR.Substring(6, 1) == "7" | FNR.Substring(6, 1) == "8" | FNR.Substring(6, 1) == "9") && !(FNR.Substring(6, 1) == "9" && string.CompareOrdinal(FNR.Substring(4, 2), "40") >= 0))
                             {
 
                                 FNR = "0" + "1" + "01" + "20" + FNR.Substring(4, 2) + "0" + "0" + "0" + "0" + "0";
@@ -504,6 +504,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         }
                         else
                         {
+                            continue;
                         }
 
                         FMdata.LoadXml(strOXML);
