@@ -100,7 +100,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             CultureInfo fmDateFormat = new CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
                             DateTime proFm = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
                             if (FromDate < proFm & ToDate < proFm) { fm = 0; From = FromDate; To = ToDate; }
-                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate; }
+                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
                             else { fm = 1; To = proFm; nikiFromDate = proFm; }
                         }
                     }
@@ -163,7 +163,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             CultureInfo fmDateFormat = new CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
                             DateTime proFm = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
                             if (FromDate < proFm & ToDate < proFm) { fm = 0; From = FromDate; To = ToDate; }
-                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate; }
+                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
                             else { fm = 1; To = proFm; nikiFromDate = proFm; }
                         }
                     }
