@@ -57,6 +57,7 @@ namespace RaltaZaFunctions.Tests
         {
             DataRow row = SickLeave.GetSickLeaveData(EPRtypes.Infodoc, Kari, "", From, To, "", Servers.Infodoc(), null, new DataSet()).Tables["SickLeave"].Rows[0];
             Assert.Equal("T90", row["DiagCode"]);
+            Assert.Equal("50", row["Percent1"]);
         }
 
         [Fact]

@@ -323,7 +323,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             dtDate = (DateTime) dtrRaw["To1"];
                             if (dtDate > defaultDate) dtrNew["To1"] = dtDate.ToString("yyyyMMdd HH:mm:ss");
                         }
-                        dtrNew["Percent1"] = "100";
+                        if (dtrRaw.Table.Columns.Contains("Percent1") && dtrRaw["Percent1"] != System.DBNull.Value) dtrNew["Percent1"] = dtrRaw["Percent1"].ToString().Trim();
+                        else dtrNew["Percent1"] = "100";
                     }
                     if (dtrRaw["From2"] != System.DBNull.Value) 
                     {
