@@ -63,6 +63,8 @@ namespace RaltaZaFunctions.Tests
             Assert.Equal("Nordmann", records.Tables["Patient"].Rows[0]["LastName"]);
             Assert.Single(records.Tables["Diagnose"].Rows);
             Assert.Single(records.Tables["Analysis"].Rows);
+            OleDbConnection conn = Generic.SetOleDbconnection(system, location, name, "", "");
+            Assert.NotNull(StandingPrescription.GetStandingPrescriptionData(system, "", "", From, To, "", conn, null, new DataSet()).Tables["StandingPrescription"]);
         }
 
         [Fact]

@@ -76,7 +76,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     {
                         connOleDb.Open();
                     }
-                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "");
+                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "").Replace("WHERE (DateField>=FromDate AND DateField<=ToDate)", "");
                     Conditions = Conditions.Replace("PatientID", "ID").Replace("CareProviderID", "INIT");
                     cmdsql = @"SELECT ID as PatientID, DATO as xDate, INIT as CareProviderID, INIT AS Signature, MEDLEXT.ATCCODE as ATC, REIT, 
                             MED as MedText, MTYPE as MedType, STYRKE as Strength, UNITNUMBER as PkSize, 
@@ -93,7 +93,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         connOleDb.Open();
                     }
                     Conditions = Conditions.Replace("PatientID", "Pat_ID").Replace("CareProviderID", "P.OWNER_ID");
-                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate)", "(PRES_INIT_TS<'" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "') AND (PRES_SEP_TS IS NULL OR PRES_SEP_TS<='" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "')");
+                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate)", "(PRES_INIT_TS<'" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "') AND (PRES_SEP_TS IS NULL OR PRES_SEP_TS>'" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "')");
                     cmdsql = @"select PAT_ID as PatientID, PRES_INIT_TS as xDate, P.WRITER_ID as CareProviderID, P.OWNER_ID as Signature, 
                             ATC_CODE as ATC, PRES_REIT as REIT, M.NAME as MedText, FORMAT as MedType, STR as Strength, MP_SIZE PkSize, Pack_count as PkNum,
                             PRES_POINT as RefCode, PRES_USAGE as DSSN, PRES_SHORTDOS as DSSNshort, PRES_SEP_TS as SepDate, '' as ContactID, Pres_active as Standing  
@@ -108,7 +108,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     {
                         connOleDb.Open();
                     }
-                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "");
+                    Conditions = Conditions.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "").Replace("WHERE (DateField>=FromDate AND DateField<=ToDate)", "");
                     Conditions = Conditions.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     cmdsql = @"SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, ATCNR as ATC, REIT, MEDIKAMENT as MedText, TYPE as MedType, STYRKE as Strength, ANTALL PkSize, 
                             ANTPK PkNum, REFPUNKT as RefCode, DSSN, DSSNKORT as DSSNshort, FASTMED as Standing, '' as ContactID, CAST(NULL as Date) as SepDate FROM Tbl00092 " + Conditions + " ORDER BY PASIENTID, ATC";
