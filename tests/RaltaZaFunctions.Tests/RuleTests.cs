@@ -117,7 +117,14 @@ namespace RaltaZaFunctions.Tests
             Assert.ThrowsAny<Exception>(() => OleDBRelated.GetOleDbData("SELECT Nothing FROM IDSYS.Mangler", conn));
             Assert.Equal(ConnectionState.Closed, conn.State);
             Assert.Equal(1, OleDBRelated.GetOleDbData("SELECT Signature FROM IDSYS.SYSUSER", conn).Rows.Count);
-            Assert.Null(OdbcRelated.GetOdbcData("SELECT 1", new OdbcConnection("Driver={Mangler};")));
+            string box = null;
+            using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 50 })
+            {
+                timer.Tick += (s, e) => { foreach (System.Windows.Forms.Form f in System.Windows.Forms.Application.OpenForms) if (f.Visible) { box = f.Text; f.Close(); break; } };
+                timer.Start();
+                Assert.Null(OdbcRelated.GetOdbcData("SELECT 1", new OdbcConnection("Driver={Mangler};")));
+            }
+            Assert.Equal("ODBC Error", box);
         }
     }
 }

@@ -24,6 +24,7 @@ namespace RaltaZa.Functions.Utilities
             catch (Exception ex)
             {
                 String error = ex.ToString() + "\n\nFailed on execution of the following SQL command: " + strSQL;
+                MessageBox.Show(error, "ODBC Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return null;
             }
         }
