@@ -18,10 +18,10 @@ namespace RaltaZaFunctions.Tests
             string plainHash = PublicKeyEncryption.EncryptFile(plain, encrypted, pfx);
             Assert.DoesNotContain("diabetes", File.ReadAllText(encrypted));
 
-            string encryptedHash = PublicKeyEncryption.DecryptHtilFile(encrypted, decrypted, pfx);
+            string decryptedHash = PublicKeyEncryption.DecryptHtilFile(encrypted, decrypted, pfx);
             Assert.Equal("<Rapport>diabetes 2020</Rapport>", File.ReadAllText(decrypted));
             Assert.Equal(40, plainHash.Length);
-            Assert.NotEqual(plainHash, encryptedHash);
+            Assert.Equal(plainHash, decryptedHash);
         }
 
         [Fact]

@@ -228,7 +228,7 @@ namespace RaltaZa.Functions.Utilities
             Hash hash = new Hash();
             hash.SetAlgorithm(AvailableHash.SHA1);
 
-            return hash.ComputeHashFile(encryptedFile);
+            return hash.ComputeHashFile(decryptedFile);
         }
         #endregion
 
