@@ -219,7 +219,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             }
             catch (System.Exception)
             {
-                return EPRtables;
+                throw;
             }
         }
 
