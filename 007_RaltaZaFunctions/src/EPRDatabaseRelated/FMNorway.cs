@@ -179,7 +179,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 				stream.Position = 0;
 				using (GZipStream gzip = new GZipStream(stream, CompressionMode.Decompress))
 				{
-					gzip.Read(buffer, 0, buffer.Length);
+					int offset = 0, read;
+					while (offset < buffer.Length && (read = gzip.Read(buffer, offset, buffer.Length - offset)) > 0) offset += read;
 				}
 				return encoding.GetString(buffer);
 			}
