@@ -74,6 +74,9 @@ namespace RaltaZaFunctions.Tests
             string xml = File.ReadAllText(file);
             Assert.Contains("<Analyses><Analysis>", xml);
             Assert.Contains("<ATC>A10BA02</ATC>", xml);
+
+            ds = Generic.GetPatientRecords(EPRtypes.Infodoc, "PatientID = 999 or PatientID = 100", "", "", From, To, "", "SRVID", "PLENARIO", "u", "p");
+            Assert.Equal(1, ds.Tables["Contact"].Rows.Count);
         }
 
         [Fact]

@@ -24,6 +24,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
             string[] PIDs = null;
             PIDs = PatientID.ToLower().Split(new string[] { "or" }, StringSplitOptions.RemoveEmptyEntries); ;
+            DataSet EPRrecords = null;
 
             for (int i = 0; i < PIDs.Length; i++)
             {
@@ -31,7 +32,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                 DataSet EPRdataset = new DataSet("EPRtables");
 
-                EPRdataset = CareProvider.GetCareProviderData(EPRsystem, CareProviderHPR, CareProviderID, FromDate, ToDate, connOleDb, connOdbc, EPRdataset);
+                if (EPRrecords == null)
+                    EPRdataset = CareProvider.GetCareProviderData(EPRsystem, CareProviderHPR, CareProviderID, FromDate, ToDate, connOleDb, connOdbc, EPRdataset);
                 EPRdataset = Patient.GetPatientData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, connOleDb, connOdbc, EPRdataset, false);
                 EPRdataset = PatientHistory.GetPatientHistoryData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, connOleDb, connOdbc, EPRdataset);
                 EPRdataset = Contact.GetContactData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, EPRdataset);
@@ -47,10 +49,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 EPRdataset = Correspondence.GetCorrespondenceForm(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, EPRdataset);
                 EPRdataset = Correspondence.GetCorrespondenceLetter(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, EPRdataset);
 
-                return EPRdataset;
-
+                if (EPRrecords == null) EPRrecords = EPRdataset;
+                else EPRrecords.Merge(EPRdataset);
             }
-            return null;
+            return EPRrecords;
     }
 
     public static OleDbConnection SetOleDbconnection(Enumerations.EPRtypes EPRsystem, string DatabaseLocation, string DatabaseName, string usr, string pwd)
