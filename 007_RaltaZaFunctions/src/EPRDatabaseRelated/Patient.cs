@@ -52,7 +52,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     
                     tableOperators = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
-                    strSQL = "SELECT SysUserID, [signature] INTO #Users FROM (\r\n" +
+                    strSQL = "IF OBJECT_ID('tempdb..#Users') IS NOT NULL DROP TABLE #Users\r\n" +
+                        "SELECT SysUserID, [signature] INTO #Users FROM (\r\n" +
                         "                         SELECT SysUserId, [signature], ROW_NUMBER() OVER(PARTITION BY [signature] ORDER BY DataLastYear DESC, DataLast1000Days DESC, AllData DESC) n FROM IDSYS.SysUser INNER JOIN\r\n" +
                         "                         (SELECT[User_Id],\r\n" +
                         "                             SUM(CASE WHEN IDSYS.SYSSESSION.SessionStart > GETDATE()-365 THEN 1 ELSE 0 END) DataLastYear,\r\n" +
@@ -68,7 +69,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         "                    FROM IDSYS.REGKONTAKT INNER JOIN\r\n" +
                         "                    IDSYS.JOUKART ON IDSYS.REGKONTAKT.RegKontaktID = IDSYS.JOUKART.RegKontaktID INNER JOIN\r\n" +
                         "                    IDSYS.JOUKARTA ON IDSYS.JOUKARTA.JouKartID= IDSYS.JOUKART.JouKartID LEFT OUTER JOIN\r\n" +
-                                            "                    #Users SameSign ON SameSign.Signature = IDSYS.JOUKARTA.PAL " + strWhere;
+                                            "                    #Users SameSign ON SameSign.Signature = IDSYS.JOUKARTA.PAL " + strWhere + " ORDER BY IDSYS.REGKONTAKT.RegKontaktID";
 
                     tableExtract = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
