@@ -116,7 +116,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     CriteriaClause = CriteriaClause.Replace("DateField", "NOTATDATO").Replace("FromDate",
-                        "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                        "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     CriteriaClause = CriteriaClause.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
 
                     SqlText = @"SELECT '' as ContactID, '' as ChapterDef, PASIENTID as PatientID, NOTATDATO as xDate, SIGNATUR as CareProviderID, 
@@ -188,11 +188,11 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 string y = "";
                 string z = "";
                 int RecordNo = 0;
+                DataRow lastRow = NotesTable.NewRow();
 
                 foreach (DataRow EPRrow in EPRData.Rows)
                 {
                     DataRow newRow = NotesTable.NewRow();
-                    DataRow lastRow = NotesTable.NewRow();
                     DateTime noteDate = new DateTime(); 
 
                     if (!(EPRrow["PatientID"] == System.DBNull.Value)) newRow["PatientID"] = EPRrow["PatientID"].ToString().Trim();
@@ -244,8 +244,11 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 }
                                 else
                                 {
-                                    newRow["Note"] = z.Replace("<BR><BR>", "<BR>");
-                                    NotesTable.Rows.Add(newRow);
+                                    if (RecordNo > 0)
+                                    {
+                                        lastRow["Note"] = z.Replace("<BR><BR>", "<BR>");
+                                        NotesTable.Rows.Add(lastRow);
+                                    }
                                     z = "";
                                 }
                             }
@@ -286,6 +289,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     }
                     x = noteDate;
                     y = EPRrow["PatientID"].ToString();
+                    lastRow = NotesTable.NewRow();
                     lastRow.ItemArray = newRow.ItemArray;
                     RecordNo++;
                 }
