@@ -155,7 +155,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                     //Only use FMNorway (after release of FM in DIPS)
                                     fmMode = 2;
                                     FromDate_fm = FromDate;
-                                    ToDate_fm = ToDate;
+                                    ToDate_fm = ToDate.Add(ts);
                                 }
                                 else
                                 {
@@ -243,7 +243,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                     //Only use FMNorway (after release of FM in DIPS)
                                     fmMode = 2;
                                     FromDate_fm = FromDate;
-                                    ToDate_fm = ToDate;
+                                    ToDate_fm = ToDate.Add(ts);
                                 }
                                 else
                                 {
