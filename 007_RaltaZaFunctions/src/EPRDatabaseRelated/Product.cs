@@ -159,7 +159,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         DateTime dtDate = (DateTime)dr["xDate"];
                         if (dr["xHour"].ToString().Trim() == "" & dr["xMinute"].ToString().Trim() == "")
                         {
-                            drProduct["Date"] = dtDate.ToUniversalTime().ToString("yyyyMMdd HH:mm:ss");
+                            drProduct["Date"] = dtDate.ToString("yyyyMMdd HH:mm:ss");
                         }
                         else
                         {
