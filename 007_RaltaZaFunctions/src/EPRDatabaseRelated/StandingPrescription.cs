@@ -103,7 +103,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
 
                     // Generate the sql condition string
-                    sqlWhere = sqlWhere.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "");
+                    sqlWhere = sqlWhere.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "").Replace("WHERE (DateField>=FromDate AND DateField<=ToDate)", "");
                     sqlWhere = sqlWhere.Replace("PatientID", "ID").Replace("CareProviderID", "INIT");
 
                     // Extract the standing prescriptions from the EPR database
@@ -123,7 +123,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     // Generate the sql condition string
                     sqlWhere = sqlWhere.Replace("PatientID", "Pat_ID").Replace("CareProviderID", "P.OWNER_ID");
                     sqlWhere = sqlWhere.Replace("(DateField>=FromDate AND DateField<=ToDate)", "(PRES_INIT_TS<'" + ToDate.ToString("yyyy-MM-dd 23:59:59") +
-                                "') AND (PRES_SEP_TS IS NULL OR PRES_SEP_TS<='" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "')");
+                                "') AND (PRES_SEP_TS IS NULL OR PRES_SEP_TS>='" + ToDate.ToString("yyyy-MM-dd 23:59:59") + "')");
 
                     // Extract the standing prescriptions from the EPR database
                     strSQL = @"select PAT_ID as PatientID, PRES_INIT_TS as xDate, P.WRITER_ID as CareProviderID, P.OWNER_ID as Signature, 
@@ -139,7 +139,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
 
                     // Generate the sql condition string
-                    sqlWhere = sqlWhere.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "");
+                    sqlWhere = sqlWhere.Replace("(DateField>=FromDate AND DateField<=ToDate) AND ", "").Replace("WHERE (DateField>=FromDate AND DateField<=ToDate)", "");
                     sqlWhere = sqlWhere.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
 
                     strSQL = @"SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, ATCNR as ATC, REIT, MEDIKAMENT as MedText, TYPE as MedType, STYRKE as Strength, ANTALL PkSize, 
