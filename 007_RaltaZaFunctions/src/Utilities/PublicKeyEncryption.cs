@@ -228,7 +228,7 @@ namespace RaltaZa.Functions.Utilities
 
             LLCryptoLib.Hash.Hash hash = new LLCryptoLib.Hash.Hash();
             hash.SetAlgorithm(AvailableHash.SHA1);
-            string recalculatedHash = hash.ComputeHashFile(encryptedFile);
+            string recalculatedHash = hash.ComputeHashFile(decryptedFile);
             return recalculatedHash;
         }
 
