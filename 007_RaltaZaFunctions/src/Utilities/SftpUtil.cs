@@ -25,6 +25,12 @@ namespace RaltaZa.Functions.Utilities
                     Password = inPassword,
                 };
 
+                bool acceptAnySshHostKey;
+                if (bool.TryParse(GiveUpSecurityAndAcceptAnySshHostKey, out acceptAnySshHostKey))
+                {
+                    sessionOptions.GiveUpSecurityAndAcceptAnySshHostKey = acceptAnySshHostKey;
+                }
+
                 using (Session session = new Session())
                 {
                     // Connect
