@@ -161,7 +161,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         Datetype = ((DateTime)dr["xDate"]);
                         if (dr["xHour"].ToString().Trim() == "" & dr["xMinute"].ToString().Trim() == "")
                         {
-                            NewRow["Date"] = Datetype.ToUniversalTime().ToString("yyyyMMdd HH:mm:ss");
+                            NewRow["Date"] = Datetype.ToString("yyyyMMdd HH:mm:ss");
                         }
                         else
                         {
@@ -382,7 +382,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             Dictionary<string, string> D = new Dictionary<string, string>();
             DataSet DS = new DataSet();
-            DS = RaltaZa.Functions.EPRDatabaseRelated.Product.GetProductData(EPRsystem, "", "", FromDate, ToDate, Argument, connOleDb, connOdbc, DS);
+            DS = RaltaZa.Functions.EPRDatabaseRelated.Product.GetProductData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, DS);
             string Key = "";
             foreach (DataRow dr in DS.Tables[0].Rows)
             {
