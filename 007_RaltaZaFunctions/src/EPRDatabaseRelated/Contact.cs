@@ -213,6 +213,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             DateTime endDate = DateTime.Today;
             DataSet EPRtables = new DataSet();
 
+            if (EPRsystem != EPRtypes.WinMed3 && EPRsystem != EPRtypes.Infodoc && EPRsystem != EPRtypes.Vision) return "";
             DataSet contactData = GetContactData(EPRsystem, "", "", startDate, endDate, "ContactID='" + (ContactID ?? "").Replace("'", "''") + "'", connOleDb, null, EPRtables);
             string retVal = "";
 
@@ -242,7 +243,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             Dictionary<string, string> retDict = new Dictionary<string, string>();
             DataSet EPRtables = new DataSet();
-            EPRtables = GetContactData(EPRsystem, "", "", FromDate, ToDate, Argument, connOleDb, connOdbc, EPRtables);
+            EPRtables = GetContactData(EPRsystem, PatientID ?? "", CareProviderID ?? "", FromDate, ToDate, Argument, connOleDb, connOdbc, EPRtables);
             string pat = "";
             foreach (DataRow dr in EPRtables.Tables[0].Rows)
             {

@@ -206,7 +206,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             Dictionary<string, string> PatientDiagnoseDictionary = new Dictionary<string, string>();
             DataSet dsEPR2Med = new DataSet();
-            dsEPR2Med = GetDiagnoseData(EPRsystem, "", "", FromDate, ToDate, Argument, connOleDb, connOdbc, dsEPR2Med);
+            dsEPR2Med = GetDiagnoseData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, dsEPR2Med);
 
             string patdiagkey = "";
             foreach (DataRow drEPR2MedPats in dsEPR2Med.Tables[0].Rows)

@@ -370,8 +370,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
 			dsProducts = RaltaZa.Functions.EPRDatabaseRelated.Product.GetProductData(
 				EPRsystem,
-				"",
-				"",
+				PatientID,
+				CareProviderID,
 				FromDate,
 				ToDate,
 				Argument,
