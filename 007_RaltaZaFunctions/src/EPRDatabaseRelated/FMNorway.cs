@@ -292,7 +292,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 							{
 								Gender = "F";
 							}
-							if (FNR.Substring(6, 1) == "5" | FNR.Substring(6, 1) == "6" | FNR.Substring(6, 1) == "7" | FNR.Substring(6, 1) == "8" | FNR.Substring(6, 1) == "9")
+							if ((FNR.Substring(6, 1) == "5" | FNR.Substring(6, 1) == "6" | FNR.Substring(6, 1) == "7" | FNR.Substring(6, 1) == "8" | FNR.Substring(6, 1) == "9") && !(FNR.Substring(6, 1) == "9" && string.CompareOrdinal(FNR.Substring(4, 2), "40") >= 0))
 							{
 								FNR = "010120" + FNR.Substring(4, 2) + "00000";
 							}
@@ -315,6 +315,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 							byte[] rowdataInByteArr = (byte[])rdr["XMLDataCompressed"];
 							XMLString = DecompressData(rowdataInByteArr);
 						}
+						else
+							continue;
 
 						xd.LoadXml(XMLString);
 						string F = "Forskrivning";

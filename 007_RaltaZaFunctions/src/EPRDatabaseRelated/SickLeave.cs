@@ -417,7 +417,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 myDateTime = (DateTime)dr["To1"];
                                 if (myDateTime > sisteDato) nyRad["To1"] = myDateTime.ToString("yyyyMMdd HH:mm:ss");
                             }
-                            nyRad["Percent1"] = "100";
+                            if (dr.Table.Columns.Contains("Percent1") && dr["Percent1"] != DBNull.Value) nyRad["Percent1"] = dr["Percent1"].ToString().Trim();
+                            else nyRad["Percent1"] = "100";
                         }
                         if (dr["From2"] != DBNull.Value)
                         {
