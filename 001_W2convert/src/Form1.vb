@@ -31,7 +31,7 @@ Public Class Form1
         Try
             If Not personalId.Trim = "" Then
                 If connOleDb.State = ConnectionState.Closed Then connOleDb.Open()
-                Dim sqlGetId As String = "SELECT ID FROM tbl00015 WHERE FDATO={" & birthDate.ToString("MM/dd/yyyy") & "} AND PERSNR=?"
+                Dim sqlGetId As String = "SELECT ID FROM tbl00015 WHERE FDATO={" & birthDate.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "} AND PERSNR=?"
                 Dim cmdGetId As New OleDbCommand(sqlGetId, connOleDb)
                 cmdGetId.Parameters.AddWithValue("PERSNR", personalId.Trim)
                 Dim newId As String = cmdGetId.ExecuteScalar.ToString

@@ -121,7 +121,7 @@ Partial Public Module modSkjSjekk
         End If
 
         Dim wWinFD As String
-        wWinFD = wAAMMDD.ToString("MM/dd/yyyy")
+        wWinFD = wAAMMDD.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
 
         ' SQL Date string MUST be on format: mdy={mm/dd/yyyy}!!! (US format) ---
 

@@ -74,12 +74,15 @@ namespace RaltaZaFunctions.Tests
                 CREATE TABLE TBL00023(PASIENTID INTEGER, DATOSVAR DATETIME, PRØVEID INTEGER, SVAR TEXT);
                 CREATE TABLE Tbl00020(ID INTEGER, NAVN TEXT);
                 INSERT INTO TBL00023 VALUES (4, '2020-02-03 00:00:00', 9, '6,5'), (4, '2021-02-03 00:00:00', 9, '6,9');
-                INSERT INTO Tbl00020 VALUES (9, 'HbA1c'), (9, 'HbA1c');");
+                INSERT INTO Tbl00020 VALUES (9, 'HbA1c'), (9, 'HbA1c');
+                CREATE TABLE Tbl00008(PASIENTID INTEGER, DATO DATETIME, KLOKKE TEXT, SIGNATUR TEXT, TYPE TEXT);
+                INSERT INTO Tbl00008 VALUES (4, '2020-02-03 00:00:00', '10:15', 'AB', 'K'), (4, '2021-02-03 00:00:00', '10:15', 'AB', 'K');");
             OleDbConnection conn = new OleDbConnection("Provider=VFPOLEDB.1;Data Source=C:\\Winmed\\Data\\;Mode=Read|Share Deny None;Collating Sequence=general");
             DataTable rows = Analysis.GetAnalysisData(EPRtypes.Winmed2, "PatientID = 4", "", From, To, "", conn, null, new DataSet()).Tables["Analysis"];
             Assert.Single(rows.Rows);
             Assert.Equal("HbA1c", rows.Rows[0]["AnalysisName"]);
             Assert.Equal("6,5", rows.Rows[0]["Result"]);
+            Assert.Single(Contact.GetContactData(EPRtypes.Winmed2, "PatientID = 4", "", From, To, "", conn, null, new DataSet()).Tables["Contact"].Rows);
         }
 
         [Fact]

@@ -114,7 +114,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 else if (EPRsystem == EPRtypes.Winmed2)
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
-                    where = where.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    where = where.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     where = where.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
 
                     sql = "SELECT PASIENTID AS PatientID, DATO AS xDate, KLOKKE, \r\n                            SUBSTR(KLOKKE, 1, 2) AS xHour, \r\n                            SUBSTR(KLOKKE, 4, 2) AS xMinute, \r\n                            SIGNATUR AS CareProviderID, SIGNATUR AS Signature, TYPE as ContactType, '' as ContactID \r\n                    FROM Tbl00008 " + where + " ORDER BY PASIENTID, DATO";

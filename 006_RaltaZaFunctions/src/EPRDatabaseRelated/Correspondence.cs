@@ -152,8 +152,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     sql = sql.Replace("DateField", "DATO");
-                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}");
-                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sql = sql.Replace("PatientID", "PASIENTID");
                     sql = sql.Replace("CareProviderID", "SIGNATUR");
                     sSql = @"SELECT PasientId as PatientID, Dato as xDate, Signatur as CareProviderID, Signatur as Signature, Tekst as CorrText, Type as CorrType, KORSPID as CorrID, 
@@ -258,8 +258,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     sql = sql.Replace("DateField", "a.DATO");
-                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}");
-                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sql = sql.Replace("PatientID", "a.PASIENTID");
                     sql = sql.Replace("CareProviderID", "a.SIGNATUR");
                     sSql = @"SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, 
@@ -362,8 +362,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     sql = sql.Replace("DateField", "a.DATO");
-                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}");
-                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sql = sql.Replace("PatientID", "a.PASIENTID");
                     sql = sql.Replace("CareProviderID", "a.SIGNATUR");
                     sSql = @"SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, 
@@ -472,8 +472,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     sql = sql.Replace("DateField", "a.DATO");
-                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}");
-                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sql = sql.Replace("PatientID", "a.PASIENTID");
                     sql = sql.Replace("CareProviderID", "a.SIGNATUR");
                     sSql = @"SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, 
@@ -570,8 +570,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
                     sql = sql.Replace("DateField", "DATO");
-                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}");
-                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sql = sql.Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    sql = sql.Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sql = sql.Replace("PatientID", "PASIENTID");
                     sql = sql.Replace("CareProviderID", "SIGNATUR");
                     sSql = @"SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, 

@@ -143,8 +143,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
 
-                    WhereStr = WhereStr.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}")
-                        .Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    WhereStr = WhereStr.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}")
+                        .Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     WhereStr = WhereStr.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     WhereStr = WhereStr.Replace("DiagCode", "ICPCNR").Replace("DiagText", "BESKR");
 

@@ -137,7 +137,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if(connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
 
-                    whereCondition = whereCondition.Replace("DateField", "NOTATDATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    whereCondition = whereCondition.Replace("DateField", "NOTATDATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     whereCondition = whereCondition.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     Sql = @"SELECT '' as ContactID, '' as ChapterDef, PASIENTID as PatientID, NOTATDATO as xDate, SIGNATUR as CareProviderID, 
                     SIGNATUR AS Signature, NOTAT as Note   

@@ -172,7 +172,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (fm == 0 | fm == 1)
                     {
                         if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
-                        whereSnippet = whereSnippet.Replace("DateField", "DATO").Replace("FromDate", "{" + From.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + To.ToString("MM/dd/yyyy") + "}");
+                        whereSnippet = whereSnippet.Replace("DateField", "DATO").Replace("FromDate", "{" + From.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + To.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}");
                         whereSnippet = whereSnippet.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                         SqlStatement = "SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, ATCNR as ATC, REIT, MEDIKAMENT as MedText, \r\n"
                             + "                            TYPE as MedType, STYRKE as Strength, VARENR as PkID, ANTALL as PkSize, ANTPK as PkNum, REFPUNKT as RefCode, DSSN, DSSNKORT as DSSNshort, \r\n"

@@ -114,7 +114,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     SQLZoom = SQLZoom.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PASIENTID as PatientID, b.DATO as xDate, b.klokke,  
                             SUBSTR(b.KLOKKE, 1, 2) AS xHour, 
@@ -300,7 +300,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     SQLZoom = SQLZoom.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PASIENTID as PatientID, b.DATO as xDate, b.klokke,  
                             SUBSTR(b.KLOKKE, 1, 2) AS xHour, 

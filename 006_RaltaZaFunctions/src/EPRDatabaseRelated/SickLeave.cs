@@ -273,7 +273,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 else if (EPRsystem == Enumerations.EPRtypes.Winmed2)
                 {
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
-                    WhereString = WhereString.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    WhereString = WhereString.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     WhereString = WhereString.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     strSQL = @"SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, 
                                 DIAG1 as DiagCode, BESKR1 as DiagText, 

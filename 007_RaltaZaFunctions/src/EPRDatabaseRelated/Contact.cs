@@ -107,7 +107,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) { connOleDb.Open(); }
                     
-                    sqlFilter = sqlFilter.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sqlFilter = sqlFilter.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     sqlFilter = sqlFilter.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     sqlSelect = @"SELECT PASIENTID AS PatientID, DATO AS xDate, KLOKKE, 
                             SUBSTR(KLOKKE, 1, 2) AS xHour, 

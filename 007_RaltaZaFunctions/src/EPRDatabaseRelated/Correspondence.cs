@@ -163,7 +163,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    StrWhere = StrWhere.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    StrWhere = StrWhere.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     StrWhere = StrWhere.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     SqlString = "SELECT PasientId as PatientID, Dato as xDate, Signatur as CareProviderID, Signatur as Signature, Tekst as CorrText, Type as CorrType, KORSPID as CorrID, \r\n"
                     + "'' as ContactID FROM TBL00070 " + StrWhere + " ORDER BY PASIENTID, DATO";
@@ -287,7 +287,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     StrWhere = StrWhere.Replace("PatientID", "a.PASIENTID").Replace("CareProviderID", "a.SIGNATUR");
                     SqlString = "SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, \r\n"
                     + "a.TEKST as CorrText, a.TYPE as CorrType, a.KORSPID as CorrID, b.INLEDNING as Innledning, b.DIAGNOSE as Diagnose, b.UTREDNING as Utredning, \r\n"
@@ -419,7 +419,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     StrWhere = StrWhere.Replace("PatientID", "a.PASIENTID").Replace("CareProviderID", "a.SIGNATUR");
                     SqlString = "SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, \r\n"
                     + "a.TEKST as CorrText, a.TYPE as CorrType, a.KORSPID as CorrID, b.DIAGNOSE as Diagnose, b.AKTUELT as Aktuelt1,\r\n"
@@ -550,7 +550,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    StrWhere = StrWhere.Replace("DateField", "a.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     StrWhere = StrWhere.Replace("PatientID", "a.PASIENTID").Replace("CareProviderID", "a.SIGNATUR");
                     SqlString = "SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, \r\n"
                     + "a.TEKST as CorrText, a.TYPE as CorrType, a.KORSPID as CorrID, b.HEADING as Heading, b.TEKST as Text,\r\n"
@@ -664,7 +664,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    StrWhere = StrWhere.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    StrWhere = StrWhere.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     StrWhere = StrWhere.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     SqlString = "SELECT a.PASIENTID as PatientID, a.DATO as xDate, a.SIGNATUR as CareProviderID, a.SIGNATUR AS Signature, \r\n"
                     + "a.TEKST as CorrText, a.TYPE as CorrType, a.KORSPID as CorrID, b.HEADING as Heading, b.TEKST as Tekst,\r\n"

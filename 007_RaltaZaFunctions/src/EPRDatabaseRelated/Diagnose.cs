@@ -128,7 +128,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
 
-                    whereString = whereString.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    whereString = whereString.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                     whereString = whereString.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
                     whereString = whereString.Replace("DiagCode", "ICPCNR").Replace("DiagText", "BESKR");
                     sql = @"SELECT PASIENTID AS PatientID, DATO AS xDate, ICPCNR AS DiagCode, BESKR AS DiagText, STR(KODEVERK) as DiagVersion, SIGNATUR AS CareProviderID, SIGNATUR AS Signature, '' as ContactID

@@ -259,7 +259,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             if (connOleDb.State.Equals(ConnectionState.Closed))
                                 connOleDb.Open();
 
-                            filters = filters.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate_vision.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate_vision.ToString("MM/dd/yyyy") + "}");
+                            filters = filters.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate_vision.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate_vision.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
                             filters = filters.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
 
                             query = @"SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, ATCNR as ATC, REIT, MEDIKAMENT as MedText, 

@@ -107,8 +107,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
 
-                    sqlWhereStatement = sqlWhereStatement.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").
-                        Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sqlWhereStatement = sqlWhereStatement.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").
+                        Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
 
                     sqlWhereStatement = sqlWhereStatement.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
 
@@ -287,8 +287,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 				{
 					if(connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
 
-					sqlWhereStatement = sqlWhereStatement.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").
-						Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+					sqlWhereStatement = sqlWhereStatement.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").
+						Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
 					
 					sqlWhereStatement = sqlWhereStatement.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")","");
 

@@ -297,7 +297,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed)) connOleDb.Open();
 
-                    sqlWHERE = sqlWHERE.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy") + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy") + "}");
+                    sqlWHERE = sqlWHERE.Replace("DateField", "DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture) + "}");
                     sqlWHERE = sqlWHERE.Replace("PatientID", "PASIENTID").Replace("CareProviderID", "SIGNATUR");
 
                     sqlString = @"SELECT PASIENTID as PatientID, DATO as xDate, SIGNATUR as CareProviderID, SIGNATUR AS Signature, 
