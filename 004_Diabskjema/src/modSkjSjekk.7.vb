@@ -21,10 +21,10 @@ Partial Module modSkjSjekk
 
         Dim TdfSjekkGruppeX As DAO.Recordset
 
-        ' dLabDat (now minus 50 years) is the fallback date for undated rows. dCutyOff (now minus
+        ' dLabDat (now minus 50 years) is the fallback date for undated rows. dCutOff (now minus
         ' 10 years) limits only the blood pressure, height and weight text, not lab samples.
         Dim dLabDat As Date = DateAdd(DateInterval.Year, -50, Now)
-        Dim dCutyOff As Date = DateAdd(DateInterval.Year, -10, Now)
+        Dim dCutOff As Date = DateAdd(DateInterval.Year, -10, Now)
 
         ' Every group string starts with a comma and each name gets a trailing comma, so a test
         ' can be matched as ",name,". Group 3 holding HbA1c and Glukose becomes ",HbA1c,Glukose,".
@@ -238,13 +238,13 @@ Partial Module modSkjSjekk
 
         LoggStatus("Bearbeider blodtrykk, høyde og vekt fra 'Funn'")
 
-        Dim PBPutxlib As String
-        Dim Taent() As String
-        Dim happybp As Double
+        Dim btTekst As String
+        Dim btDeler() As String
+        Dim hoyde As Double
         Dim tekstDel As Object
         Dim HendDato As Date
-        Dim utxlib As String
-        Dim xnchar As Int16
+        Dim funnTekst As String
+        Dim treffPos As Int16
 
 
         Do While oOleDbDataReader.Read
@@ -258,26 +258,26 @@ Partial Module modSkjSjekk
             End If
 
             'Rejects value if older than 10 year
-            If HendDato > dCutyOff Then
+            If HendDato > dCutOff Then
 
                 TypeNr = 1
 
                 ' The leading space keeps every match position above 0, so a keyword at the very
                 ' start still counts as found.
-                utxlib = " " & oOleDbDataReader("tekst")
+                funnTekst = " " & oOleDbDataReader("tekst")
 
                 NumSystBT = 0
                 NumDiasBT = 0
 
                 'Tolker blodtrykk
-                xnchar = InStr(TypeNr, utxlib, "/")
+                treffPos = InStr(TypeNr, funnTekst, "/")
 
-                If xnchar > 0 Then
-                    PBPutxlib = strWashBP(utxlib, "/")
-                    Taent = PBPutxlib.Split("/")
-                    If Taent.Length = 2 Then
-                        If IsNumeric(Taent(0)) Then NumSystBT = Taent(0)
-                        If IsNumeric(Taent(1)) Then NumDiasBT = Taent(1)
+                If treffPos > 0 Then
+                    btTekst = strWashBP(funnTekst, "/")
+                    btDeler = btTekst.Split("/")
+                    If btDeler.Length = 2 Then
+                        If IsNumeric(btDeler(0)) Then NumSystBT = btDeler(0)
+                        If IsNumeric(btDeler(1)) Then NumDiasBT = btDeler(1)
                     End If
                     ' A reading is kept only if both parts are positive and systolic is above
                     ' diastolic, e.g. 140/90. Any other split of the washed text leaves both at 0
@@ -295,37 +295,37 @@ Partial Module modSkjSjekk
                         recTmp.Update()
                     End If
                 End If
-                xnchar = 0
+                treffPos = 0
 
                 'Tolker lengde
-                xnchar = InStr(TypeNr, utxlib, "lengd", CompareMethod.Text)
+                treffPos = InStr(TypeNr, funnTekst, "lengd", CompareMethod.Text)
                 ' Both spellings of height are accepted.
-                If xnchar = 0 Then xnchar = InStr(utxlib, "høyd", CompareMethod.Text)
-                If xnchar = 0 Then xnchar = InStr(utxlib, "høgd", CompareMethod.Text)
+                If treffPos = 0 Then treffPos = InStr(funnTekst, "høyd", CompareMethod.Text)
+                If treffPos = 0 Then treffPos = InStr(funnTekst, "høgd", CompareMethod.Text)
 
-                If xnchar > 0 Then
+                If treffPos > 0 Then
                     ' InStr is 1-based and Substring is 0-based, so the text starts one character
                     ' into the keyword. For " lengde 180" the match is at 2 and the slice is
                     ' "engde 180". A number written before the keyword is not seen.
-                    tekstDel = utxlib.Substring(xnchar)
-                    happybp = TrekkTall(tekstDel)
-                    If happybp > 0 Then
+                    tekstDel = funnTekst.Substring(treffPos)
+                    hoyde = TrekkTall(tekstDel)
+                    If hoyde > 0 Then
                         ' Values under 5 are taken as metres: 1.82 becomes 182.
-                        If happybp < 5 Then happybp = happybp * 100
+                        If hoyde < 5 Then hoyde = hoyde * 100
                         recTmp.AddNew()
                         recTmp.Fields("labtype").Value = 9
                         recTmp.Fields("LabDato").Value = HendDato
-                        recTmp.Fields("LabRes").Value = happybp
-                        recTmp.Fields("LabResTxt").Value = happybp.ToString("##0")
+                        recTmp.Fields("LabRes").Value = hoyde
+                        recTmp.Fields("LabResTxt").Value = hoyde.ToString("##0")
                         recTmp.Update()
                     End If
                 End If
-                xnchar = 0
+                treffPos = 0
 
                 'Tolker vekt
-                xnchar = InStr(TypeNr, utxlib, "vekt", CompareMethod.Text)
-                If xnchar > 0 Then
-                    tekstDel = utxlib.Substring(xnchar)
+                treffPos = InStr(TypeNr, funnTekst, "vekt", CompareMethod.Text)
+                If treffPos > 0 Then
+                    tekstDel = funnTekst.Substring(treffPos)
                     Dim vekt As Double
                     vekt = TrekkTall(tekstDel)
                     If vekt > 0 Then
