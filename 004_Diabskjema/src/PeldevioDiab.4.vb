@@ -186,8 +186,7 @@ Partial Friend Class PeldevioDiab
 
     Private Sub PeldevioDiab_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Dim KeyCode As Short = e.KeyCode
-        ' 16 is the Shift key code (Keys.ShiftKey).
-        If KeyCode = 16 Then
+        If KeyCode = System.Windows.Forms.Keys.ShiftKey Then
             ShiftKey = False
             ' Each Shift release moves the pick list one step later in the tab order. The check
             ' stops at Int32.MaxValue, where adding one would overflow.

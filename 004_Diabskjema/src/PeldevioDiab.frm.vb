@@ -50,7 +50,7 @@ Partial Friend Class PeldevioDiab
         Dim KeyAscii As Short = Asc(e.KeyChar)
         ' Enter (13) moves to the next tab stop, wrapping at the end. Marking it handled keeps the
         ' key from reaching the text box.
-        If KeyAscii = 13 Then
+        If KeyAscii = System.Windows.Forms.Keys.Enter Then
             Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
             e.Handled = True
         End If
@@ -91,7 +91,7 @@ Partial Friend Class PeldevioDiab
 	
     Private Sub txtM_LDL_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtM_LDL.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If KeyAscii = 13 Then
+        If KeyAscii = System.Windows.Forms.Keys.Enter Then
             Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
             e.Handled = True
         End If
@@ -130,7 +130,7 @@ Partial Friend Class PeldevioDiab
 	
     Private Sub txtM_Trigl_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtM_Trigl.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If KeyAscii = 13 Then
+        If KeyAscii = System.Windows.Forms.Keys.Enter Then
             Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
             e.Handled = True
         End If
@@ -202,7 +202,7 @@ Partial Friend Class PeldevioDiab
 	
     Private Sub txtM_BT_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtM_BT.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If KeyAscii = 13 Then
+        If KeyAscii = System.Windows.Forms.Keys.Enter Then
             Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
             e.Handled = True
         End If
@@ -244,7 +244,7 @@ Partial Friend Class PeldevioDiab
 	
     Private Sub txtM_Vekt_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtM_Vekt.KeyPress
         Dim KeyAscii As Short = Asc(e.KeyChar)
-        If KeyAscii = 13 Then
+        If KeyAscii = System.Windows.Forms.Keys.Enter Then
             Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
             e.Handled = True
         End If

@@ -228,7 +228,7 @@ Partial Public Module modSkjSjekk
                 ' comparison. The allowed range is 0–140 self-checks per week.
                 If Antall > 140 Or Antall < 0 Then
                     ValueError = True
-                    MsgBox("Urimelig verdi for antall egenkontroller pr.uke!", 48, "MELDING")
+                    MsgBox("Urimelig verdi for antall egenkontroller pr.uke!", MsgBoxStyle.Exclamation, "MELDING")
                     Return "Error"
                 End If
             End If
@@ -236,7 +236,7 @@ Partial Public Module modSkjSjekk
                 ' Allowed range is 0–365 hypoglycaemias per year.
                 If Antall > 365 Or Antall < 0 Then
                     ValueError = True
-                    MsgBox("Urimelig verdi for antall hypoglykemier pr. år!", 48, "MELDING")
+                    MsgBox("Urimelig verdi for antall hypoglykemier pr. år!", MsgBoxStyle.Exclamation, "MELDING")
                     Return "Error"
                 End If
             End If
@@ -244,7 +244,7 @@ Partial Public Module modSkjSjekk
                 ' Allowed range is 1–7 exercise days per week; 0 is refused.
                 If Antall > 7 Or Antall < 1 Then
                     ValueError = True
-                    MsgBox("Urimelig verdi for antall mosjonsdager pr.uke!", 48, "MELDING")
+                    MsgBox("Urimelig verdi for antall mosjonsdager pr.uke!", MsgBoxStyle.Exclamation, "MELDING")
                     Return "Error"
                 End If
             End If
