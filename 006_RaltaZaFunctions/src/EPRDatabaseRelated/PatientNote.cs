@@ -197,9 +197,9 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     dt = OleDBRelated.GetOleDbData(Sql, connOleDb);
                 }
 
-                DateTime oldDate = new DateTime();
-                string oldPatientID = "";
-                string oldPatientInitials= "";
+                DateTime previousDate = new DateTime();
+                string previousPatientID = "";
+                string pendingNote= "";
                 int rowCount = 0;
                 DataRow dr2 = null;
 
@@ -216,7 +216,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     {
                         xDate = (DateTime)dr["xDate"];
                         if (rowCount == 0)
-                        { oldDate = xDate; oldPatientID = dr["PatientID"].ToString(); }
+                        { previousDate = xDate; previousPatientID = dr["PatientID"].ToString(); }
                         dr1["Date"] = xDate.ToString("yyyyMMdd HH:mm:ss");
                     }
                  
@@ -261,36 +261,36 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         // If there is more than one note at the same time, they are being concatenated into the row of their contact (dr2: the row before)
                         if (EPRsystem == EPRtypes.Infodoc || EPRsystem==EPRtypes.WinMed3)
                         {
-                            if (xDate != oldDate || dr["PatientID"].ToString() != oldPatientID || rowCount == dt.Rows.Count - 1)
+                            if (xDate != previousDate || dr["PatientID"].ToString() != previousPatientID || rowCount == dt.Rows.Count - 1)
                             {
-                                if ((xDate != oldDate || dr["PatientID"].ToString() != oldPatientID) && rowCount == dt.Rows.Count - 1)
+                                if ((xDate != previousDate || dr["PatientID"].ToString() != previousPatientID) && rowCount == dt.Rows.Count - 1)
                                 {
-                                    dr2["Note"] = oldPatientInitials.Replace("<BR><BR>", "<BR>");
+                                    dr2["Note"] = pendingNote.Replace("<BR><BR>", "<BR>");
                                     PatientNoteTable.Rows.Add(dr2);
                                     dr1["Note"] = TempString.Replace("<BR><BR>", "<BR>");
                                     PatientNoteTable.Rows.Add(dr1);
                                 }
-                                else if (xDate == oldDate && dr["PatientID"].ToString() == oldPatientID && rowCount == dt.Rows.Count - 1)
+                                else if (xDate == previousDate && dr["PatientID"].ToString() == previousPatientID && rowCount == dt.Rows.Count - 1)
                                 {
-                                    dr1["Note"] = (oldPatientInitials == "" ? TempString : oldPatientInitials + "<BR>" + TempString).Replace("<BR><BR>", "<BR>");
+                                    dr1["Note"] = (pendingNote == "" ? TempString : pendingNote + "<BR>" + TempString).Replace("<BR><BR>", "<BR>");
                                     PatientNoteTable.Rows.Add(dr1);
 
                                 }
                                 else
                                 {
-                                    dr2["Note"] = oldPatientInitials.Replace("<BR><BR>", "<BR>");
+                                    dr2["Note"] = pendingNote.Replace("<BR><BR>", "<BR>");
                                     PatientNoteTable.Rows.Add(dr2);
-                                    oldPatientInitials = "";
+                                    pendingNote = "";
                                 }
                             }
 
-                            if (oldPatientInitials == "")
+                            if (pendingNote == "")
                             {
-                                oldPatientInitials = TempString;
+                                pendingNote = TempString;
                             }
                             else
                             {
-                                oldPatientInitials = oldPatientInitials + "<BR>" + TempString;
+                                pendingNote = pendingNote + "<BR>" + TempString;
                             }
                         }
                         else if (EPRsystem == EPRtypes.Opus)
@@ -318,8 +318,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     }
 
 
-                    oldDate = xDate;
-                    oldPatientID = dr["PatientID"].ToString();
+                    previousDate = xDate;
+                    previousPatientID = dr["PatientID"].ToString();
                     dr2 = dr1;
                     rowCount += 1;
                 }

@@ -183,10 +183,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 }
                 #endregion
 
-                DateTime x = new DateTime();
-                x = DateTime.MinValue;
-                string y = "";
-                string z = "";
+                DateTime previousDate = new DateTime();
+                previousDate = DateTime.MinValue;
+                string previousPatientID = "";
+                string pendingNote = "";
                 int RecordNo = 0;
                 DataRow lastRow = NotesTable.NewRow();
 
@@ -199,7 +199,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (!(EPRrow["xDate"] == System.DBNull.Value))
                     {
                         noteDate = (DateTime)EPRrow["xDate"];
-                        if (RecordNo == 0) x = noteDate;
+                        if (RecordNo == 0) previousDate = noteDate;
 
                         newRow["Date"] = noteDate.ToString("yyyyMMdd HH:mm:ss");
                     }
@@ -227,38 +227,38 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         }
                         if (EPRsystem == EPRtypes.Infodoc | EPRsystem == EPRtypes.WinMed3)
                         {
-                            if (noteDate != x | EPRrow["PatientID"].ToString() != y | RecordNo == EPRData.Rows.Count - 1)
+                            if (noteDate != previousDate | EPRrow["PatientID"].ToString() != previousPatientID | RecordNo == EPRData.Rows.Count - 1)
                             {
-                                if (noteDate != x | EPRrow["PatientID"].ToString() != y && RecordNo == EPRData.Rows.Count - 1)
+                                if (noteDate != previousDate | EPRrow["PatientID"].ToString() != previousPatientID && RecordNo == EPRData.Rows.Count - 1)
                                 {
-                                    lastRow["Note"] = z.Replace("<BR><BR>", "<BR>");
+                                    lastRow["Note"] = pendingNote.Replace("<BR><BR>", "<BR>");
                                     NotesTable.Rows.Add(lastRow);
 
                                     newRow["Note"] = Note.Replace("<BR><BR>", "<BR>");
                                     NotesTable.Rows.Add(newRow);
                                 }
-                                else if (noteDate == x && EPRrow["PatientID"].ToString() == y && RecordNo == EPRData.Rows.Count - 1)
+                                else if (noteDate == previousDate && EPRrow["PatientID"].ToString() == previousPatientID && RecordNo == EPRData.Rows.Count - 1)
                                 {
-                                    newRow["Note"] = (z + "<BR>" + Note).Replace("<BR><BR>", "<BR>");
+                                    newRow["Note"] = (pendingNote + "<BR>" + Note).Replace("<BR><BR>", "<BR>");
                                     NotesTable.Rows.Add(newRow);
                                 }
                                 else
                                 {
                                     if (RecordNo > 0)
                                     {
-                                        lastRow["Note"] = z.Replace("<BR><BR>", "<BR>");
+                                        lastRow["Note"] = pendingNote.Replace("<BR><BR>", "<BR>");
                                         NotesTable.Rows.Add(lastRow);
                                     }
-                                    z = "";
+                                    pendingNote = "";
                                 }
                             }
-                            if (z == "")
+                            if (pendingNote == "")
                             {
-                                z = Note;
+                                pendingNote = Note;
                             }
                             else
                             {
-                                z = z + "<BR>" + Note;
+                                pendingNote = pendingNote + "<BR>" + Note;
                             }
                         }
 
@@ -287,8 +287,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             NotesTable.Rows.Add(newRow);
                         }
                     }
-                    x = noteDate;
-                    y = EPRrow["PatientID"].ToString();
+                    previousDate = noteDate;
+                    previousPatientID = EPRrow["PatientID"].ToString();
                     lastRow = NotesTable.NewRow();
                     lastRow.ItemArray = newRow.ItemArray;
                     RecordNo++;
