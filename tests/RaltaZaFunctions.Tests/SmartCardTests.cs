@@ -59,7 +59,7 @@ namespace RaltaZaFunctions.Tests
         [Fact]
         public void LoginGivesTheCardCredentialAsUserNameAndThePinAsPassword()
         {
-            // The PIN as b_Click leaves it. A box (Login's catch) would block its thread, so the test waits a while only.
+            // The PIN as LoginButton_Click leaves it. A box (Login's catch) would block its thread, so the test waits a while only.
             SmartCard.pin = "4711";
             X509Certificate2 cert = SmartCard.GetClientCertificate();
             SmartCard.UserLoginInfo login = new SmartCard.UserLoginInfo();

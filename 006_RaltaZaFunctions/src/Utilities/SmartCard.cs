@@ -24,7 +24,7 @@ namespace RaltaZa.Functions.Utilities
             #region SmartCardLogon
 
         /// <summary>
-        /// Shows a modal PIN dialog; the certificate is read before the dialog so b_Click can use
+        /// Shows a modal PIN dialog; the certificate is read before the dialog so LoginButton_Click can use
         /// it. If no certificate is chosen, cert stays null and Login does nothing.
         /// </summary>
         public void SmartCardLogon()
@@ -33,50 +33,50 @@ namespace RaltaZa.Functions.Utilities
             // args, can reach it.
             cert = GetClientCertificate();
 
-            Form b = new Form();
-            b.Height = 75;
-            b.Width = 165;
-            b.MaximizeBox = false;
-            b.MinimizeBox = false;
-            b.ControlBox = false;
+            Form pinForm = new Form();
+            pinForm.Height = 75;
+            pinForm.Width = 165;
+            pinForm.MaximizeBox = false;
+            pinForm.MinimizeBox = false;
+            pinForm.ControlBox = false;
             // The form and control names are looked up by string in the click handlers, so
             // renaming any of them breaks those lookups.
-            b.Name = "frmCaCLogin";
-            b.Text = "Enter Pin";
-            b.FormBorderStyle = FormBorderStyle.FixedSingle;
+            pinForm.Name = "frmCaCLogin";
+            pinForm.Text = "Enter Pin";
+            pinForm.FormBorderStyle = FormBorderStyle.FixedSingle;
 
-            TextBox t = new TextBox();
-            t.Name = "txtCaCLogin";
-            t.PasswordChar = '*';
-            t.Width = 152;
+            TextBox pinBox = new TextBox();
+            pinBox.Name = "txtCaCLogin";
+            pinBox.PasswordChar = '*';
+            pinBox.Width = 152;
          
-            b.Controls.Add(t);
+            pinForm.Controls.Add(pinBox);
 
-            Button loginb = new Button();
-            loginb.FlatStyle = FlatStyle.Flat;
-            loginb.Text = "Login";
-            loginb.Name = "butCacLogin";
-            loginb.Click += new EventHandler(b_Click);
+            Button loginButton = new Button();
+            loginButton.FlatStyle = FlatStyle.Flat;
+            loginButton.Text = "Login";
+            loginButton.Name = "butCacLogin";
+            loginButton.Click += new EventHandler(LoginButton_Click);
 
-            Button cancelb = new Button();
-            cancelb.Text = "Cancel";
-            cancelb.FlatStyle = FlatStyle.Flat;
-            cancelb.Name = "butCancel";
-            cancelb.Click += new EventHandler(c_Click);
+            Button cancelButton = new Button();
+            cancelButton.Text = "Cancel";
+            cancelButton.FlatStyle = FlatStyle.Flat;
+            cancelButton.Name = "butCancel";
+            cancelButton.Click += new EventHandler(CancelButton_Click);
 
-            b.Controls.Add(loginb);
-            b.Controls.Add(cancelb);
+            pinForm.Controls.Add(loginButton);
+            pinForm.Controls.Add(cancelButton);
             // Controls start at the top-left corner; the buttons are moved down below the text box
             // and Cancel is placed right of Login with a 2 pixel gap.
-            b.Controls["butCacLogin"].Top += 20;
-            b.Controls["butCancel"].Left += b.Controls["butCacLogin"].Width + 2;
-            b.Controls["butCancel"].Top += 20;
-            b.TopMost = true;
-            // Blocks until the form is closed; hiding it in b_Click also ends this call.
-            b.ShowDialog();            
+            pinForm.Controls["butCacLogin"].Top += 20;
+            pinForm.Controls["butCancel"].Left += pinForm.Controls["butCacLogin"].Width + 2;
+            pinForm.Controls["butCancel"].Top += 20;
+            pinForm.TopMost = true;
+            // Blocks until the form is closed; hiding it in LoginButton_Click also ends this call.
+            pinForm.ShowDialog();            
        }
 
-        private void c_Click(object sender, EventArgs e)
+        private void CancelButton_Click(object sender, EventArgs e)
         {
             // Assumes forms named frmHome and frmLogin are open; if either is missing, the indexer
             // returns null and this throws.
@@ -85,7 +85,7 @@ namespace RaltaZa.Functions.Utilities
             Application.OpenForms["frmCaCLogin"].Close();
         }
 
-        private void b_Click(object sender, EventArgs e)
+        private void LoginButton_Click(object sender, EventArgs e)
         {
             // The PIN is copied into a static field so Login can read it after the dialog is
             // hidden.
