@@ -248,7 +248,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
         public static System.Collections.Generic.Dictionary<string, string> LoadPatientContactsToDictionary(EPRtypes EPRsystem, string PatientID, string CareProviderID, DateTime FromDate, DateTime ToDate, string Argument, OleDbConnection connOleDb, OdbcConnection connOdbc)
         {
-            System.Collections.Generic.Dictionary<string, string> dicYearMonth = new System.Collections.Generic.Dictionary<string, string>();
+            System.Collections.Generic.Dictionary<string, string> contactTypeByKey = new System.Collections.Generic.Dictionary<string, string>();
             DataSet dsEPR = new DataSet();
             dsEPR = Contact.GetContactData(EPRsystem, PatientID ?? "", CareProviderID ?? "", FromDate, ToDate, Argument,
                                 connOleDb, connOdbc, dsEPR);
@@ -270,12 +270,12 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         string contTypeKey = "";
                         if (!rowPat["ContactType"].Equals(System.DBNull.Value))
                             contTypeKey = rowPat["ContactType"].ToString().Trim();
-                        if (!dicYearMonth.ContainsKey(key)) dicYearMonth.Add(key, contTypeKey);
+                        if (!contactTypeByKey.ContainsKey(key)) contactTypeByKey.Add(key, contTypeKey);
                     }
                 }
             }
 
-            return dicYearMonth;
+            return contactTypeByKey;
         }
     }
 }

@@ -32,8 +32,6 @@ namespace RaltaZa.Functions.Utilities
                     // Connect
                     session.Open(sessionOptions);
 
-                    // This value is computed but never used.
-                    string dateOfLogin = DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture);
 
                     TransferOperationResult transferResult;
                     // A missing file is reported and treated as success, not as an error.

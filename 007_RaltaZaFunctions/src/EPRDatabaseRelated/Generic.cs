@@ -443,16 +443,16 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             string fdato = infodocCaption[3];
             string ident = infodocCaption[4].Trim();
 
-            string[] dummy = signeringstekst.Split(new char[] {' '});
-            string CareProviderLastName = dummy[dummy.Length - 1];
+            string[] nameParts = signeringstekst.Split(new char[] {' '});
+            string CareProviderLastName = nameParts[nameParts.Length - 1];
             int j = 0;
             string CareProviderFirstName = "";
-            while (j < dummy.Length - 1)
+            while (j < nameParts.Length - 1)
             {
-                CareProviderFirstName = CareProviderFirstName + dummy[j] + " ";
+                CareProviderFirstName = CareProviderFirstName + nameParts[j] + " ";
                 j++;
             }
-            CareProviderFirstName = CareProviderFirstName.TrimEnd((char[]) null);
+            CareProviderFirstName = CareProviderFirstName.TrimEnd();
 
             DataSet dsoleDb = new DataSet();
             dsoleDb = CareProvider.GetCareProviderData(EPRsystem, "", "", DateTime.Today, DateTime.Today, connOleDb, null, dsoleDb);
@@ -484,16 +484,16 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 }
                 else
                 {
-                    dummy = patient.Split(new char[] {' '});
-                    CareProviderLastName = dummy[dummy.Length - 1];
+                    nameParts = patient.Split(new char[] {' '});
+                    CareProviderLastName = nameParts[nameParts.Length - 1];
                     j = 0;
                     CareProviderFirstName = "";
-                    while (j < dummy.Length - 1)
+                    while (j < nameParts.Length - 1)
                     {
-                        CareProviderFirstName = CareProviderFirstName + dummy[j] + " ";
+                        CareProviderFirstName = CareProviderFirstName + nameParts[j] + " ";
                         j++;
                     }
-                    CareProviderFirstName = CareProviderFirstName.TrimEnd((char[]) null);
+                    CareProviderFirstName = CareProviderFirstName.TrimEnd();
 
                     if (dr["LastName"].ToString().ToLower() == CareProviderLastName.ToLower())
                     {

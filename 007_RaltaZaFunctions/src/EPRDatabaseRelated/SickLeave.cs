@@ -111,7 +111,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         if (typeData != "")
                         {
                             string[] data = drInfodoc["Type"].ToString().Split(new string[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
-                            CultureInfo enUS = CultureInfo.CreateSpecificCulture("nb-NO");
+                            CultureInfo norwegian = CultureInfo.CreateSpecificCulture("nb-NO");
 
                             for (int i = 0; i < data.Length; i++)
                             {
@@ -131,8 +131,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                     {
                                         prosentData = "100";
                                     }
-                                    DateTime fraDato = Convert.ToDateTime(peridoData.Split(new char[] { '-' })[0], enUS);
-                                    DateTime tilDato = Convert.ToDateTime(peridoData.Split(new char[] { '-' })[1], enUS);
+                                    DateTime fraDato = Convert.ToDateTime(peridoData.Split(new char[] { '-' })[0], norwegian);
+                                    DateTime tilDato = Convert.ToDateTime(peridoData.Split(new char[] { '-' })[1], norwegian);
                                     string prosent = prosentData.Substring(0, prosentData.IndexOf("%")).Replace(" ", "");
 
                                     fraDatoListe.Add(fraDato);

@@ -35,7 +35,6 @@ namespace RaltaZa.Functions.Utilities
                 {
                     // Connect
                     session.Open(sessionOptions);
-                    string strDato = DateTime.Now.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture);
 
                     // Download files
                     if (session.FileExists(remotePath+fileName))
