@@ -136,7 +136,6 @@ Partial Module modFellesRappInnsend
                     sOutput.Append(vbCrLf)
                     sOutput.Append("   </listepasient>")
                 Catch ex As Exception
-                    Dim blah As Exception = ex
                     'Do nothing.
                 End Try
             End If
@@ -239,7 +238,6 @@ Partial Module modFellesRappInnsend
                     sOutput.Append(vbCrLf)
                     sOutput.Append("   </listepasient>")
                 Catch ex As Exception
-                    Dim blah As Exception = ex
                     'Do nothing.
                 End Try
             End If
@@ -366,19 +364,16 @@ Partial Module modFellesRappInnsend
         Try
             System.IO.File.Delete(strRappDBNavn)
         Catch ex As Exception
-            Dim Hmm As Exception = ex
         End Try
 
         Try
             System.IO.File.Delete(MinPrFil)
         Catch ex As Exception
-            Dim Mmm As Exception = ex
         End Try
 
         Try
             System.IO.File.Delete(XMLFilNavn)
         Catch ex As Exception
-            Dim Xmm As Exception = ex
         End Try
 
     End Sub
@@ -558,7 +553,7 @@ LukkSkjemaFeil:
     Public Sub AapneVisionODBC()
 
         Dim i As Integer    'Type Integer
-        Dim OK As Boolean   'Type Boolean
+        Dim openFeilet As Boolean   'Type Boolean
         Dim FunketStreng As Integer
         Dim ConnectionStringer(10) As String
         Dim ODBCDriverName, DatabaseAlias As String
@@ -594,20 +589,18 @@ LukkSkjemaFeil:
         ConnectionStringer(3) = "Data Source=YOUR_DB_USER/YOUR_DB_PASSWORD@//" & DatabaseAlias & ";"
         ConnectionStringer(4) = "Driver={Oracle ODBC Driver};Dbq=" & DatabaseAlias & ";Uid=YOUR_DB_USER;Pwd=YOUR_DB_PASSWORD"
 
-        ' OK is True when Open failed. The first connection string that opens stops the loop, and
-        ' its index is kept in FunketStreng.
+        ' The first connection string that opens stops the loop, and its index is kept in FunketStreng.
         For i = 1 To 4
-            OK = False
+            openFeilet = False
             Try
                 ODBCVisionConn = New System.Data.Odbc.OdbcConnection(ConnectionStringer(i))
                 ODBCVisionConn.Open()
             Catch ex As Exception
-                Dim huh As Exception = ex
-                OK = True
+                openFeilet = True
             Finally
             End Try
 
-            If OK = False Then
+            If openFeilet = False Then
                 FunketStreng = i
                 Exit For
             End If
