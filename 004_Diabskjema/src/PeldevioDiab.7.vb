@@ -357,7 +357,7 @@ Partial Friend Class PeldevioDiab
     Private Sub txtDiagAar_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtDiagAar.Leave
         Tekstnavn = txtDiagAar
         ' The year of mFDato is passed in as a four-digit string.
-        Dim strTmp As String = SjekkAar((Tekstnavn.Text.Trim), CStr(mFDato.ToString("yyyy")))
+        Dim strTmp As String = SjekkAar((Tekstnavn.Text.Trim), mFDato.ToString("yyyy"))
         ' Only a result other than empty or "Error" replaces the text and clears ValueError.
         ' Otherwise ValueError keeps the value it already had.
         If strTmp <> "" And strTmp <> "Error" Then

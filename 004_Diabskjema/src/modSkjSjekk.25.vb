@@ -71,7 +71,7 @@ Partial Module modSkjSjekk
 		tmpSep = 0
 		Dosetall = ""
 		Dosetekst = ""
-		TmpString = CStr(Text)
+		TmpString = Text
 		tmpSep = InStr(TmpString, Separator)
 		Do
 			If tmpSep > 0 Then

@@ -115,7 +115,7 @@ Module StartUp
                 Shell(Application.StartupPath + "\" + Project, AppWinStyle.NormalFocus, False)
             Else
                 ' The trigger is stopped only when no Project is given. The result is not used.
-                Dim dummy As Integer = KillProcess("Dormelix_trigger")
+                KillProcess("Dormelix_trigger")
                 'Bruk klient-installasjonen som ikke kan karteleggers på klienten til å kjøre Winmed-KIS etterpå.
                 Shell(Application.StartupPath + "\Winmed\NOKklnt.exe", AppWinStyle.NormalFocus, False)
             End If
@@ -175,7 +175,7 @@ Module StartUp
                 End If
                 Shell(Application.StartupPath + "\" + Project, AppWinStyle.NormalFocus, False)
             Else
-                Dim dummy As Integer = KillProcess("Dormelix_trigger")
+                KillProcess("Dormelix_trigger")
                 'Bruk klient-installasjonen som ikke kan karteleggers på klienten til å kjøre Plenario etterpå.
                 Shell(Application.StartupPath + "\Plenario\NOKklnt.exe", AppWinStyle.NormalFocus, False)
             End If
@@ -232,7 +232,7 @@ Module StartUp
                 End If
                 Shell(Application.StartupPath + "\" + Project, AppWinStyle.NormalFocus, False)
             Else
-                Dim dummy As Integer = KillProcess("Dormelix_trigger")
+                KillProcess("Dormelix_trigger")
                 'Bruk klient-installasjonen som ikke kan karteleggers på klienten til å kjøre PV-KIS etterpå.
                 Shell(Application.StartupPath + "\Vision\NOKklnt.exe", AppWinStyle.NormalFocus, False)
             End If
@@ -285,7 +285,7 @@ Module StartUp
                 End If
                 Shell(Application.StartupPath + "\" + Project, AppWinStyle.NormalFocus, False)
             Else
-                Dim dummy As Integer = KillProcess("Dormelix_trigger")
+                KillProcess("Dormelix_trigger")
                 'Bruk klient-installasjonen som ikke kan karteleggers på klienten til å kjøre Systemansat etterpå.
                 Shell(Application.StartupPath + "\SystemX\NOKklnt.exe", AppWinStyle.NormalFocus, False)
             End If
@@ -335,7 +335,7 @@ Module StartUp
                 End If
                 Shell(Application.StartupPath + "\" + Project, AppWinStyle.NormalFocus, False)
             Else
-                Dim dummy As Integer = KillProcess("Dormelix_trigger")
+                KillProcess("Dormelix_trigger")
                 'Bruk klient-installasjonen som ikke kan karteleggers på klienten til å kjøre CGM-EPJ etterpå.
                 Shell(Application.StartupPath + "\CGM\NOKklnt.exe", AppWinStyle.NormalFocus, False)
             End If

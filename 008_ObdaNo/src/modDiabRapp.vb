@@ -469,7 +469,7 @@ BlankRetur:
                     If NAar = !GjeldendeAar Then
                         If Not IsDBNull(!DatoRapp) Then
                             If IsDate(!DatoRapp) Then
-                                If CStr(Format(!DatoRapp, "yyyy")) = NAar Then
+                                If Format(!DatoRapp, "yyyy") = NAar Then
                                     AarsRappSkrevet = True
                                     TestDatoRapp = DateAdd(VB.DateInterval.Year, -1, !DatoRapp)
                                     strAarSistSkrevet = Format(TestDatoRapp, "yyyy")

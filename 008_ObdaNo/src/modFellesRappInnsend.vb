@@ -191,7 +191,7 @@ Partial Module modFellesRappInnsend
         ' buffer, longer values come back cut short.
         If GetPrivateProfileString(strSECTION, strKey, sDef, sWork,
                              lSize, strIniFile) > 0 Then
-            s = CStr(sWork)
+            s = sWork
             sRet = s
             ' The buffer is padded with spaces and the API ends the value with a null character;
             ' everything from that null on is dropped before trimming.
