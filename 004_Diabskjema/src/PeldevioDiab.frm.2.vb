@@ -51,7 +51,7 @@ Partial Friend Class PeldevioDiab
             'Vise kost
             If myPeldevioDiab.lblKost.Caption = "ja" Then
                 ' Diet-only treatment without chkFastMed forces all medication answers to "nei"
-                ' and clears the insulin administration answer. The lblKost test at 153 is then
+                ' and clears the insulin administration answer. The medication test below that sets lblKost is then
                 ' skipped, so these values cannot flip it back.
                 myPeldevioDiab.lblMet.Caption = "nei"
                 myPeldevioDiab.lblMet.ActiveCaption = "nei"
@@ -268,7 +268,7 @@ Partial Friend Class PeldevioDiab
             myPeldevioDiab.lblHjerneslagDebut.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(15658734)
         End If
 
-        ' lblLaser opens only for the caption "laserbeh.", and the divisor at 414 uses the same
+        ' lblLaser opens only for the caption "laserbeh.", and the StatusTeller count below uses the same
         ' test.
         If myPeldevioDiab.lblRetinopati.Caption = "laserbeh." Then
             myPeldevioDiab.lblLaser.CtlEnabled = True

@@ -221,7 +221,7 @@ Partial Public Module modSkjSjekk
                         frmPV.ListBox1.ValueMember = "Id" ' The column that provides the value
                         frmPV.ShowDialog()
                         ' SelectedItem is a row of dataTable, so indexes 1–5 follow the column
-                        ' order added at 174–179.
+                        ' order they are added to dataTable above.
                         mPasID = frmPV.ListBox1.SelectedItem(1).ToString
                         mPasNavn = frmPV.ListBox1.SelectedItem(2).ToString
                         dob = frmPV.ListBox1.SelectedItem(3)
@@ -300,7 +300,7 @@ Partial Public Module modSkjSjekk
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
             Dim oCmdOleDb As New OleDb.OleDbCommand
             oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
-            ' Removes the quotes added at 184 or 108 so the parameter holds the bare ID.
+            ' Removes the quotes put around mPasID above so the parameter holds the bare ID.
             oCmdOleDb.Parameters.AddWithValue("@patientId", mPasID.Trim("'"c))
             DataReader = oCmdOleDb.ExecuteReader()
         Catch ex As Exception
