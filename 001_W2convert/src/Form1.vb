@@ -846,8 +846,8 @@ Public Class Form1
                     If connOleDb.State = ConnectionState.Closed Then connOleDb.Open()
                 Catch ex3 As Exception
                     If TestMode Then MsgBox("Tredje innlogging feilet - tester med passord")
-                    Dim regnmLoginpswData As String = ""
-                    Dim regnmLoginpswDataSA As String = ""
+                    Dim loginPassord As String = ""
+                    Dim loginBruker As String = ""
                     Try
                         If Not MaskinLogin = "" Then
                             MaskinLogin = IniFile.DeHex(MaskinLogin)
@@ -855,14 +855,14 @@ Public Class Form1
 
                             If MaskinLogin.Contains("#") Then
                                 Dim LastPound As Integer = MaskinLogin.LastIndexOf("#")
-                                regnmLoginpswData = MaskinLogin.Substring(0, LastPound)
-                                regnmLoginpswDataSA = MaskinLogin.Substring(LastPound + 1)
+                                loginPassord = MaskinLogin.Substring(0, LastPound)
+                                loginBruker = MaskinLogin.Substring(LastPound + 1)
                             Else
-                                regnmLoginpswData = MaskinLogin
+                                loginPassord = MaskinLogin
                             End If
                         End If
 
-                        connstring = "Provider=SQLOLEDB;Data Source=" & SQLserverName & ";Initial Catalog=" & DatabaseName & ";Connect Timeout=100;User Id=" & regnmLoginpswDataSA & ";Password=" & regnmLoginpswData & ";"
+                        connstring = "Provider=SQLOLEDB;Data Source=" & SQLserverName & ";Initial Catalog=" & DatabaseName & ";Connect Timeout=100;User Id=" & loginBruker & ";Password=" & loginPassord & ";"
                         connOleDb = New OleDbConnection(connstring)
                         If connOleDb.State = ConnectionState.Closed Then connOleDb.Open()
 

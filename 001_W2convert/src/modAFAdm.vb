@@ -291,39 +291,39 @@ Module modAFAdm
         StatusTxt(0) = Dato & Tekst
     End Sub
     ''' <summary>
-    ''' Expects exactly two dots in DatoText. With fewer, Btall becomes 0 and Mid gets a negative
+    ''' Expects exactly two dots in DatoText. With fewer, punktPos becomes 0 and Mid gets a negative
     ''' length, which raises an error.
     ''' </summary>
     Public Function ByggSQLDato(ByRef DatoText As Object, ByRef IJSys As String) As String
         'Funksjon som bygger opp en dato som kan "forstås" av SQL-database.
 
 
-        Dim Ltall, Btall As Integer
+        Dim startPos, punktPos As Integer
         Dim Dag, Mnd, Aar As String
         ' "2020.01.31" gives "'2020-01-31'", including the quotes.
         If IJSys = "PV" Then 'profdata (datoformat blir 2020.01.01)
-            Ltall = 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Aar = Mid(DatoText, Ltall, Btall - Ltall)
-            Ltall = Btall + 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Mnd = Mid(DatoText, Ltall, Btall - Ltall)
+            startPos = 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Aar = Mid(DatoText, startPos, punktPos - startPos)
+            startPos = punktPos + 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Mnd = Mid(DatoText, startPos, punktPos - startPos)
 
-            Dag = Mid(DatoText, Btall + 1, Len(DatoText) - Btall)
+            Dag = Mid(DatoText, punktPos + 1, Len(DatoText) - punktPos)
 
             ByggSQLDato = "'" & Aar & "-" & Mnd & "-" & Dag & "'"
 
         ElseIf IJSys = "WM" Then
             'Wisomed
-            Ltall = 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Dag = Mid(DatoText, Ltall, Btall - Ltall)
+            startPos = 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Dag = Mid(DatoText, startPos, punktPos - startPos)
 
-            Ltall = Btall + 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Mnd = Mid(DatoText, Ltall, Btall - Ltall)
+            startPos = punktPos + 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Mnd = Mid(DatoText, startPos, punktPos - startPos)
 
-            Aar = Mid(DatoText, Btall + 1, Len(DatoText) - Btall)
+            Aar = Mid(DatoText, punktPos + 1, Len(DatoText) - punktPos)
 
             ' "04.02.2013" gives "{02/04/2013}", with day and month swapped.
             ByggSQLDato = "{" & Mnd & "/" & Dag & "/" & Aar & "}"
@@ -336,15 +336,15 @@ Module modAFAdm
             'Dersom det er bedre å bruke formatet ÅÅÅÅ.MM.DD(kan fungere bedre med sorteringen)
             'må også årstallet i Journalsystemene byttes om. Dataene skrives ikke om, bare måten de tolkes.
 
-            Ltall = 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Dag = Mid(DatoText, Ltall, Btall - Ltall)
+            startPos = 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Dag = Mid(DatoText, startPos, punktPos - startPos)
 
-            Ltall = Btall + 1
-            Btall = InStr(Ltall, DatoText, ".")
-            Mnd = Mid(DatoText, Ltall, Btall - Ltall)
+            startPos = punktPos + 1
+            punktPos = InStr(startPos, DatoText, ".")
+            Mnd = Mid(DatoText, startPos, punktPos - startPos)
 
-            Aar = Mid(DatoText, Btall + 1, Len(DatoText) - Btall)
+            Aar = Mid(DatoText, punktPos + 1, Len(DatoText) - punktPos)
 
             ' "04.02.2013" gives "02/04/2013" with no quotes. The year is copied as it stands.
             ByggSQLDato = Mnd & "/" & Dag & "/" & Aar
