@@ -455,12 +455,12 @@ Partial Public Module modSkjSjekk
         End Try
 
 
-        Dim wXspire As Date = Nothing
+        Dim wTakstDato As Date = Nothing
 
         Do While rs.Read()
 
             If Not IsDBNull(rs("xDate")) Then
-                wXspire = rs("xDate")
+                wTakstDato = rs("xDate")
                 Exit Do
             End If
         Loop
@@ -469,7 +469,7 @@ Partial Public Module modSkjSjekk
         If ptOleDB.State = ConnectionState.Open Then ptOleDB.Close()
 
 
-        HentSystemXTakst = wXspire
+        HentSystemXTakst = wTakstDato
 
     End Function
 
@@ -501,17 +501,17 @@ Partial Public Module modSkjSjekk
         End Try
 
         Dim xRow As DataRow
-        Dim wXspire As Date = Nothing
+        Dim wTakstDato As Date = Nothing
 
         For Each xRow In xDT.Rows
             If Not IsDBNull(xRow("xDate")) Then
-                wXspire = xRow("xDate")
+                wTakstDato = xRow("xDate")
                 Exit For
             End If
         Next
 
 
-        HentVisionTakst = wXspire
+        HentVisionTakst = wTakstDato
 
     End Function
 

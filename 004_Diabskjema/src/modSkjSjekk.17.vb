@@ -228,7 +228,7 @@ Partial Public Module modSkjSjekk
     ''' </summary>
     Public Function KonvPasID(ByRef InnPasID As String, ByRef TilNum As Boolean) As String
         Dim Feil As Boolean
-        Dim Byt, Pos, Pos2 As Integer
+        Dim pasNum, Pos, Pos2 As Integer
         Dim DelT As String
 
         Dim Aar As String
@@ -243,7 +243,7 @@ Partial Public Module modSkjSjekk
         Dim EnsAuto As Boolean
 
         Feil = False
-        Byt = 0
+        pasNum = 0
         ResPasID = ""
 
         'Håndterer det som evt. kommer inn med Null ==> EnsAuto settes til False
@@ -269,12 +269,12 @@ Partial Public Module modSkjSjekk
                         ' A to F map to 10 to 15, the usual hexadecimal digit values.
                         Pos = Pos + 9
                     End If
-                    Byt = (Byt * 16) + Pos
+                    pasNum = (pasNum * 16) + Pos
                 Next
                 Pos2 = InStr(1, "ABCDEFGHIJKLMNOPQRSTUVWXYZ", Mid(InnPasID, 3, 1))
                 If Pos2 = 0 Then Feil = True
                 ' The letter's alphabet position, 1 to 26, goes in the hundred-thousands place.
-                Byt = (Pos2 * 100000) + Byt
+                pasNum = (Pos2 * 100000) + pasNum
                 Aar = Left(InnPasID, 2)
                 'Teste at verdi er innen datointervallet 1-31
                 If IsNumeric(Aar) Then
@@ -285,9 +285,9 @@ Partial Public Module modSkjSjekk
                 If Pos2 < 1 Or Pos2 > 31 Then Feil = True
                 ' The leading two digits, 1 to 31, go in the ten-millions place; the largest
                 ' result, 312665535, still fits an Integer.
-                Byt = (Pos2 * 10000000) + Byt
+                pasNum = (Pos2 * 10000000) + pasNum
             End If
-            If Not Feil Then ResPasID = CStr(Byt)
+            If Not Feil Then ResPasID = CStr(pasNum)
         Else
 
             Aar = " "

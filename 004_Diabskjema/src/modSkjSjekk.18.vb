@@ -373,16 +373,16 @@ Start0:
     End Sub
     Function SjekkRappMelding() As Boolean
         On Error GoTo L0
-        Dim mydbg, mydda As Short
+        Dim mnd, dag As Short
         Dim recX As DAO.Recordset
         Dim blnFant As Boolean
 
         ' Reminders are only checked from 15 January to 31 March. Earlier exits return False.
-        mydbg = Now.Month
-        If mydbg > 3 Then Exit Function
-        If mydbg = 1 Then
-            mydda = Now.Day
-            If mydda < 15 Then Exit Function
+        mnd = Now.Month
+        If mnd > 3 Then Exit Function
+        If mnd = 1 Then
+            dag = Now.Day
+            If dag < 15 Then Exit Function
         End If
         ' No reminder is given when the stored report date already falls in the current year.
         If Now.Year = XSkrevetDato.Year Then Exit Function

@@ -406,8 +406,8 @@ Partial Public Module modSkjSjekk
         ' A missing or "0" centre ID opens the frmNOKLUSnr dialog modally before the version check
         ' runs.
         If strSenterID = "" Or strSenterID = "0" Then
-            Dim frmMyNyValnevik As New frmNOKLUSnr
-            frmMyNyValnevik.ShowDialog()
+            Dim frmNr As New frmNOKLUSnr
+            frmNr.ShowDialog()
         End If
 
 

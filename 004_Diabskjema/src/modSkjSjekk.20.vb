@@ -34,12 +34,12 @@ Partial Public Module modSkjSjekk
             Try
                 Dim ShellReturn As Integer = 0
 
-                Dim Opph As String = DormelixOmr & "\Setup\"
+                Dim setupOmr As String = DormelixOmr & "\Setup\"
                 ' Dir returns an empty string when the Setup folder is missing. No exception is
                 ' raised then, so the second warning is shown.
-                If Dir(Opph, FileAttribute.Directory) <> vbNullString Then
+                If Dir(setupOmr, FileAttribute.Directory) <> vbNullString Then
                     'Setter i gang oppdatering
-                    ShellReturn = Shell("""" & Opph & "\Setup.exe"" " & Opph, AppWinStyle.NormalFocus)
+                    ShellReturn = Shell("""" & setupOmr & "\Setup.exe"" " & setupOmr, AppWinStyle.NormalFocus)
                     PeldevioDiab.DefInstance.Dispose()
                     Application.DoEvents()
                     ' Setup.exe runs on its own, so this program quits without waiting for it.

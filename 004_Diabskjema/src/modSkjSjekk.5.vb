@@ -181,9 +181,9 @@ Partial Public Module modSkjSjekk
         Dim DataAdapter As New OdbcDataAdapter(SQLsetn, ODBCVisionConn)
         DataAdapter.SelectCommand.Parameters.AddWithValue("PAT_ID", mPasID)
         Dim CmdBuilder As New OdbcCommandBuilder(DataAdapter)
-        Dim DsMI As New DataSet
-        Dim DtbMIN As New DataTable
-        Dim DtrOI As DataRow
+        Dim dsVision As New DataSet
+        Dim dtVision As New DataTable
+        Dim drVision As DataRow
         Dim NoRow As Integer
         Dim DTNavn As String
 
@@ -193,11 +193,11 @@ Partial Public Module modSkjSjekk
                 DTNavn = "Kjonn"
                 ' If this query fails, the form is disposed, the application exits and End stops
                 ' execution at once.
-                NoRow = DataAdapter.Fill(DsMI, DTNavn)
-                DtbMIN = DsMI.Tables(DTNavn)
+                NoRow = DataAdapter.Fill(dsVision, DTNavn)
+                dtVision = dsVision.Tables(DTNavn)
                 ' If no patient row is found, this throws and the application exits through the
                 ' Catch below.
-                DtrOI = DtbMIN.Rows(0)
+                drVision = dtVision.Rows(0)
 
             Catch ex As Exception
 
@@ -239,7 +239,7 @@ Partial Public Module modSkjSjekk
 
             ' The sex is trimmed and upper-cased. An empty value becomes one space and "F" becomes
             ' "K". Other values are kept as read.
-            If IsDBNull(DtrOI.Item("PAT_SEX")) = False Then mPasKjonn = DtrOI.Item("PAT_SEX").ToString.Trim.ToUpper
+            If IsDBNull(drVision.Item("PAT_SEX")) = False Then mPasKjonn = drVision.Item("PAT_SEX").ToString.Trim.ToUpper
 
             If mPasKjonn = "" Then mPasKjonn = " "
             If UCase(mPasKjonn) = "F" Then mPasKjonn = "K"
@@ -268,16 +268,16 @@ Partial Public Module modSkjSjekk
         DataAdapter = New OdbcDataAdapter(SQLsetn, ODBCVisionConn)
         DataAdapter.SelectCommand.Parameters.AddWithValue("PAT_ID", mPasID)
         CmdBuilder = New OdbcCommandBuilder(DataAdapter)
-        DsMI = New DataSet
-        DtbMIN = New DataTable
+        dsVision = New DataSet
+        dtVision = New DataTable
 
         Try
 
             Try
 
                 DTNavn = "Lab"
-                NoRow = DataAdapter.Fill(DsMI, DTNavn)
-                DtbMIN = DsMI.Tables(DTNavn)
+                NoRow = DataAdapter.Fill(dsVision, DTNavn)
+                dtVision = dsVision.Tables(DTNavn)
 
             Catch ex As Exception
 
@@ -320,13 +320,13 @@ Partial Public Module modSkjSjekk
 
         Try
 
-            For Each DtrOI In DtbMIN.Rows
+            For Each drVision In dtVision.Rows
 
-                TestDato = SjkDato(DtrOI.Item("SPECIMEN_TAKEN_TS"))
+                TestDato = SjkDato(drVision.Item("SPECIMEN_TAKEN_TS"))
 
                 ItemN = 0
                 ItemNTxt = ""
-                IntTestNr = CInt(SjkNum(DtrOI.Item("ANALYSIS_ID")))
+                IntTestNr = CInt(SjkNum(drVision.Item("ANALYSIS_ID")))
 
                 If IntTestNr > 0 Then
 
@@ -340,9 +340,9 @@ Partial Public Module modSkjSjekk
 
                             ItemN = i
 
-                            If IsDBNull(DtrOI.Item("RES_TXT")) = False Then
+                            If IsDBNull(drVision.Item("RES_TXT")) = False Then
 
-                                ItemNTxt = DtrOI.Item("RES_TXT")
+                                ItemNTxt = drVision.Item("RES_TXT")
 
                             End If
 

@@ -9,7 +9,7 @@ Partial Module modSkjSjekk
     Private Sub HentInfodocLabBT()
 
         Dim i As Int16
-        Dim Mnav(13) As String
+        Dim labNavnPrGruppe(13) As String
 
         Dim tdfFlytt As DAO.Recordset
 
@@ -30,7 +30,7 @@ Partial Module modSkjSjekk
         ' can be matched as ",name,". Group 3 holding HbA1c and Glukose becomes ",HbA1c,Glukose,".
         ' Index 0 is never filled.
         For i = 0 To 13
-            Mnav(i) = ","
+            labNavnPrGruppe(i) = ","
         Next i
 
         ' DoEvents lets the message form repaint while this long routine runs on the UI thread.
@@ -56,7 +56,7 @@ Partial Module modSkjSjekk
                         If Not IsDBNull(.Fields("Navn").Value) Then
                             If .Fields("LabGruppe").Value > 0 And
                                .Fields("LabGruppe").Value < 14 Then
-                                Mnav(.Fields("LabGruppe").Value) = Mnav(.Fields("LabGruppe").Value) & .Fields("Navn").Value & ","
+                                labNavnPrGruppe(.Fields("LabGruppe").Value) = labNavnPrGruppe(.Fields("LabGruppe").Value) & .Fields("Navn").Value & ","
                             End If
                         End If
                     End If
@@ -122,7 +122,7 @@ Partial Module modSkjSjekk
             selectcmd = New OleDbCommand(SQLsetn, oConnOleDb)
             oOleDbDataReader = selectcmd.ExecuteReader()
         Catch ex As Exception
-            HentInfodocLabBT_OLD(Mnav, recTmp)
+            HentInfodocLabBT_OLD(labNavnPrGruppe, recTmp)
             Exit Sub
         End Try
 
@@ -182,7 +182,7 @@ Partial Module modSkjSjekk
             ' There is no exit on a match, so a test name listed in several groups gives one row
             ' per group.
             For i = 1 To 13
-                If InStr(1, Mnav(i), Tekstsnutt, CompareMethod.Text) > 0 Then
+                If InStr(1, labNavnPrGruppe(i), Tekstsnutt, CompareMethod.Text) > 0 Then
                     ix = i
                     LabResultat = ""
                     If Not IsDBNull(oOleDbDataReader("result")) Then

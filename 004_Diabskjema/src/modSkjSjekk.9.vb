@@ -24,9 +24,9 @@ Partial Module modSkjSjekk
     Dim TxtMax As Single
     Dim i As Short
     Dim tmp As String
-    Dim tmr1 As Single
-    Dim tmr As Short
-    Dim tmv As Object
+    Dim labResTall As Single
+    Dim labTypeNr As Short
+    Dim labResultat As Object
     Dim InnDta As String
     Dim LabDato As Date
     Dim LabDatoMin, LabDatoMinLab As Date
@@ -146,7 +146,7 @@ Partial Module modSkjSjekk
             LabDato = dr("Date")
           End If
         End If
-        tmr = 0
+        labTypeNr = 0
         tmp = CStr(0)
         If Not IsDBNull(dr("analysisId")) Then
           tmp = dr("analysisId").ToString
@@ -156,25 +156,25 @@ Partial Module modSkjSjekk
         For i = 1 To 13
           '## Finner ut aktuell prøve
           If InStr(1, LabChar(i), tmp, vbTextCompare) > 0 Then
-            tmr = i
-            tmv = ""
-            If Not IsDBNull(dr("result")) Then tmv = dr("result")
+            labTypeNr = i
+            labResultat = ""
+            If Not IsDBNull(dr("result")) Then labResultat = dr("result")
             ' Empty result text is replaced by a space before it reaches TrekkTall.
-            If tmv = "" Then tmv = " "
-            tmr1 = TrekkTall(tmv)
+            If labResultat = "" Then labResultat = " "
+            labResTall = TrekkTall(labResultat)
             ' For group 5, a text containing "neg" is stored as 0, so it passes the ">= 0" test
             ' below.
-            If i = 5 And InStr(1, tmv, "neg", CompareMethod.Text) > 0 Then tmr1 = 0
+            If i = 5 And InStr(1, labResultat, "neg", CompareMethod.Text) > 0 Then labResTall = 0
             ' LabDato keeps the 50-year cutoff when the date is missing or invalid. Because the
             ' test is strictly greater, rows without a valid date are dropped, along with negative
             ' results.
-            If (tmr1 >= 0 And LabDato > LabDatoMinLab) Then
+            If (labResTall >= 0 And LabDato > LabDatoMinLab) Then
               recTmp.AddNew()
-              recTmp.Fields("labtype").Value = tmr
+              recTmp.Fields("labtype").Value = labTypeNr
               recTmp.Fields("LabDato").Value = LabDato
               ' The text is cut to 50 characters to fit LabResTxt Text(50).
-              recTmp.Fields("LabResTxt").Value = Left(CStr(tmv), 50)
-              recTmp.Fields("LabRes").Value = tmr1
+              recTmp.Fields("LabResTxt").Value = Left(CStr(labResultat), 50)
+              recTmp.Fields("LabRes").Value = labResTall
               recTmp.Update(, False)
             End If
           End If
