@@ -184,23 +184,23 @@ Public Class ZipUtil
     ''' Lists the files of Dir first, then those of each subfolder recursively.
     ''' </summary>
     Private Shared Function GenerateFileList(ByVal Dir As String) As ArrayList
-        Dim FilTur As New ArrayList()
+        Dim filListe As New ArrayList()
         ' generate empty use this to store filelist
-        Dim FlagTur As Boolean = True
-        ' flag, true if at root dir
+        Dim ingenFiler As Boolean = True
+        ' true while the folder has shown no file
         For Each Fil As String In Directory.GetFiles(Dir)
             ' for each file, generate a zipentry
-            FilTur.Add(Fil)
-            FlagTur = False
+            filListe.Add(Fil)
+            ingenFiler = False
         Next
 
         ' A folder with no files and no subfolders is added as Dir + "/" so that it still appears
         ' in the archive.
-        If FlagTur Then
-            '- if at root dirs
+        If ingenFiler Then
+            '- if the folder has no files either
             If Directory.GetDirectories(Dir).Length = 0 Then
                 '- if no subdirs
-                FilTur.Add(Dir + "/")
+                filListe.Add(Dir + "/")
                 ' empty dirs should also be zipped
                 ' Note:  For empty dirs wee need a '/' at the end. If wee gonna unzip using winrar or a filemanager
             End If
@@ -208,12 +208,12 @@ Public Class ZipUtil
 
         For Each Iter As String In Directory.GetDirectories(Dir)
             For Each Fil As Object In GenerateFileList(Iter)
-                FilTur.Add(Fil)
+                filListe.Add(Fil)
             Next Fil
             '- recursive call
         Next
 
-        Return FilTur
+        Return filListe
     End Function
 
     ''' <summary>

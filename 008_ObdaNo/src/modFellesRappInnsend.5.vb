@@ -25,13 +25,13 @@ Partial Module modFellesRappInnsend
 		Dim BDiagDato As Date
 		Dim mndAar As Integer
         Dim Skriv As Boolean
-		Dim StrORA As String
+		Dim SQLtekst As String
         Dim strORA2 As String
         Dim StrORA3 As String
 
 		' Forms created on or before this date are never taken as a patient's latest form.
 		DatoTilbake = DateAdd(Microsoft.VisualBasic.DateInterval.Year, - 50, Microsoft.VisualBasic.DateAndTime.Today)
-        StrORA = "SELECT P.PATIENTID, max(DATE) AS DDATO  FROM PATIENTS P, DIAGNOSES D WHERE " & strDiagBetW3 & " AND DATE >= " & ByggFraDato & " AND DATE <= " & ByggTilDato & " AND P.PATIENTID = D.PATIENTID AND P.LISTEDDOC like '" & BrSign.Trim.Replace("'", "''") & "' AND LISTEDPATIENT = 'True' GROUP BY P.PATIENTID "
+        SQLtekst = "SELECT P.PATIENTID, max(DATE) AS DDATO  FROM PATIENTS P, DIAGNOSES D WHERE " & strDiagBetW3 & " AND DATE >= " & ByggFraDato & " AND DATE <= " & ByggTilDato & " AND P.PATIENTID = D.PATIENTID AND P.LISTEDDOC like '" & BrSign.Trim.Replace("'", "''") & "' AND LISTEDPATIENT = 'True' GROUP BY P.PATIENTID "
         strORA2 = "SELECT PATIENTID, max(DATE) AS DDATO  FROM DIAGNOSES D WHERE " & strDiagBetW3 & " AND DATE >= " & ByggFraDato & " AND DATE <= " & ByggTilDato & " AND SIGNATURE = '" & BrSign.Replace("'", "''") & "' GROUP BY PATIENTID "
         StrORA3 = "SELECT PATIENTID, max(DATE) AS DDATO  FROM DIAGNOSES D WHERE " & strDiagBetW3 & " AND DATE >= " & ByggFraDato & " AND DATE <= " & ByggTilDato & " GROUP BY PATIENTID "
         ' With "*" all diagnoses count: those signed by BrSign, or by anyone when BrSign is empty.
@@ -41,7 +41,7 @@ Partial Module modFellesRappInnsend
             SQLsetn = strORA2
             If BrSign = "" Then SQLsetn = StrORA3
         Else
-            SQLsetn = StrORA
+            SQLsetn = SQLtekst
         End If
 
 		AApneDB()
@@ -116,11 +116,11 @@ Partial Module modFellesRappInnsend
 						' doctor, compared trimmed and case-insensitive.
 						If Stjerne = "*" Then Skriv = True
 						If Stjerne <> "*" Then
-                            StrORA = "SELECT LISTEDDOC, LISTEDPATIENT FROM PATIENTS " & " WHERE PATIENTID = '" & Microsoft.VisualBasic.Strings.Replace(XPasIDstr, "'", "''") & "' "
+                            SQLtekst = "SELECT LISTEDDOC, LISTEDPATIENT FROM PATIENTS " & " WHERE PATIENTID = '" & Microsoft.VisualBasic.Strings.Replace(XPasIDstr, "'", "''") & "' "
                             Try
                                 If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
                                 Dim w3comm2 As OleDbCommand = New OleDbCommand()
-                                w3comm2 = New OleDbCommand(StrORA, ConnW3)
+                                w3comm2 = New OleDbCommand(SQLtekst, ConnW3)
                                 Drs = w3comm2.ExecuteReader()
 
                             Catch myex As Exception
@@ -307,13 +307,13 @@ Partial Module modFellesRappInnsend
         Dim DiagDato As Date
         Dim BDiagDato As Date
         Dim Skriv As Boolean
-        Dim StrORA As String
+        Dim SQLtekst As String
         Dim StrORA3 As String
         Dim j As Integer
         Dim mndAar As Integer
         Dim mnd As Integer
         Dim aar As Integer
-        Dim pipa As Integer
+        Dim ledigePlasser As Integer
         Dim strSign As String
         Dim strHPR As String
         Dim strSQL As String
@@ -323,7 +323,7 @@ Partial Module modFellesRappInnsend
         dictHPRcreate(MR.EPRtypes.Infodoc)
 
 
-        StrORA = "SELECT jk.RegKontaktId" _
+        SQLtekst = "SELECT jk.RegKontaktId" _
             & " FROM IDSYS.JouDiagnose jd JOIN IDSYS.JouNotat jn on jn.jouNotatId=jd.JouNotat_Id" _
             & " JOIN IDSYS.JouHend jh on jh.JouHendId=jn.JouHend_Id" _
             & " JOIN IDSYS.JouKart jk on jk.JourId=jh.Jou_Id" _
@@ -332,7 +332,7 @@ Partial Module modFellesRappInnsend
             & " AND (jh.HendDateTm < " & ByggTilDato & ")" _
             & " GROUP BY jk.RegKontaktId "
 
-        SQLsetn = StrORA
+        SQLsetn = SQLtekst
         If blnTest Then
             MsgBox("ByggFraDato: " & ByggFraDato)
             MsgBox("ByggTilDato: " & ByggTilDato)
@@ -359,8 +359,8 @@ Partial Module modFellesRappInnsend
                     a = a + 1
                     ' The array grows by about 100 slots whenever fewer than 5 free ones remain.
                     ' DPasid must already hold at least one element before the first assignment.
-                    pipa = UBound(DPasid) - a
-                    If pipa < 5 Then
+                    ledigePlasser = UBound(DPasid) - a
+                    If ledigePlasser < 5 Then
                         ReDim Preserve DPasid(a + 100)
                     End If
                 End If
@@ -440,25 +440,25 @@ Partial Module modFellesRappInnsend
         Dim DiagDato As Date
         Dim BDiagDato As Date
         Dim Skriv As Boolean
-        Dim StrORA As String
+        Dim SQLtekst As String
         Dim strSQL As String
         Dim StrORA3 As String
         Dim j As Integer
         Dim mndAar As Integer
         Dim mnd As Integer
         Dim aar As Integer
-        Dim pipa As Integer
+        Dim ledigePlasser As Integer
         Dim strSign As String
         Dim strHPR As String
         dictHPRcreate(MR.EPRtypes.WinMed3)
 
-        StrORA = "SELECT PATIENTID" _
+        SQLtekst = "SELECT PATIENTID" _
             & " FROM DIAGNOSES D" _
             & " WHERE " & strDiagBetW3 _
             & " AND (DATE >= " & ByggFraDato & ")" _
             & " AND (DATE <= " & ByggTilDato & ")" _
             & " GROUP BY PATIENTID ;"
-        SQLsetn = StrORA
+        SQLsetn = SQLtekst
 
         Try
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
@@ -479,8 +479,8 @@ Partial Module modFellesRappInnsend
                 If XPasIDstr <> " " Then
                     DPasIDstr(a) = XPasIDstr
                     a = a + 1
-                    pipa = UBound(DPasIDstr) - a
-                    If pipa < 5 Then
+                    ledigePlasser = UBound(DPasIDstr) - a
+                    If ledigePlasser < 5 Then
                         ReDim Preserve DPasIDstr(a + 100)
                     End If
                 End If

@@ -12,11 +12,11 @@ Partial Module modFellesRappInnsend
         Const NotW3OK = False
         Dim QuerySetn As String
         Dim funnetRader As Integer
-        Dim Rind As Integer
+        Dim radNr As Integer
         Dim Rant As String
         Dim ATCkode As String
         Dim SigUse As String
-        Dim SisTatt As String
+        Dim refKode As String
         Dim ForskrNavn As String
         Dim ReptDato As String
         Dim ok As Boolean
@@ -38,31 +38,31 @@ Partial Module modFellesRappInnsend
         ' The /M command-line switch turns on diagnostic message boxes for this patient.
         If Command.ToString.Contains("/M") Then MsgBox("Henter legemidler fra W3 på pasient: " & strPasID)
 
-        For Rind = 0 To (funnetRader - 1)
+        For radNr = 0 To (funnetRader - 1)
             ATCkode = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("ATC")) Then _
-                ATCkode = myEPRtables.Tables(0).Rows(Rind).Item("ATC")
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("ATC")) Then _
+                ATCkode = myEPRtables.Tables(0).Rows(radNr).Item("ATC")
 
             SigUse = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("Signature")) Then _
-                SigUse = myEPRtables.Tables(0).Rows(Rind).Item("Signature")
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("Signature")) Then _
+                SigUse = myEPRtables.Tables(0).Rows(radNr).Item("Signature")
 
             ReptDato = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("Date")) Then _
-                ReptDato = myEPRtables.Tables(0).Rows(Rind).Item("Date")
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("Date")) Then _
+                ReptDato = myEPRtables.Tables(0).Rows(radNr).Item("Date")
 
             ForskrNavn = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("MedText")) Then _
-                ForskrNavn = myEPRtables.Tables(0).Rows(Rind).Item("MedText")
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("MedText")) Then _
+                ForskrNavn = myEPRtables.Tables(0).Rows(radNr).Item("MedText")
 
 
-            SisTatt = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("RefCode")) Then _
-                SisTatt = myEPRtables.Tables(0).Rows(Rind).Item("RefCode")
+            refKode = ""
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("RefCode")) Then _
+                refKode = myEPRtables.Tables(0).Rows(radNr).Item("RefCode")
 
             Rant = ""
-            If Not IsDBNull(myEPRtables.Tables(0).Rows(Rind).Item("DSSNshort")) Then _
-                    Rant = myEPRtables.Tables(0).Rows(Rind).Item("DSSNshort")
+            If Not IsDBNull(myEPRtables.Tables(0).Rows(radNr).Item("DSSNshort")) Then _
+                    Rant = myEPRtables.Tables(0).Rows(radNr).Item("DSSNshort")
 
 
             ' Only "Uttrekk" selects prescriptions. Other callers only count rows, so they get SB
@@ -71,12 +71,12 @@ Partial Module modFellesRappInnsend
                 ok = NotW3OK
 
                 'Sjekk om det er forbruksmateriell!
-                If SisTatt.Length > 0 Then
+                If refKode.Length > 0 Then
                     ' Normalises the reference code so that "5.4", "5,4" and "5 - 4" all become
                     ' "5-4" before the consumables check.
-                    SisTatt = SisTatt.Replace(".", "-").Replace(",", "-").Replace(" ", "")
-                    If SisTatt.IndexOf("5-4") > -1 Then ok = True
-                    If SisTatt.IndexOf("5-11") > -1 Then ok = True
+                    refKode = refKode.Replace(".", "-").Replace(",", "-").Replace(" ", "")
+                    If refKode.IndexOf("5-4") > -1 Then ok = True
+                    If refKode.IndexOf("5-11") > -1 Then ok = True
                 End If
 
 
@@ -155,7 +155,7 @@ Partial Module modFellesRappInnsend
 
         Dim drOleDB As System.Data.OleDb.OleDbDataReader = cmdOleDB.ExecuteReader
 
-        Dim SisOp As String = ""
+        Dim analyseNavn As String = ""
         While drOleDB.Read()
             ' An exception on one row drops only that row, and reading goes on with the next.
             Try
@@ -165,15 +165,15 @@ Partial Module modFellesRappInnsend
                 If (PDato >= DatoFraBygg) And (PDato < DatoTilBygg.AddDays(1)) Then
                     Xind = 0
                     XProveSvar = ""
-                    SisOp = ""
-                    If Not IsDBNull(drOleDB("DisplayName")) Then SisOp = drOleDB("DisplayName")
+                    analyseNavn = ""
+                    If Not IsDBNull(drOleDB("DisplayName")) Then analyseNavn = drOleDB("DisplayName")
                     ' DisplayName wins, and SampleName is used only when DisplayName is empty or
                     ' null.
-                    If SisOp = "" Then If Not IsDBNull(drOleDB("SampleName")) Then SisOp = drOleDB("SampleName")
-                    If SisOp <> "" Then
+                    If analyseNavn = "" Then If Not IsDBNull(drOleDB("SampleName")) Then analyseNavn = drOleDB("SampleName")
+                    If analyseNavn <> "" Then
                         ' Wrapped in commas and compared case-insensitively, so LabID entries must
                         ' be comma-separated, with a comma at each end, to match whole names only.
-                        XProveTxt = "," & SisOp & ","
+                        XProveTxt = "," & analyseNavn & ","
                         Lind = 1
                         Do
                             ' Only these LabID slots are searched. The first slot whose list
@@ -202,7 +202,7 @@ Partial Module modFellesRappInnsend
                                         End If
                                     End If
 
-                                    DefNavn = SisOp 'Returnerer sist IP-navn..
+                                    DefNavn = analyseNavn 'Returnerer sist IP-navn..
 
                                     If KallesFra = "Uttrekk" Then SB = PrintXMLLabFelt_SB(Xind, XProveSvar, PDato, SigUse, DefNavn, SB)
                                     If KallesFra = "Rapp" Then LabSamling.OppdaterLab(IPasID.ToString, Xind, XProveSvar, PDato)
@@ -218,7 +218,7 @@ Partial Module modFellesRappInnsend
                                 XProveSvar = SjkTxt(drOleDB("Result"))
                                 SigUse = SjkTxt(drOleDB("Signature"))
 
-                                DefNavn = SisOp 'Returnerer siste IP navn
+                                DefNavn = analyseNavn 'Returnerer siste IP navn
 
                                 If KallesFra = "Uttrekk" Then SB = PrintXMLLabFelt_SB(5, XProveSvar, PDato, SigUse, DefNavn, SB)
                                 If KallesFra = "Rapp" Then LabSamling.OppdaterLab(IPasID.ToString, 5, XProveSvar, PDato)

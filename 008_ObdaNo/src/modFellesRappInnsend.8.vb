@@ -215,8 +215,8 @@ Partial Module modFellesRappInnsend
         SkrivStatus("Overfører kontor-data")
         Dim returStr, Skrivnavn As String
 
-        Dim Tid As Integer
-        Dim Stilling1 As String
+        Dim filNr As Integer
+        Dim linje As String
         Dim kontorA, kontorS, kontorN As String
         kontorA = "" : kontorS = "" : kontorN = ""
 
@@ -265,27 +265,27 @@ Partial Module modFellesRappInnsend
 
         If Not Stedfunnet Then
 
-            Tid = FreeFile()
+            filNr = FreeFile()
 
             Try
                 ' The file is looked for in the journal folder, with "\Data" and any ";" removed
                 ' from JournalOmr.
-                FileOpen(Tid, JournalOmr.Replace("\Data", "").Replace(";", "") & "\Lsenter.mem", OpenMode.Input, OpenAccess.Default, OpenShare.Shared)
+                FileOpen(filNr, JournalOmr.Replace("\Data", "").Replace(";", "") & "\Lsenter.mem", OpenMode.Input, OpenAccess.Default, OpenShare.Shared)
                 Datasettfunnet = True
             Catch ex As Exception
                 returStr = " "
                 GoTo TaUt
             End Try
-            Do While Not EOF(Tid)
-                Stilling1 = LineInput(Tid)
+            Do While Not EOF(filNr)
+                linje = LineInput(filNr)
                 StartPos = 0
-                If Not IsDBNull(Stilling1) Then
-                    If Len(Stilling1) > 0 Then StartPos = InStr(1, Stilling1, "STEDNAVN")
+                If Not IsDBNull(linje) Then
+                    If Len(linje) > 0 Then StartPos = InStr(1, linje, "STEDNAVN")
                 End If
 
                 ' Each value starts 31 characters after its key and takes 25 characters, or 4 for
                 ' the postcode. The length check keeps the start inside the line.
-                If StartPos > 0 And Len(Stilling1) > StartPos + 31 Then kontorA = Trim$(Mid$(Stilling1, StartPos + 31, 25))
+                If StartPos > 0 And Len(linje) > StartPos + 31 Then kontorA = Trim$(Mid$(linje, StartPos + 31, 25))
 
                 ' Only the first apostrophe in the name is removed.
                 StartPos = InStr(kontorA, "'", CompareMethod.Text)
@@ -293,18 +293,18 @@ Partial Module modFellesRappInnsend
 
 
                 StartPos = 0
-                If Not IsDBNull(Stilling1) Then
-                    If Len(Stilling1) > 0 Then StartPos = InStr(1, Stilling1, "STEDADR")
+                If Not IsDBNull(linje) Then
+                    If Len(linje) > 0 Then StartPos = InStr(1, linje, "STEDADR")
                 End If
-                If StartPos > 0 And Len(Stilling1) > StartPos + 31 Then kontorS = Trim$(Mid$(Stilling1, StartPos + 31, 25))
+                If StartPos > 0 And Len(linje) > StartPos + 31 Then kontorS = Trim$(Mid$(linje, StartPos + 31, 25))
                 StartPos = 0
-                If Not IsDBNull(Stilling1) Then
-                    If Len(Stilling1) > 0 Then StartPos = InStr(1, Stilling1, "STEDPNR")
+                If Not IsDBNull(linje) Then
+                    If Len(linje) > 0 Then StartPos = InStr(1, linje, "STEDPNR")
                 End If
-                If StartPos > 0 And Len(Stilling1) > StartPos + 31 Then kontorN = Mid$(Stilling1, StartPos + 31, 4)
+                If StartPos > 0 And Len(linje) > StartPos + 31 Then kontorN = Mid$(linje, StartPos + 31, 4)
             Loop
 
-            FileClose(Tid)
+            FileClose(filNr)
         End If
 
 
