@@ -384,11 +384,11 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
 
 
-                string strPN = "";
-                string strDN = "";
-                DateTime dtD = new DateTime(1900, 1, 1);
-                DateTime dtP = new DateTime(1900, 1, 1);
-                string strMT = "";
+                string fmPatientID = "";
+                string userName = "";
+                DateTime prescriptionDate = new DateTime(1900, 1, 1);
+                DateTime stopDate = new DateTime(1900, 1, 1);
+                string atcCode = "";
                 strMedicationName = "";
                 string strMedicationForm = "";
                 strMedicationFormUnit = "";
@@ -396,10 +396,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 strMedicationSize = "";
                 strMedicationSizeUnit = "";
                 int intMedicationSize = 1;
-                string strRefCode = "";
-                int iDosage = 1;
+                string packageID = "";
+                int reiterationsPlusOne = 1;
                 string currentDose = "";
-                string strSeponert = "";
+                string dssn = "";
                 string strBilKode = "";
                 long SStartNr = 0;
                 long SSluttNr = 0;
@@ -417,23 +417,23 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     while (reader.Read())
                     {
-                        iDosage = 1;
+                        reiterationsPlusOne = 1;
                         intMedicationSize = 1;
-                        strPN = "";
-                        strDN = "";
-                        dtD = new DateTime(1900, 1, 1);
-                        dtP = new DateTime(1900, 1, 1);
-                        strMT = "";
+                        fmPatientID = "";
+                        userName = "";
+                        prescriptionDate = new DateTime(1900, 1, 1);
+                        stopDate = new DateTime(1900, 1, 1);
+                        atcCode = "";
                         strMedicationName = "";
                         strMedicationForm = "";
                         strMedicationFormUnit = "";
                         strMedicationStrength = "";
                         strMedicationSize = "";
-                        strRefCode = "";
+                        packageID = "";
                         strMedicationSizeUnit = "";
                         intMedicationSize = 1;
                         strBilKode = "";
-                        strSeponert = "";
+                        dssn = "";
                         SStartNr = 0;
                         SSluttNr = 0;
 
@@ -443,7 +443,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
 
 
-                        if (reader["XXX"] != DBNull.Value) strPN = StringManipulation.StripNewlinesAndApostrophes(reader["XXX"].ToString());
+                        if (reader["XXX"] != DBNull.Value) fmPatientID = StringManipulation.StripNewlinesAndApostrophes(reader["XXX"].ToString());
 
                         if (reader["FNR"] != DBNull.Value) FNR = StringManipulation.StripNewlinesAndApostrophes(reader["FNR"].ToString());
 
@@ -468,12 +468,12 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             if ((FNR.Substring(6, 1) == "5" | FNR.Substring(6, 1) == "6" | FNR.Substring(6, 1) == "7" | FNR.Substring(6, 1) == "8" | FNR.Substring(6, 1) == "9") && !(FNR.Substring(6, 1) == "9" && string.CompareOrdinal(FNR.Substring(4, 2), "40") >= 0))
                             {
 
-                                FNR = "0" + "1" + "01" + "20" + FNR.Substring(4, 2) + "0" + "0" + "0" + "0" + "0";
+                                FNR = "010120" + FNR.Substring(4, 2) + "00000";
 
                             }
                             else
                             {
-                                FNR = "0" + "1" + "01" + "19" + FNR.Substring(4, 2) + "0" + "0" + "0" + "0" + "0";
+                                FNR = "010119" + FNR.Substring(4, 2) + "00000";
 
                             }
 
@@ -484,30 +484,30 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         }
 
 
-                        if (reader["UserName"] != DBNull.Value) strDN = StringManipulation.StripNewlinesAndApostrophes(reader["UserName"].ToString());
-                        if (reader["CreateTime"] != DBNull.Value) dtD = Convert.ToDateTime(reader["CreateTime"]);
+                        if (reader["UserName"] != DBNull.Value) userName = StringManipulation.StripNewlinesAndApostrophes(reader["UserName"].ToString());
+                        if (reader["CreateTime"] != DBNull.Value) prescriptionDate = Convert.ToDateTime(reader["CreateTime"]);
 
-                        dtD = new DateTime(dtD.Year, dtD.Month, dtD.Day);
+                        prescriptionDate = new DateTime(prescriptionDate.Year, prescriptionDate.Month, prescriptionDate.Day);
 
 
 
                         XmlDocument FMdata = new XmlDocument();
-                        string strOXML = "";
+                        string prescriptionXml = "";
 
 
                         if ((reader["Compression"] == DBNull.Value || reader["Compression"].ToString() == "0") && reader["XMLData"] != DBNull.Value && reader["XMLData"].ToString().Length > 0)
-                            strOXML = reader["XMLData"].ToString();
+                            prescriptionXml = reader["XMLData"].ToString();
                         else if (reader["Compression"] != DBNull.Value && reader["Compression"].ToString() == "1")
                         {
                             byte[] data = (byte[])reader["XMLDataCompressed"];
-                            strOXML = DecompressData(data);
+                            prescriptionXml = DecompressData(data);
                         }
                         else
                         {
                             continue;
                         }
 
-                        FMdata.LoadXml(strOXML);
+                        FMdata.LoadXml(prescriptionXml);
 
 
                         string Forskrivning = "Forskrivning";
@@ -519,10 +519,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         string Atc = "Atc";
                         string NavnFormStyrke = "NavnFormStyrke";
                         string PakningsinfoResept = "PakningsinfoResept";
-                        XmlElement xmldoc2 = FMdata.ChildNodes[0]["Document"]["RefDoc"]["Content"]["Resept"]["ReseptDokLegemiddel"];
-                        if (xmldoc2 == null)
+                        XmlElement reseptDokLegemiddel = FMdata.ChildNodes[0]["Document"]["RefDoc"]["Content"]["Resept"]["ReseptDokLegemiddel"];
+                        if (reseptDokLegemiddel == null)
                         {
-                            xmldoc2 = FMdata.ChildNodes[0]["Document"]["RefDoc"]["Content"]["Resept"]["m1:ReseptDokLegemiddel"];
+                            reseptDokLegemiddel = FMdata.ChildNodes[0]["Document"]["RefDoc"]["Content"]["Resept"]["m1:ReseptDokLegemiddel"];
                             Forskrivning = "fs:Forskrivning";
                             Legemiddelpakning = "fs:Legemiddelpakning";
                             Bruk = "fs:Bruk";
@@ -533,32 +533,32 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             NavnFormStyrke = "fs:NavnFormStyrke";
                         }
 
-                        if (xmldoc2.HasChildNodes)
+                        if (reseptDokLegemiddel.HasChildNodes)
                         {
 
-                            if (xmldoc2[Forskrivning] != null)
+                            if (reseptDokLegemiddel[Forskrivning] != null)
                             {
-                                if (xmldoc2[Forskrivning][Legemiddelpakning] != null)
+                                if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning] != null)
                                 {
 
-                                    if (xmldoc2[Forskrivning][Legemiddelpakning][Atc] != null)
+                                    if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Atc] != null)
                                     {
                                         {
-                                            strMT = xmldoc2[Forskrivning][Legemiddelpakning][Atc].Attributes["V"].Value;
+                                            atcCode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Atc].Attributes["V"].Value;
 
                                         }
 
                                     }
 
-                                    if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept] != null)
+                                    if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept] != null)
                                     {
-                                        if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"] != null)
+                                        if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"] != null)
                                         {
-                                            strMedicationSizeUnit = xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"].InnerText;
+                                            strMedicationSizeUnit = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"].InnerText;
                                         }
-                                        if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"] != null)
+                                        if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"] != null)
                                         {
-                                            strBilKode = xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"].Attributes["V"].Value;
+                                            strBilKode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"].Attributes["V"].Value;
                                             strMedicationSizeUnit = strMedicationSizeUnit + " " + strBilKode;
                                         }
                                     }
@@ -566,24 +566,24 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 else
                                 {
                                     Legemiddelpakning = "LegemiddelMerkevare";
-                                    if (xmldoc2[Forskrivning][Legemiddelpakning] != null)
+                                    if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning] != null)
                                     {
 
-                                        if (xmldoc2[Forskrivning][Legemiddelpakning][Atc] != null)
+                                        if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Atc] != null)
                                         {
-                                            strMT = xmldoc2[Forskrivning][Legemiddelpakning][Atc].Attributes["V"].Value;
+                                            atcCode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Atc].Attributes["V"].Value;
 
                                         }
 
-                                        if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept] != null)
+                                        if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept] != null)
                                         {
-                                            if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"] != null)
+                                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"] != null)
                                             {
-                                                strMedicationSizeUnit = xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"].InnerText;
+                                                strMedicationSizeUnit = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["Pakningsstr"].InnerText;
                                             }
-                                            if (xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"] != null)
+                                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"] != null)
                                             {
-                                                strBilKode = xmldoc2[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"].Attributes["V"].Value;
+                                                strBilKode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][PakningsinfoResept]["EnhetPakning"].Attributes["V"].Value;
                                                 strMedicationSizeUnit = strMedicationSizeUnit + " " + strBilKode;
                                             }
                                         }
@@ -593,24 +593,24 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                                         //Mulig klump av gammal info her
                                         Legemiddelpakning = "Legemiddelpakning";
-                                        if (xmldoc2[Forskrivning][Legemiddelpakning] != null)
+                                        if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning] != null)
                                         {
 
-                                            if (xmldoc2[Forskrivning][Legemiddelpakning]["Atc"] != null)
+                                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["Atc"] != null)
                                             {
-                                                strMT = xmldoc2[Forskrivning][Legemiddelpakning]["Atc"].Attributes["V"].Value;
+                                                atcCode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["Atc"].Attributes["V"].Value;
 
                                             }
 
-                                            if (xmldoc2[Forskrivning][Legemiddelpakning]["PakningsinfoResept"] != null)
+                                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["PakningsinfoResept"] != null)
                                             {
-                                                if (xmldoc2[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["Pakningsstr"] != null)
+                                                if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["Pakningsstr"] != null)
                                                 {
-                                                    strMedicationSizeUnit = xmldoc2[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["Pakningsstr"].InnerText;
+                                                    strMedicationSizeUnit = reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["Pakningsstr"].InnerText;
                                                 }
-                                                if (xmldoc2[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["EnhetPakning"] != null)
+                                                if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["EnhetPakning"] != null)
                                                 {
-                                                    strBilKode = xmldoc2[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["EnhetPakning"].Attributes["V"].Value;
+                                                    strBilKode = reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["PakningsinfoResept"]["EnhetPakning"].Attributes["V"].Value;
                                                     strMedicationSizeUnit = strMedicationSizeUnit + " " + strBilKode;
                                                 }
                                             }
@@ -621,7 +621,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         }
 
 
-                        if (strMT == "")
+                        if (atcCode == "")
                         {
                             if (!GoTop)
                             {
@@ -634,28 +634,28 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         {
 
                             string strPN2 = "";
-                            if (xmldoc2[Forskrivning][Legemiddelpakning][Varenr] != null)
+                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Varenr] != null)
                             {
-                                strPN2 = xmldoc2[Forskrivning][Legemiddelpakning][Varenr].InnerText;
+                                strPN2 = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][Varenr].InnerText;
                             }
                             else
                             {
-                                if (xmldoc2[Forskrivning][Legemiddelpakning]["Varenr"] != null)
+                                if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["Varenr"] != null)
                                 {
-                                    strPN2 = xmldoc2[Forskrivning][Legemiddelpakning]["Varenr"].InnerText;
+                                    strPN2 = reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["Varenr"].InnerText;
                                 }
                             }
                             // Status
 
                             bool Stat = false;
                             bool GoStat = false;
-                            if (xmldoc2.HasChildNodes)
+                            if (reseptDokLegemiddel.HasChildNodes)
                             {
-                                if (xmldoc2[Forskrivning] != null)
+                                if (reseptDokLegemiddel[Forskrivning] != null)
                                 {
-                                    if (xmldoc2[Forskrivning][Bruk] != null)
+                                    if (reseptDokLegemiddel[Forskrivning][Bruk] != null)
                                     {
-                                        Stat = xmldoc2[Forskrivning][Bruk].Attributes["V"].Value == "1";
+                                        Stat = reseptDokLegemiddel[Forskrivning][Bruk].Attributes["V"].Value == "1";
                                         GoStat = true;
                                     }
                                 }
@@ -669,18 +669,18 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 }
                             }
                             
-                            strMedicationSize = xmldoc2[Antall].InnerText;
-                            iDosage = int.Parse(xmldoc2[Reiterasjon].InnerText) + 1;
+                            strMedicationSize = reseptDokLegemiddel[Antall].InnerText;
+                            reiterationsPlusOne = int.Parse(reseptDokLegemiddel[Reiterasjon].InnerText) + 1;
 
-                            if (xmldoc2[Forskrivning][Legemiddelpakning][NavnFormStyrke] != null)
+                            if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning][NavnFormStyrke] != null)
                             {
-                                strMedicationName = xmldoc2[Forskrivning][Legemiddelpakning][NavnFormStyrke].InnerText;
+                                strMedicationName = reseptDokLegemiddel[Forskrivning][Legemiddelpakning][NavnFormStyrke].InnerText;
                             }
                             else
                             {
-                                if (xmldoc2[Forskrivning][Legemiddelpakning]["NavnFormStyrke"] != null)
+                                if (reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["NavnFormStyrke"] != null)
                                 {
-                                    strMedicationName = xmldoc2[Forskrivning][Legemiddelpakning]["NavnFormStyrke"].InnerText;
+                                    strMedicationName = reseptDokLegemiddel[Forskrivning][Legemiddelpakning]["NavnFormStyrke"].InnerText;
                                 }
                             }
 
@@ -697,21 +697,21 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
 
 
-                            if (Stat) dtP = new DateTime(1900, 1, 1);
+                            if (Stat) stopDate = new DateTime(1900, 1, 1);
 
                             if (reader["RecalledRfComment"] != DBNull.Value)
                             {
                                 string seponert = reader["RecalledRfComment"].ToString();
-                                if (seponert == "Seponering") dtP = (DateTime)reader["RecalledRfDate"];
-                                else if (seponert == "Forny" && reader["ReplacedByNewHeadDate"] != DBNull.Value) dtP = (DateTime)reader["ReplacedByNewHeadDate"];
-                                else if (seponert == "Forny" && reader["RecalledRfDate"] != DBNull.Value) dtP = (DateTime)reader["RecalledRfDate"];
+                                if (seponert == "Seponering") stopDate = (DateTime)reader["RecalledRfDate"];
+                                else if (seponert == "Forny" && reader["ReplacedByNewHeadDate"] != DBNull.Value) stopDate = (DateTime)reader["ReplacedByNewHeadDate"];
+                                else if (seponert == "Forny" && reader["RecalledRfDate"] != DBNull.Value) stopDate = (DateTime)reader["RecalledRfDate"];
 
-                                dtP = new DateTime(dtP.Year, dtP.Month, dtP.Day);
+                                stopDate = new DateTime(stopDate.Year, stopDate.Month, stopDate.Day);
                             }
 
                             if (reader["medicationID"] != DBNull.Value)
                             {
-                                strRefCode = reader["medicationID"].ToString();
+                                packageID = reader["medicationID"].ToString();
                             }
                             
 
@@ -743,21 +743,21 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             if (strMedicationStrength.Length > 20) strMedicationStrength = strMedicationStrength.Substring(0, 20);
                             if (strMedicationForm.Length > 20) strMedicationForm = strMedicationForm.Substring(0, 20);
 
-                            if (iDosage == 0) iDosage = 1;
+                            if (reiterationsPlusOne == 0) reiterationsPlusOne = 1;
 
 
-                            if (reader["Dssn"] != DBNull.Value) strSeponert = StringManipulation.StripNewlinesAndApostrophes(reader["Dssn"].ToString().Trim());
-                            if (strSeponert.Length > 20) strSeponert = strSeponert.Substring(0, 20);
+                            if (reader["Dssn"] != DBNull.Value) dssn = StringManipulation.StripNewlinesAndApostrophes(reader["Dssn"].ToString().Trim());
+                            if (dssn.Length > 20) dssn = dssn.Substring(0, 20);
                             currentDose = "0";
 
 
-                            if (StringManipulation.ValidSQLDateTime(dtD) && StringManipulation.ValidSQLDateTime(dtP))
+                            if (StringManipulation.ValidSQLDateTime(prescriptionDate) && StringManipulation.ValidSQLDateTime(stopDate))
                             {
                                 string strMassCompFound = "";
                                 string strMassCompSizeFound = "";
-                                if (PackSizeDictionary.ContainsKey(strRefCode))
+                                if (PackSizeDictionary.ContainsKey(packageID))
                                 {
-                                    string strMassComp = PackSizeDictionary[strRefCode].ToString();
+                                    string strMassComp = PackSizeDictionary[packageID].ToString();
                                     strMassCompFound = strMassComp.Split('#')[0];
                                     strMassCompSizeFound = strMassComp.Split('#')[1];
                                     if (strMassCompFound != "") strMedicationName = strMassCompFound;
@@ -768,14 +768,14 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 
 
                                 DataRow toInsert = returnTable.NewRow();
-                                toInsert["PatientID"] = strPN; //*
-                                toInsert["xDate"] = dtD; //*
-                                toInsert["CareProviderID"] = strDN; //*
-                                toInsert["Signature"] = strDN; //*
-                                toInsert["ATC"] = strMT; //*
-                                toInsert["PkID"] = strRefCode; // produktnr
-                                toInsert["REIT"] = iDosage - 1; //*
-                                if (iDosage - 1 < 1) toInsert["REIT"] = 0;
+                                toInsert["PatientID"] = fmPatientID; //*
+                                toInsert["xDate"] = prescriptionDate; //*
+                                toInsert["CareProviderID"] = userName; //*
+                                toInsert["Signature"] = userName; //*
+                                toInsert["ATC"] = atcCode; //*
+                                toInsert["PkID"] = packageID; // produktnr
+                                toInsert["REIT"] = reiterationsPlusOne - 1; //*
+                                if (reiterationsPlusOne - 1 < 1) toInsert["REIT"] = 0;
                                 if (strMedicationName.Length > 30) strMedicationName = strMedicationName.Substring(0, 30);
 
                                 toInsert["MedText"] = strMedicationName;
@@ -786,7 +786,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 toInsert["PkSize"] = strMedicationSizeUnit;
                                 toInsert["PkNum"] = intMedicationSize; //*
                                 toInsert["RefCode"] = "";
-                                toInsert["DSSN"] = strSeponert;
+                                toInsert["DSSN"] = dssn;
             
 
                                 toInsert["ContactID"] = -1; //*
