@@ -22,15 +22,15 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             try
             {
-                string SQLZoom = "WHERE (DateField>=FromDate AND DateField<=ToDate)";
+                string whereClause = "WHERE (DateField>=FromDate AND DateField<=ToDate)";
                 if (PatientID != "")
-                    SQLZoom = SQLZoom + " AND (" + PatientID + ")";
+                    whereClause = whereClause + " AND (" + PatientID + ")";
                 if (CareProviderID != "")
-                    SQLZoom = SQLZoom + " AND (" + CareProviderID + ")";
+                    whereClause = whereClause + " AND (" + CareProviderID + ")";
 
-                DataTable DataTable = new DataTable();
-                DataTable = EPRtables.Tables.Add("Product");
-                DataColumnCollection DataColumns = DataTable.Columns;
+                DataTable productTable = new DataTable();
+                productTable = EPRtables.Tables.Add("Product");
+                DataColumnCollection DataColumns = productTable.Columns;
                 DataColumn[] Columns = new DataColumn[]{	new DataColumn("Date", typeof(System.String)),
                                                             new DataColumn("PatientID", typeof(System.String)),
                                                             new DataColumn("CareProviderID", typeof(System.String)),
@@ -44,8 +44,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 DataTable EPRdata = new DataTable();
                 DataTable OperatorData = new DataTable();
                 DataRow NewRow;
-                DateTime Datetype;
-                string SomethingToEnter = "";
+                DateTime productDate;
+                string productCode = "";
                 #region Infodoc
                 if (EPRsystem == EPRtypes.Infodoc) //Infodoc
                 {
@@ -54,8 +54,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     strSQL = "Select SysUserID, Signature FROM IDSYS.SysUser";
                     OperatorData = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
-                    SQLZoom = SQLZoom.Replace("PatientID", "IDSYS.JouKart.RegKontaktID").Replace("CareProviderID", "MinUserID.Signature");
-                    SQLZoom = SQLZoom.Replace("DateField", "IDSYS.OEKFAKTURA.Ordredato").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "IDSYS.JouKart.RegKontaktID").Replace("CareProviderID", "MinUserID.Signature");
+                    whereClause = whereClause.Replace("DateField", "IDSYS.OEKFAKTURA.Ordredato").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
                     strSQL = @"SELECT IDSYS.OEKFAKTURA.FakturaNr as RKORTNR, MinUserID.SysUserID AS Signature, MinUserID.SysUserID AS CareProviderID,  
                             IDSYS.JOUKART.RegKontaktID as PatientID, '' as ContactID, 
                             IDSYS.OEKFAKTURA.Ordredato as xDate,
@@ -66,7 +66,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             INNER JOIN (SELECT * FROM IDSYS.OEKPOSTER WHERE Sumbelop=1) pst ON pst.FakturaNR = IDSYS.OEKFAKTURA.FakturaNr
                             INNER JOIN (SELECT Signature, MIN(SysUserID) AS SysUserID FROM IDSYS.SYSUSER GROUP BY Signature) MinUserID ON MinUserID.Signature = IDSYS.OEKFAKTURA.Signatur
                             INNER JOIN IDSYS.OEKFAKTLINJE ON IDSYS.OEKFAKTLINJE.FakturaID = IDSYS.OEKFAKTURA.ID 
-                            INNER JOIN IDSYS.JOUKART ON IDSYS.JOUKART.JouKartID = IDSYS.OEKFAKTURA.JourKartId " + SQLZoom + " ORDER BY IDSYS.JOUKART.RegKontaktID, IDSYS.OEKFAKTURA.Ordredato";
+                            INNER JOIN IDSYS.JOUKART ON IDSYS.JOUKART.JouKartID = IDSYS.OEKFAKTURA.JourKartId " + whereClause + " ORDER BY IDSYS.JOUKART.RegKontaktID, IDSYS.OEKFAKTURA.Ordredato";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
                 }
@@ -76,15 +76,15 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "r.DATO").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + "'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "r.ID").Replace("CareProviderID", "r.INIT");
+                    whereClause = whereClause.Replace("DateField", "r.DATO").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + "'");
+                    whereClause = whereClause.Replace("PatientID", "r.ID").Replace("CareProviderID", "r.INIT");
                     strSQL = @"SELECT r.ID as PatientID, r.DATO as xDate,   
                             r.KL AS xHour, 
                             r.KL AS xMinute,  
                             r.INIT as CareProviderID, r.INIT AS Signature,  
                             t.EGAND + t.TILLEGG + t.FORBRUK as ProductPrice, 
                             t.TAKSTNR as ProductCode, '' as ContactID    
-                            FROM REGNTAXT t JOIN REGNKORT r ON t.RKORTNR=r.RKORTNR " + SQLZoom + " AND r.MAKULERT='N' ORDER BY r.ID, r.DATO";
+                            FROM REGNTAXT t JOIN REGNKORT r ON t.RKORTNR=r.RKORTNR " + whereClause + " AND r.MAKULERT='N' ORDER BY r.ID, r.DATO";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
@@ -96,14 +96,14 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     strSQL = "Select USER_ID, USER_INITIALS FROM SYS_USER";
                     OperatorData = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
-                    SQLZoom = SQLZoom.Replace("DateField", "c.CONT_TS").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + " 23:59:59'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "Pat_ID").Replace(" AND (" + CareProviderID + ")", "");
+                    whereClause = whereClause.Replace("DateField", "c.CONT_TS").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "Pat_ID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT r.PB_ID, c.PAT_ID as PatientID, c.CONT_TS as xDate, 
                                 to_char(c.CONT_TS, 'HH24') AS xHour, 
                                 to_char(c.CONT_TS, 'MI') AS xMinute, 
                                 r.PB_REFUNDAMOUNT + r.PB_DEBITORAMOUNT as ProductPrice, 
                                 t.RUS_RATE as ProductCode, t1.SHUS_AMOUNT, c.OWNER_ID as Signature, r.PB_CREATOR as CareProviderID, c.CONTACT_ID as ContactID 
-                                FROM PATIENT_BILL r, CONTACT c, RATE_USAGE t, SHARE_USAGE t1 " + SQLZoom + @" and r.PB_STATE <> 4 
+                                FROM PATIENT_BILL r, CONTACT c, RATE_USAGE t, SHARE_USAGE t1 " + whereClause + @" and r.PB_STATE <> 4 
                                 and (c.CONTACT_ID=r.PB_CONTACT) AND (r.PB_ID=t.RUS_PATIENT_BILL) AND (t.RUS_ID=t1.SHUS_RATEUSAGE) 
                                 ORDER BY c.PAT_ID, c.CONT_TS";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
@@ -114,8 +114,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
-                    SQLZoom = SQLZoom.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
+                    whereClause = whereClause.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    whereClause = whereClause.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PASIENTID as PatientID, b.DATO as xDate, b.klokke,  
                             SUBSTR(b.KLOKKE, 1, 2) AS xHour, 
                             SUBSTR(b.KLOKKE, 4, 2) AS xMinute,  
@@ -123,7 +123,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             b.SUM as ProductPrice, a.TAKSTID as ProductCode, '' as ContactID    
                             FROM TBL00041 a INNER JOIN 
                             TBL00039 b ON a.REGNRESDNT=b.REGNRESDNT LEFT OUTER JOIN 
-                            TBL00002 d ON b.BRUKERID=d.ID " + SQLZoom + " ORDER BY b.PASIENTID, b.DATO";
+                            TBL00002 d ON b.BRUKERID=d.ID " + whereClause + " ORDER BY b.PASIENTID, b.DATO";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
@@ -132,8 +132,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State == ConnectionState.Closed)
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.ContactDate").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "b.PatientID").Replace(" AND (" + CareProviderID + ")", "");
+                    whereClause = whereClause.Replace("DateField", "b.ContactDate").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "b.PatientID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PatientID, b.ContactDate as xDate, 
                     SUBSTRING(CONVERT(VARCHAR(5),b.ContactDate,114), 1, 2) AS xHour, 
                     SUBSTRING(CONVERT(VARCHAR(5),b.ContactDate,114), 4, 2) AS xMinute, 
@@ -146,32 +146,32 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     Left Outer Join 
                     (Select OrderId, ProductCode, TotalSum as SumHelfo from ProductPrTypePrOrder where customerOwnerAccountNo = '1502') helfobill
 					on patientbill.OrderId=helfobill.OrderId and patientbill.ProductCode=helfobill.ProductCode 
-                    INNER JOIN UserPosition c ON b.responsiblePositionId=c.positionId " + SQLZoom + " ORDER BY b.patientid, b.ContactDate";
+                    INNER JOIN UserPosition c ON b.responsiblePositionId=c.positionId " + whereClause + " ORDER BY b.patientid, b.ContactDate";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
 
                 foreach (DataRow dr in EPRdata.Rows)
                 {
-                    NewRow = DataTable.NewRow();
+                    NewRow = productTable.NewRow();
                     if (dr["PatientID"] != DBNull.Value)
                         NewRow["PatientID"] = dr["PatientID"].ToString().Trim();
                     if (dr["PatientID"] != DBNull.Value)
                     {
-                        Datetype = ((DateTime)dr["xDate"]);
+                        productDate = ((DateTime)dr["xDate"]);
                         if (dr["xHour"].ToString().Trim() == "" & dr["xMinute"].ToString().Trim() == "")
                         {
-                            NewRow["Date"] = Datetype.ToString("yyyyMMdd HH:mm:ss");
+                            NewRow["Date"] = productDate.ToString("yyyyMMdd HH:mm:ss");
                         }
                         else
                         {
                             if (dr["xHour"].ToString().Trim().Length > 2)
                             {
-                                NewRow["Date"] = Datetype.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":00";
+                                NewRow["Date"] = productDate.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":00";
                             }
                             else
                             {
-                                NewRow["Date"] = Datetype.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":" + dr["xMinute"].ToString().Trim() + ":00";
+                                NewRow["Date"] = productDate.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":" + dr["xMinute"].ToString().Trim() + ":00";
                             }
                         }
                     }
@@ -184,14 +184,14 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     if (dr["ContactID"] != DBNull.Value)
                         NewRow["ContactID"] = dr["ContactID"].ToString().Trim();
 
-                    SomethingToEnter = "";
+                    productCode = "";
                     if (dr["ProductCode"] != DBNull.Value)
                     {
-                        SomethingToEnter = dr["ProductCode"].ToString().Trim();
-                        if (SomethingToEnter.Length > 0)
+                        productCode = dr["ProductCode"].ToString().Trim();
+                        if (productCode.Length > 0)
                         {
                             NewRow["ProductCode"] = dr["ProductCode"].ToString().Trim();
-                            DataTable.Rows.Add(NewRow);
+                            productTable.Rows.Add(NewRow);
                         }
                     }
                 }
@@ -211,15 +211,15 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
         {
             try
             {
-                string SQLZoom = "WHERE (DateField>=FromDate AND DateField<=ToDate)";
+                string whereClause = "WHERE (DateField>=FromDate AND DateField<=ToDate)";
                 if (PatientID != "")
-                    SQLZoom = SQLZoom + " AND (" + PatientID + ")";
+                    whereClause = whereClause + " AND (" + PatientID + ")";
                 if (CareProviderID != "")
-                    SQLZoom = SQLZoom + " AND (" + CareProviderID + ")";
+                    whereClause = whereClause + " AND (" + CareProviderID + ")";
 
-                DataTable DataTable = new DataTable();
-                DataTable = EPRtables.Tables.Add("Product");
-                DataColumnCollection DataColumns = DataTable.Columns;
+                DataTable productTable = new DataTable();
+                productTable = EPRtables.Tables.Add("Product");
+                DataColumnCollection DataColumns = productTable.Columns;
                 DataColumn[] Columns = new DataColumn[]{	new DataColumn("Date", typeof(System.String)),
                                                             new DataColumn("PatientID", typeof(System.String)),
                                                             new DataColumn("CareProviderID", typeof(System.String)),
@@ -233,7 +233,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 DataTable EPRdata = new DataTable();
                 DataTable OperatorData = new DataTable();
                 DataRow NewRow;
-                DateTime Datetype;
+                DateTime productDate;
                 string SomethingToEnter = "";
                 #region Infodoc
                 if (EPRsystem == EPRtypes.Infodoc) //Infodoc
@@ -243,8 +243,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     strSQL = "Select SysUserID, Signature FROM IDSYS.SysUser";
                     OperatorData = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
-                    SQLZoom = SQLZoom.Replace("PatientID", "IDSYS.JouKart.RegKontaktID").Replace("CareProviderID", "MinUserID.Signature");
-                    SQLZoom = SQLZoom.Replace("DateField", "IDSYS.OEKFAKTURA.Ordredato").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "IDSYS.JouKart.RegKontaktID").Replace("CareProviderID", "MinUserID.Signature");
+                    whereClause = whereClause.Replace("DateField", "IDSYS.OEKFAKTURA.Ordredato").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
                     strSQL = @"SELECT IDSYS.OEKFAKTURA.FakturaNr as RKORTNR, MinUserID.SysUserID AS Signature, MinUserID.SysUserID AS CareProviderID,  
                             IDSYS.JOUKART.RegKontaktID as PatientID, '' as ContactID, 
                             IDSYS.OEKFAKTURA.Ordredato as xDate,
@@ -255,7 +255,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             INNER JOIN (SELECT * FROM IDSYS.OEKPOSTER WHERE Sumbelop=1) pst ON pst.FakturaNR = IDSYS.OEKFAKTURA.FakturaNr
                             INNER JOIN (SELECT Signature, MIN(SysUserID) AS SysUserID FROM IDSYS.SYSUSER GROUP BY Signature) MinUserID ON MinUserID.Signature = IDSYS.OEKFAKTURA.Signatur
                             INNER JOIN IDSYS.OEKFAKTLINJE ON IDSYS.OEKFAKTLINJE.FakturaID = IDSYS.OEKFAKTURA.ID 
-                            INNER JOIN IDSYS.JOUKART ON IDSYS.JOUKART.JouKartID = IDSYS.OEKFAKTURA.JourKartId " + SQLZoom + " ORDER BY IDSYS.JOUKART.RegKontaktID, IDSYS.OEKFAKTURA.Ordredato";
+                            INNER JOIN IDSYS.JOUKART ON IDSYS.JOUKART.JouKartID = IDSYS.OEKFAKTURA.JourKartId " + whereClause + " ORDER BY IDSYS.JOUKART.RegKontaktID, IDSYS.OEKFAKTURA.Ordredato";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 
                 }
@@ -265,15 +265,15 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "r.DATO").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + "'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "r.ID").Replace("CareProviderID", "r.INIT");
+                    whereClause = whereClause.Replace("DateField", "r.DATO").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + "'");
+                    whereClause = whereClause.Replace("PatientID", "r.ID").Replace("CareProviderID", "r.INIT");
                     strSQL = @"SELECT r.ID as PatientID, r.DATO as xDate,   
                             r.KL AS xHour, 
                             r.KL AS xMinute,  
                             r.INIT as CareProviderID, r.INIT AS Signature,  
                             t.EGAND + t.TILLEGG + t.FORBRUK as ProductPrice, 
                             t.TAKSTNR as ProductCode, '' as ContactID    
-                            FROM REGNTAXT t JOIN REGNKORT r ON t.RKORTNR=r.RKORTNR " + SQLZoom + " AND r.MAKULERT='N' ORDER BY r.ID, r.DATO";
+                            FROM REGNTAXT t JOIN REGNKORT r ON t.RKORTNR=r.RKORTNR " + whereClause + " AND r.MAKULERT='N' ORDER BY r.ID, r.DATO";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
@@ -282,14 +282,14 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "c.CONT_TS").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + " 23:59:59'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "c.Pat_ID").Replace("CareProviderID", "c.Owner_ID");
+                    whereClause = whereClause.Replace("DateField", "c.CONT_TS").Replace("FromDate", "'" + FromDate.ToString("yyyy-MM-dd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyy-MM-dd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "c.Pat_ID").Replace("CareProviderID", "c.Owner_ID");
                     strSQL = @"SELECT r.PB_ID, c.PAT_ID as PatientID, c.CONT_TS as xDate, 
                                 to_char(c.CONT_TS, 'HH24') AS xHour, 
                                 to_char(c.CONT_TS, 'MI') AS xMinute, 
                                 r.PB_REFUNDAMOUNT + r.PB_DEBITORAMOUNT as ProductPrice, 
                                 t.RUS_RATE as ProductCode, c.OWNER_ID as Signature, c.CONTACT_ID as ContactID 
-                                FROM PATIENT_BILL r, CONTACT c, RATE_USAGE t " + SQLZoom + @" and r.PB_STATE <> 4 
+                                FROM PATIENT_BILL r, CONTACT c, RATE_USAGE t " + whereClause + @" and r.PB_STATE <> 4 
                                 and (c.CONTACT_ID=r.PB_CONTACT) AND (r.PB_ID=t.RUS_PATIENT_BILL) 
                                 ORDER BY c.PAT_ID, c.CONT_TS";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
@@ -300,8 +300,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State.Equals(ConnectionState.Closed))
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
-                    SQLZoom = SQLZoom.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
+                    whereClause = whereClause.Replace("DateField", "b.DATO").Replace("FromDate", "{" + FromDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}").Replace("ToDate", "{" + ToDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "}");
+                    whereClause = whereClause.Replace("PatientID", "PASIENTID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PASIENTID as PatientID, b.DATO as xDate, b.klokke,  
                             SUBSTR(b.KLOKKE, 1, 2) AS xHour, 
                             SUBSTR(b.KLOKKE, 4, 2) AS xMinute,  
@@ -309,7 +309,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             b.SUM as ProductPrice, a.TAKSTID as ProductCode, '' as ContactID    
                             FROM TBL00041 a INNER JOIN 
                             TBL00039 b ON a.REGNRESDNT=b.REGNRESDNT LEFT OUTER JOIN 
-                            TBL00002 d ON b.BRUKERID=d.ID " + SQLZoom + " ORDER BY b.PASIENTID, b.DATO";
+                            TBL00002 d ON b.BRUKERID=d.ID " + whereClause + " ORDER BY b.PASIENTID, b.DATO";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
@@ -318,39 +318,39 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 {
                     if (connOleDb.State == ConnectionState.Closed)
                         connOleDb.Open();
-                    SQLZoom = SQLZoom.Replace("DateField", "b.ContactDate").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
-                    SQLZoom = SQLZoom.Replace("PatientID", "b.PatientID").Replace(" AND (" + CareProviderID + ")", "");
+                    whereClause = whereClause.Replace("DateField", "b.ContactDate").Replace("FromDate", "'" + FromDate.ToString("yyyyMMdd") + "'").Replace("ToDate", "'" + ToDate.ToString("yyyyMMdd") + " 23:59:59'");
+                    whereClause = whereClause.Replace("PatientID", "b.PatientID").Replace(" AND (" + CareProviderID + ")", "");
                     strSQL = @"SELECT b.PatientID, b.ContactDate as xDate, '' as xHour, '' as xMinute, 
                     c.initials as CareProviderID, c.initials as [Signature],
                     s.TotalSum as ProductPrice, a.code as ProductCode, a.NumOrdered, '' as ContactID   
                     FROM NAVBillDetail b INNER JOIN NumOrderedPrProudctPrOrder a ON a.OrderId = b.OrderId
                     INNER JOIN SumSaleAccountPrOrder s ON s.OrderId = b.OrderId 
-                    INNER JOIN UserPosition c ON b.responsiblePositionId=c.positionId " + SQLZoom + " ORDER BY b.patientid, b.ContactDate";
+                    INNER JOIN UserPosition c ON b.responsiblePositionId=c.positionId " + whereClause + " ORDER BY b.patientid, b.ContactDate";
                     EPRdata = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 #endregion
 
                 foreach (DataRow dr in EPRdata.Rows)
                 {
-                    NewRow = DataTable.NewRow();
+                    NewRow = productTable.NewRow();
                     if (dr["PatientID"] != DBNull.Value)
                         NewRow["PatientID"] = dr["PatientID"].ToString().Trim();
                     if (dr["PatientID"] != DBNull.Value)
                     {
-                        Datetype = ((DateTime)dr["xDate"]);
+                        productDate = ((DateTime)dr["xDate"]);
                         if (dr["xHour"].ToString().Trim() == "" & dr["xMinute"].ToString().Trim() == "")
                         {
-                            NewRow["Date"] = Datetype.ToString("yyyyMMdd HH:mm:ss");
+                            NewRow["Date"] = productDate.ToString("yyyyMMdd HH:mm:ss");
                         }
                         else
                         {
                             if (dr["xHour"].ToString().Trim().Length > 2)
                             {
-                                NewRow["Date"] = Datetype.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":00";
+                                NewRow["Date"] = productDate.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":00";
                             }
                             else
                             {
-                                NewRow["Date"] = Datetype.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":" + dr["xMinute"].ToString().Trim() + ":00";
+                                NewRow["Date"] = productDate.ToString("yyyyMMdd ") + dr["xHour"].ToString().Trim() + ":" + dr["xMinute"].ToString().Trim() + ":00";
                             }
                         }
                     }
@@ -364,7 +364,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     SomethingToEnter = "";
                     if (dr["ContactID"] != DBNull.Value)
                         SomethingToEnter = dr["ContactID"].ToString().Trim();
-                    DataTable.Rows.Add(NewRow);
+                    productTable.Rows.Add(NewRow);
                 }
                 return EPRtables;
             }
