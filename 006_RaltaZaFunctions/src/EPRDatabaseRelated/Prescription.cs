@@ -98,10 +98,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         if (fmStart != null)
                         {
                             CultureInfo fmDateFormat = new CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
-                            DateTime proFm = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
-                            if (FromDate < proFm & ToDate < proFm) { fm = 0; From = FromDate; To = ToDate; }
-                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
-                            else { fm = 1; To = proFm; nikiFromDate = proFm; }
+                            DateTime fmStartDate = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
+                            if (FromDate < fmStartDate & ToDate < fmStartDate) { fm = 0; From = FromDate; To = ToDate; }
+                            else if (FromDate >= fmStartDate) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
+                            else { fm = 1; To = fmStartDate; nikiFromDate = fmStartDate; }
                         }
                     }
 
@@ -161,10 +161,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         if (fmStart != null)
                         {
                             CultureInfo fmDateFormat = new CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
-                            DateTime proFm = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
-                            if (FromDate < proFm & ToDate < proFm) { fm = 0; From = FromDate; To = ToDate; }
-                            else if (FromDate >= proFm) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
-                            else { fm = 1; To = proFm; nikiFromDate = proFm; }
+                            DateTime fmStartDate = DateTime.Parse(fmStart.Value.ToString(), fmDateFormat);
+                            if (FromDate < fmStartDate & ToDate < fmStartDate) { fm = 0; From = FromDate; To = ToDate; }
+                            else if (FromDate >= fmStartDate) { fm = 2; nikiFromDate = FromDate; nikiToDate = ToDate.Add(endOfDayTime); }
+                            else { fm = 1; To = fmStartDate; nikiFromDate = fmStartDate; }
                         }
                     }
 
