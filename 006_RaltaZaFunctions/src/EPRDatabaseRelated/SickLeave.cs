@@ -135,33 +135,33 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                         // This is the diagnosis discerned into 2 parts
                         string diagnosisCode = "";
-                        string diagnosisText90 = "";
+                        string diagnosisText = "";
 
                         string strDiagnosis = dtr["DiagText"].ToString().Trim();
-                        int numberPos = strDiagnosis.IndexOf(" ");
-                        if (numberPos >= 3)
+                        int spaceIndex = strDiagnosis.IndexOf(" ");
+                        if (spaceIndex >= 3)
                         {
-                            string diagnosisIn = strDiagnosis.Substring(0, numberPos);
+                            string diagnosisIn = strDiagnosis.Substring(0, spaceIndex);
 							int index = 0;
-							bool best = true;
+							bool isDiagnosisCode = true;
                             foreach (char c in diagnosisIn)
                             {
 								if (index == 0 & Char.IsLetter(c)) { }
 								else if (index > 0 & Char.IsDigit(c)) { }
-								else best = false;
+								else isDiagnosisCode = false;
 								
 								index++;
                             }
                             
-							if (best)
+							if (isDiagnosisCode)
 							{
                                 diagnosisCode = diagnosisIn;
-                                diagnosisText90 = strDiagnosis.Substring(numberPos).Trim();
+                                diagnosisText = strDiagnosis.Substring(spaceIndex).Trim();
 							}
 							else
 							{
 								diagnosisCode = "";
-								diagnosisText90 = strDiagnosis;
+								diagnosisText = strDiagnosis;
 							}
                         }
 
@@ -170,7 +170,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 						dtrNew["CareProviderID"] = dtr["CareProviderID"].ToString().Trim();
 						dtrNew["Signature"] = dtr["Signature"].ToString().Trim();
 						dtrNew["DiagCode"] = diagnosisCode;
-						dtrNew["DiagText"] = diagnosisText90;
+						dtrNew["DiagText"] = diagnosisText;
 
                         if (fromDates.Count == 1)
                         {
