@@ -180,7 +180,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     dtSource = OleDBRelated.GetOleDbData(sql, connOleDb);
                 }
 
-                string stringX = "";
+                string previousPatientID = "";
                 foreach (DataRow srcRow_Loopvariable in dtSource.Rows)
                 {
                     srcRow = srcRow_Loopvariable;
@@ -267,9 +267,9 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 
                         // Remove duplicates (possible because of multiple connections 
                         // to same person across time)
-                        if (patientID != stringX)
+                        if (patientID != previousPatientID)
                             tableLocal.Rows.Add(dr);
-                        stringX = patientID;
+                        previousPatientID = patientID;
 
                     }
                 }
@@ -289,7 +289,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             DataSet dataSetLocal = new DataSet();
             dataSetLocal = Patient.GetPatientData(EPRsystem, "", "", DateTime.Today, DateTime.Today, 
                                      connOleDb, connOdbc, dataSetLocal, false);
-            Dictionary<string, string> dictELECTIVE = new Dictionary<string, string>();
+            Dictionary<string, string> patientDetailsByID = new Dictionary<string, string>();
             string key = "";
 
             foreach (DataRow row in dataSetLocal.Tables[0].Rows)
@@ -305,12 +305,12 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         string poco = row["PostalCode"].ToString();
 
                         key = dob + "#" + pn + "#" + gend + "#" + poco;
-                        if (!dictELECTIVE.ContainsKey(pid))
-                            dictELECTIVE.Add(pid, key);
+                        if (!patientDetailsByID.ContainsKey(pid))
+                            patientDetailsByID.Add(pid, key);
                     }
                 }
             }
-            return dictELECTIVE;
+            return patientDetailsByID;
         }
 
     }
