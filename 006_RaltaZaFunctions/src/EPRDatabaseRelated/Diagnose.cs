@@ -197,44 +197,44 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     dtResult = Utilities.OleDBRelated.GetOleDbData(queryString, connOleDb);
                 }
                 
-                foreach (DataRow rWin in dtResult.Rows)
+                foreach (DataRow sourceRow in dtResult.Rows)
                 {
                     rwDiag = dtDiag.NewRow();
 
-                    if (rWin["PatientID"] != DBNull.Value)
-                        rwDiag["PatientID"] = rWin["PatientID"].ToString().Trim();
-                    if (rWin["xDate"] != DBNull.Value)
+                    if (sourceRow["PatientID"] != DBNull.Value)
+                        rwDiag["PatientID"] = sourceRow["PatientID"].ToString().Trim();
+                    if (sourceRow["xDate"] != DBNull.Value)
                     {
-                        DateTime xDate = (DateTime)rWin["xDate"];
+                        DateTime xDate = (DateTime)sourceRow["xDate"];
                         rwDiag["Date"] = xDate.ToString("yyyyMMdd HH:mm:ss");
                     }
                     
                     
-                    if (rWin["DiagCode"] != DBNull.Value)
-                        rwDiag["DiagCode"] = rWin["DiagCode"].ToString().Trim();
-                    if (rWin["DiagText"] != DBNull.Value)
-                        rwDiag["DiagText"] = rWin["DiagText"].ToString().Trim();
-                    if (rWin["DiagVersion"] != DBNull.Value)
+                    if (sourceRow["DiagCode"] != DBNull.Value)
+                        rwDiag["DiagCode"] = sourceRow["DiagCode"].ToString().Trim();
+                    if (sourceRow["DiagText"] != DBNull.Value)
+                        rwDiag["DiagText"] = sourceRow["DiagText"].ToString().Trim();
+                    if (sourceRow["DiagVersion"] != DBNull.Value)
                     {
                         if (EPRsystem == EPRtypes.Infodoc)
-                            rwDiag["DiagVersion"] = rWin["DiagVersion"].ToString().Trim().Replace("33", "ICPC-2");
+                            rwDiag["DiagVersion"] = sourceRow["DiagVersion"].ToString().Trim().Replace("33", "ICPC-2");
                         if (EPRsystem == EPRtypes.SystemX)
                             // I SystemX fins denne lista: '0' = 'Fritekst', '1' = 'ICD10', '2' = 'ICPC2', '3' = 'WHO'
-                            rwDiag["DiagVersion"] = rWin["DiagVersion"].ToString().Trim().Replace("2", "ICPC-2");
+                            rwDiag["DiagVersion"] = sourceRow["DiagVersion"].ToString().Trim().Replace("2", "ICPC-2");
                         if (EPRsystem == EPRtypes.Vision)
                             // I Vision fins denne lista: '11' = 'ICPC2', '15' = 'ICD-9', '17' = 'ICD-8', '19' = 'IDC-10'
-                            rwDiag["DiagVersion"] = rWin["DiagVersion"].ToString().Trim().Replace("11", "ICPC-2");
+                            rwDiag["DiagVersion"] = sourceRow["DiagVersion"].ToString().Trim().Replace("11", "ICPC-2");
                         if (EPRsystem == EPRtypes.Winmed2)
-                            rwDiag["DiagVersion"] = rWin["DiagVersion"].ToString().Trim().Replace("3", "ICPC-2");
+                            rwDiag["DiagVersion"] = sourceRow["DiagVersion"].ToString().Trim().Replace("3", "ICPC-2");
                         if (EPRsystem == EPRtypes.WinMed3)
-                            rwDiag["DiagVersion"] = rWin["DiagVersion"].ToString().Trim().ToUpper();
+                            rwDiag["DiagVersion"] = sourceRow["DiagVersion"].ToString().Trim().ToUpper();
                     }
-                    if (rWin["CareProviderID"] != DBNull.Value)
-                        rwDiag["CareProviderID"] = StringManipulation.OperatorIDtoInit(rWin["CareProviderID"].ToString().Trim(), dtSysUser);
-                    if (rWin["Signature"] != DBNull.Value)
-                        rwDiag["Signature"] = StringManipulation.OperatorIDtoInit(rWin["Signature"].ToString().Trim(), dtSysUser);
-                    if (rWin["ContactID"] != DBNull.Value)
-                        rwDiag["ContactID"] = rWin["ContactID"].ToString().Trim();
+                    if (sourceRow["CareProviderID"] != DBNull.Value)
+                        rwDiag["CareProviderID"] = StringManipulation.OperatorIDtoInit(sourceRow["CareProviderID"].ToString().Trim(), dtSysUser);
+                    if (sourceRow["Signature"] != DBNull.Value)
+                        rwDiag["Signature"] = StringManipulation.OperatorIDtoInit(sourceRow["Signature"].ToString().Trim(), dtSysUser);
+                    if (sourceRow["ContactID"] != DBNull.Value)
+                        rwDiag["ContactID"] = sourceRow["ContactID"].ToString().Trim();
                     dtDiag.Rows.Add(rwDiag);
                 }
 
@@ -257,20 +257,20 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             Dictionary<string, string> PatientDiagnoses = new Dictionary<string, string>();
             DataSet dsDiagnoseData = new System.Data.DataSet();
             dsDiagnoseData = GetDiagnoseData(EPRsystem, PatientID, CareProviderID, FromDate, ToDate, Argument, connOleDb, connOdbc, dsDiagnoseData);
-            string strPID = "";
+            string diagnoseKey = "";
             
             foreach (DataRow rw in dsDiagnoseData.Tables[0].Rows)
             {
                 if (rw["PatientID"] != DBNull.Value)
                 {
-                    strPID = rw["PatientID"].ToString().Trim() + "#";
+                    diagnoseKey = rw["PatientID"].ToString().Trim() + "#";
                     if (rw["Date"] != DBNull.Value)
                     {
-                        strPID += rw["Date"].ToString().Substring(0, 8);
+                        diagnoseKey += rw["Date"].ToString().Substring(0, 8);
                         string sig = "";
                         if (rw["Signature"] != DBNull.Value)
                             sig = rw["Signature"].ToString();
-                        strPID += "#" + sig;
+                        diagnoseKey += "#" + sig;
                         String strOneDiag = "";
                         String strDiagCode = "";
                         String strDiagText = "";
@@ -280,10 +280,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                             strDiagText = rw["DiagText"].ToString().Trim();
                         strOneDiag = strDiagCode + "#" + strDiagText;
 
-                        strPID += "#" + strOneDiag;
+                        diagnoseKey += "#" + strOneDiag;
 
-                        if (!PatientDiagnoses.ContainsKey(strPID))
-                            PatientDiagnoses.Add(strPID, ""); //must have value, doesn't matter what
+                        if (!PatientDiagnoses.ContainsKey(diagnoseKey))
+                            PatientDiagnoses.Add(diagnoseKey, ""); //must have value, doesn't matter what
                     }
                 }
             }
