@@ -109,26 +109,26 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             if (queryString != "")
                 dtResult = OleDBRelated.GetOleDbData(queryString, connOleDb);
 
-            foreach (DataRow rWin in dtResult.Rows)
+            foreach (DataRow sourceRow in dtResult.Rows)
             {
                 DataRow rwAnalysis = dtAnalysis.NewRow();
 
-                if (rWin["PatientID"] != DBNull.Value)
-                    rwAnalysis["PatientID"] = rWin["PatientID"].ToString().Trim();
-                if (rWin["xDate"] != DBNull.Value)
-                    rwAnalysis["Date"] = Convert.ToDateTime(rWin["xDate"]).ToString("yyyyMMdd HH:mm:ss");
-                if (rWin["AnalysisCode"] != DBNull.Value)
-                    rwAnalysis["AnalysisCode"] = rWin["AnalysisCode"].ToString().Trim();
-                if (rWin["AnalysisName"] != DBNull.Value)
-                    rwAnalysis["AnalysisName"] = rWin["AnalysisName"].ToString().Trim();
-                if (rWin["Result"] != DBNull.Value)
-                    rwAnalysis["Result"] = rWin["Result"].ToString().Trim();
-                if (rWin["CareProviderID"] != DBNull.Value)
-                    rwAnalysis["CareProviderID"] = StringManipulation.OperatorIDtoInit(rWin["CareProviderID"].ToString().Trim(), dtSysUser);
-                if (rWin["Signature"] != DBNull.Value)
-                    rwAnalysis["Signature"] = StringManipulation.OperatorIDtoInit(rWin["Signature"].ToString().Trim(), dtSysUser);
-                if (rWin["ContactID"] != DBNull.Value)
-                    rwAnalysis["ContactID"] = rWin["ContactID"].ToString().Trim();
+                if (sourceRow["PatientID"] != DBNull.Value)
+                    rwAnalysis["PatientID"] = sourceRow["PatientID"].ToString().Trim();
+                if (sourceRow["xDate"] != DBNull.Value)
+                    rwAnalysis["Date"] = Convert.ToDateTime(sourceRow["xDate"]).ToString("yyyyMMdd HH:mm:ss");
+                if (sourceRow["AnalysisCode"] != DBNull.Value)
+                    rwAnalysis["AnalysisCode"] = sourceRow["AnalysisCode"].ToString().Trim();
+                if (sourceRow["AnalysisName"] != DBNull.Value)
+                    rwAnalysis["AnalysisName"] = sourceRow["AnalysisName"].ToString().Trim();
+                if (sourceRow["Result"] != DBNull.Value)
+                    rwAnalysis["Result"] = sourceRow["Result"].ToString().Trim();
+                if (sourceRow["CareProviderID"] != DBNull.Value)
+                    rwAnalysis["CareProviderID"] = StringManipulation.OperatorIDtoInit(sourceRow["CareProviderID"].ToString().Trim(), dtSysUser);
+                if (sourceRow["Signature"] != DBNull.Value)
+                    rwAnalysis["Signature"] = StringManipulation.OperatorIDtoInit(sourceRow["Signature"].ToString().Trim(), dtSysUser);
+                if (sourceRow["ContactID"] != DBNull.Value)
+                    rwAnalysis["ContactID"] = sourceRow["ContactID"].ToString().Trim();
                 dtAnalysis.Rows.Add(rwAnalysis);
             }
 
