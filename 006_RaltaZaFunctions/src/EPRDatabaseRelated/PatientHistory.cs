@@ -71,7 +71,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     {
                         // Since the EPRdataTable-dataset is structured as a table with one row per patient per DraftType.
                         // Thus this dataset must be re-structured so that there is one row per patients.
-                        string pID = ""; int qRows = 0;
+                        string previousPatientID = ""; int rowIndex = 0;
 
                         DataTable tblReturn = tblPHIdata.Clone();
                         DataRow rowReturn = tblReturn.NewRow();
@@ -80,8 +80,8 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         {
                             if (rowData["PatientID"] != System.DBNull.Value)
                             {
-                                if (qRows > 0)
-                                    if (rowData["PatientID"].ToString().Trim() != pID) { tblReturn.Rows.Add(rowReturn); rowReturn = tblReturn.NewRow(); }
+                                if (rowIndex > 0)
+                                    if (rowData["PatientID"].ToString().Trim() != previousPatientID) { tblReturn.Rows.Add(rowReturn); rowReturn = tblReturn.NewRow(); }
 
                                 rowReturn["PatientID"] = rowData["PatientID"].ToString().Trim();
                                 if (rowData["Type"].ToString() == "1") rowReturn["FamSocial"] = rowData["Text"].ToString().Trim();
@@ -91,10 +91,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                                 DateTime tNow = DateTime.Now;
                                 rowReturn["ExtractionDate"] = tNow.ToString("yyyyMMdd HH:mm:ss");
 
-                                if (qRows == EPRdataTable.Rows.Count - 1) tblReturn.Rows.Add(rowReturn);
-                                pID = rowData["PatientID"].ToString().Trim();
+                                if (rowIndex == EPRdataTable.Rows.Count - 1) tblReturn.Rows.Add(rowReturn);
+                                previousPatientID = rowData["PatientID"].ToString().Trim();
                             }
-                            qRows += 1;
+                            rowIndex += 1;
                         }
                         EPRdataTable = tblReturn;
                     }
