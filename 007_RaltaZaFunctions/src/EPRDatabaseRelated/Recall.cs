@@ -38,7 +38,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
               });
 
                 string sqlString = "";
-                DataTable dtInfodoc = new DataTable();
+                DataTable dtRecall = new DataTable();
                 DataTable dtUsers = new DataTable();
 
                 if (EPRsystem == EPRtypes.Opus)
@@ -51,10 +51,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                     Inner Join [User] On Recall.Employee_ID=[User].Employee_ID " + sqlWHERE.Replace("WHERE", "AND")
                     + @" ORDER BY Patient_ID, NextRecall";
 
-                    dtInfodoc = OleDBRelated.GetOleDbData(sqlString, connOleDb);
+                    dtRecall = OleDBRelated.GetOleDbData(sqlString, connOleDb);
                 }
 
-                foreach (DataRow dr in dtInfodoc.Rows)
+                foreach (DataRow dr in dtRecall.Rows)
                 {
                     DataRow nyRad = dtData.NewRow();
 
