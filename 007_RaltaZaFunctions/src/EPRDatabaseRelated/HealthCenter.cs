@@ -30,20 +30,20 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 });
 
                 string strSQL = "";
-                System.Data.DataTable didFirstPart = new System.Data.DataTable();
+                System.Data.DataTable sourceTable = new System.Data.DataTable();
                 System.Data.DataTable resultTable = new System.Data.DataTable();
                 if (EPRsystem == EPRtypes.Infodoc)
                 {
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
 					strSQL = @"select InstallationValue as Name, '' as Address, '' as PostalNO, ''as PostalName from IDSYS.SysInstallationSettings SIS 
                     inner join IDSYS.SysInstallation SI on SI.SysInstallationID = SIS.SysInstallation_Id where InstallationKey = 'DisplayName'";
-                    didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+                    sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 else if (EPRsystem == EPRtypes.SystemX)
                 {
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
                     strSQL = "SELECT OFFICENAME as Name, OFFADDRESS as Address, OFPOSTALNO as PostalNO, OFFPADDR as PostalName FROM MYOFFICE";
-                    didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+                    sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
 				else if (EPRsystem == EPRtypes.Vision)
 				{
@@ -51,19 +51,19 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 					strSQL = @"Select C.CONTACT_ID as ContactI D, C.Pat_ID as PatientID, C.Owner_ID as Signature, C.WRITER_ID as CareProviderID, 
                                   D.Diag_Code as DiagCode, D.Diag_Name as DiagText, D.DIAGSYS_ID as DiagVersion, C.Cont_TS as xDate
                                   from DIAGCONT DC, CONTACT C, DIAGNOSIS D ";
-					didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+					sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
 				}
                 else if (EPRsystem == EPRtypes.Winmed2)
                 {
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
                     strSQL = "SELECT STEDNAVN as Name, STEDADR as Address, STEDPNR as PostalNO, '' as PostalName  FROM TBL00063";
-                    didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+                    sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 else if (EPRsystem == EPRtypes.WinMed3)
                 {
                     if (connOleDb.State.Equals(System.Data.ConnectionState.Closed)) connOleDb.Open();
                     strSQL = "Select name as Name, address as Address, PostalNO, PostalName from Practice";
-                    didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+                    sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
                 else if (EPRsystem == EPRtypes.Opus)
                 {
@@ -76,10 +76,10 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                         (SELECT MAX(Patient_ID) as Patient_ID, Max(HealthID) as HealthID, MAX(RegDate) as RegDate, MAX([USER_ID]) as [User_ID],
 						MAX(UseOfMedication) as UseOfMedication, MAX(Notes) as Notes, MAX(Employee_ID) as Employee_ID 
 						from Health ";
-                    didFirstPart = OleDBRelated.GetOleDbData(strSQL, connOleDb);
+                    sourceTable = OleDBRelated.GetOleDbData(strSQL, connOleDb);
                 }
 
-                foreach (DataRow row in didFirstPart.Rows)
+                foreach (DataRow row in sourceTable.Rows)
 				{
 					DataRow returnRow = returnTable.NewRow();
 					if (row["Name"] != System.DBNull.Value) returnRow["Name"] = row["Name"].ToString().Trim();
