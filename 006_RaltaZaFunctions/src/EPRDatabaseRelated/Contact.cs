@@ -30,7 +30,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 string where = string.Format("WHERE (DateField>=FromDate AND DateField<=ToDate)");
                 if (PatientID != "") where += string.Format(" AND ({0})", PatientID);
                 if (CareProviderID != "") where += string.Format(" AND ({0})", CareProviderID);
-                if (Argument.IndexOf("ContactID") >= 0 && (EPRsystem == EPRtypes.WinMed3 || EPRsystem == EPRtypes.Infodoc || EPRsystem == EPRtypes.Vision)) where += string.Format(" AND ({0})", Argument);
+                if (Argument.IndexOf("ContactID") >= 0 && FiltersOnContactID(EPRsystem)) where += string.Format(" AND ({0})", Argument);
 
                 #region "Create columns in dataset"
                 DataTable dt = new DataTable();
@@ -214,6 +214,12 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             }
         }
 
+        // The record systems whose contact query applies a ContactID criterion given as Argument.
+        private static bool FiltersOnContactID(EPRtypes EPRsystem)
+        {
+            return EPRsystem == EPRtypes.WinMed3 || EPRsystem == EPRtypes.Infodoc || EPRsystem == EPRtypes.Vision;
+        }
+
         public static string GetSingleContactInformation(EPRtypes EPRsystem, string ContactID, OleDbConnection connOleDb)
         {
             // PatientID # SIGN # CAREPROV VIA CONTACT ID
@@ -222,7 +228,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             DateTime dtTo = System.DateTime.Today;
             DataSet dsTemp = new DataSet();
 
-            if (EPRsystem != EPRtypes.WinMed3 && EPRsystem != EPRtypes.Infodoc && EPRsystem != EPRtypes.Vision) return "";
+            if (!FiltersOnContactID(EPRsystem)) return "";
             DataSet ds = GetContactData(EPRsystem, "", "", dtFrom, dtTo, "ContactID='" + (ContactID ?? "").Replace("'", "''") + "'", connOleDb, null, dsTemp);
             string retString = "";
 

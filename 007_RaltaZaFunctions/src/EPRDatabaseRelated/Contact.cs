@@ -18,7 +18,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 string sqlFilter = "WHERE (DateField>=FromDate AND DateField<=ToDate)";
                 if (PatientID != "") { sqlFilter += " AND (" + PatientID + ")"; }
                 if (CareProviderID != "") { sqlFilter += " AND (" + CareProviderID + ")"; }
-                if (Argument.IndexOf("ContactID") >= 0 && (EPRsystem == EPRtypes.WinMed3 || EPRsystem == EPRtypes.Infodoc || EPRsystem == EPRtypes.Vision))
+                if (Argument.IndexOf("ContactID") >= 0 && FiltersOnContactID(EPRsystem))
                 {
                     sqlFilter += " AND (" + Argument + ")";
                 }
@@ -203,6 +203,12 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             }
         }
         
+        // The record systems whose contact query applies a ContactID criterion given as Argument.
+        private static bool FiltersOnContactID(EPRtypes EPRsystem)
+        {
+            return EPRsystem == EPRtypes.WinMed3 || EPRsystem == EPRtypes.Infodoc || EPRsystem == EPRtypes.Vision;
+        }
+
         /// <summary>
         /// Given a contact ID, return the PatientID, signature and CareProviderID
         /// </summary>
@@ -213,7 +219,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
             DateTime endDate = DateTime.Today;
             DataSet EPRtables = new DataSet();
 
-            if (EPRsystem != EPRtypes.WinMed3 && EPRsystem != EPRtypes.Infodoc && EPRsystem != EPRtypes.Vision) return "";
+            if (!FiltersOnContactID(EPRsystem)) return "";
             DataSet contactData = GetContactData(EPRsystem, "", "", startDate, endDate, "ContactID='" + (ContactID ?? "").Replace("'", "''") + "'", connOleDb, null, EPRtables);
             string retVal = "";
 
