@@ -136,7 +136,7 @@ Module modAFAdm
         If JournalOmr <> "" Then DormelixOmr = JournalOmr
         'Dormelix er alltid siste undermappe på pathen. Dette vil ikke være tilfellet hos oss
         If DormelixOmr.Length > 3 Then
-            If VB.Right(LCase(DormelixOmr), 8) <> "\dormelix" Then DormelixOmr = DormelixOmr & "\Dormelix"
+            If VB.Right(LCase(DormelixOmr), 9) <> "\dormelix" Then DormelixOmr = DormelixOmr & "\Dormelix"
         Else
             'Hvis passligste sti er \Data.
             'Velger da å legge til søkestier til Dormelix og sjekker at journalsystemdatabasen kan leses.
@@ -245,7 +245,7 @@ Module modAFAdm
         DormelixOmr = ""
         If JournalOmr <> "" Then DormelixOmr = JournalOmr
         'Dormelix er alltid siste undermappe på pathen. Dette vil ikke være tilfellet hos oss
-        If VB.Right(LCase(DormelixOmr), 8) <> "\dormelix" Then DormelixOmr = DormelixOmr & "\Dormelix"
+        If VB.Right(LCase(DormelixOmr), 9) <> "\dormelix" Then DormelixOmr = DormelixOmr & "\Dormelix"
 
         DiabFil = ""
         If JournalOmr <> "" Then
