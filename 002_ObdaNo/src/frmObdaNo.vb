@@ -108,7 +108,7 @@ Friend Class frmObdaNo
 	Private Sub cmdAdm_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdAdm.Click
 		Dim pcmd As String
 		pcmd = DormelixOmr & "\VelgLab.exe"
-		If pcmd <> "" Then
+		If System.IO.File.Exists(pcmd) Then
 			Shell(DormelixOmr & "\VelgLab.exe /ValnevikDiabetes", AppWinStyle.NormalFocus)
 		Else 
 			MsgBox("Finner ikke adm.program!", , " ")
