@@ -109,6 +109,8 @@ Public Partial Class frmSpread
             End If
         Catch ex As Exception
             Exit Sub
+        Finally
+            folderDlg.Dispose()
         End Try
 
         SpreadArk.Protect = False
