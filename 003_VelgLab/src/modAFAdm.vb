@@ -151,7 +151,7 @@ Module modAFAdm
         If JournalOmr <> "" Then DormelixOmr = JournalOmr
         ' With an empty ServerDir, DormelixOmr becomes "\Dormelix", and the database path is then
         ' relative to the root of the current drive.
-        If Right(LCase(DormelixOmr), 8) <> "\dormelix" Then
+        If Right(LCase(DormelixOmr), 9) <> "\dormelix" Then
             DormelixOmr += "\Dormelix"
         End If
         DataBaseOmr = DormelixOmr + "\Data"
@@ -462,6 +462,7 @@ LukkDBFeil:
 
             End Try
             If Not TryNextConnStr Then
+                ODBCVisionConn.Close()
                 j = i
             End If
         Next i
