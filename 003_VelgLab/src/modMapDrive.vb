@@ -36,7 +36,7 @@ Module modMapDrive
             driveLetterList(driveLetterListIndex) = currentDrive
 
             uncPath = ConvertToUncPath(currentDrive)
-            If uncPath = strOkPath Then
+            If String.Equals(uncPath, strOkPath, StringComparison.OrdinalIgnoreCase) Then
                 fanttildriveletter = True
                 driveLetter = currentDrive
             End If
@@ -72,9 +72,9 @@ Module modMapDrive
             End While
 
             ledigdriveletter = ledigdriveletter & ":"
-            Dim Password2 As String = ""
+            Dim Password2 As String = Nothing
 
-            result = WNetAddConnection(strOkPath, Password2, ledigdriveletter)
+            result = WNetAddConnection(strOkPath.TrimEnd("\"c), Password2, ledigdriveletter)
 
             ' A nonzero result is a WNet error; the path with its trailing backslash is returned
             ' instead of a letter. On success the result is "X:" with no backslash, while an
@@ -99,18 +99,25 @@ Module modMapDrive
         Dim query As ObjectQuery
         query = New ObjectQuery("select * from Win32_LogicalDisk")
 
-        Dim search As ManagementObjectSearcher = New ManagementObjectSearcher(query)
-        Dim info As ManagementObject
+        Using search As ManagementObjectSearcher = New ManagementObjectSearcher(query)
+            Using results As ManagementObjectCollection = search.Get()
+                Dim info As ManagementObject
 
-        For Each info In search.Get()
-            ' DriveType 4 means a network drive in Win32_LogicalDisk.
-            If (info("DriveType").ToString = "4") Then
-                If (root = info("Caption").ToString) Then
-                    uncPath = info("ProviderName").ToString
-                    Exit For
-                End If
-            End If
-        Next
+                For Each info In results
+                    Try
+                        ' DriveType 4 means a network drive in Win32_LogicalDisk.
+                        If (info("DriveType").ToString = "4") Then
+                            If (root = info("Caption").ToString) Then
+                                uncPath = info("ProviderName").ToString
+                                Exit For
+                            End If
+                        End If
+                    Finally
+                        info.Dispose()
+                    End Try
+                Next
+            End Using
+        End Using
         Return filePath.Replace(root, uncPath)
     End Function
 End Module
