@@ -735,8 +735,10 @@ Module modVelgLab
                 SQLcommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                 oleDbDataReader = SQLcommand.ExecuteReader()
             Catch ex As Exception
+                If SQLconnection IsNot Nothing Then SQLconnection.Close()
                 If MedIniWinAuth <> "" Then
                     MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK Kobling av analyser")
+                    modAFAdm.LukkDB()
                     Exit Sub
                 Else
                     Try
@@ -752,7 +754,9 @@ Module modVelgLab
                         SQLcommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                         oleDbDataReader = SQLcommand.ExecuteReader()
                     Catch ex2 As Exception
+                        If SQLconnection IsNot Nothing Then SQLconnection.Close()
                         MsgBox(ex2.ToString, MsgBoxStyle.Critical, "VALNEVIK Kobling av analyser")
+                        modAFAdm.LukkDB()
                         Exit Sub
                     End Try
                 End If
@@ -781,7 +785,9 @@ Module modVelgLab
                 SQLcommand2 = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                 oleDbDataReader = SQLcommand2.ExecuteReader()
             Catch ex As Exception
+                SQLconnection.Close()
                 MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK Kobling av analyser")
+                modAFAdm.LukkDB()
                 Exit Sub
             End Try
             recLabTxt = dbDiab.OpenRecordset("tblLabTxt", DAO.RecordsetTypeEnum.dbOpenTable)
@@ -804,6 +810,9 @@ Module modVelgLab
             End While
             oleDbDataReader.Close()
             oleDbDataReader = Nothing
+            recLabTxt.Close()
+            recLabTxt = Nothing
+            SQLconnection.Close()
             ' A fixed row with ProveID 0 and the name UKJENT is added after the names from the
             ' source on every run.
             s = "INSERT INTO tblLabtxt " _
