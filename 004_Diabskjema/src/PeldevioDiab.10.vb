@@ -116,6 +116,7 @@ Partial Friend Class PeldevioDiab
                                 arrX(hovedR, 2) = "Kol " & Kol
                                 Kol = 0
                             End If
+                            Hdl = 0
                         End If
 
                         ' Blood pressure is likewise held back until its day is finished.
