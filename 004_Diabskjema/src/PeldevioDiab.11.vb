@@ -7,7 +7,7 @@ Partial Friend Class PeldevioDiab
 
     ''' <summary>
     ''' Returns True when any compared position in xML1 differs from the saved value at the same
-    ''' position in xML0 and the new value is neither blank nor "?".
+    ''' position in xML0 and either value is neither blank nor "?" (for dates, the new value).
     ''' </summary>
     Private Function SjekkFeltEndret() As Boolean
         'Sjekker om noen av feltene på skjemaet er endret
@@ -132,13 +132,13 @@ Partial Friend Class PeldevioDiab
             If i = 53 Then i = 54
             If i = 62 Then i = 64
 
-            ' A blank or "?" value in the form never counts as a change. Clearing a field that had
-            ' a saved value therefore leaves the form unchanged.
+            ' A blank or "?" value in a date field never counts as a change. Clearing any other
+            ' field that had a saved value counts as a change.
             If xML1(i) <> xML0(i) Then
                 If i = 59 Or i = 60 Or i = 64 Or i = 65 Or i = 66 Or i = 68 Or i = 69 Or i = 70 Then 'samtlige dato-posisjoner
                     If Not (xML1(i) = "" Or xML1(i) = "?") Then Endret = True
                 Else
-                    If Not (xML1(i) = "" Or xML1(i) = "?") Then Endret = True
+                    If Not (xML1(i) = "" Or xML1(i) = "?") Or Not (xML0(i) = "" Or xML0(i) = "?") Then Endret = True
                 End If
             End If
         Next
