@@ -375,31 +375,31 @@ Partial Friend Class PeldevioDiab
                 If altList.TabIndex > 0 Then altList.TabIndex = altList.TabIndex - 1
             Case Asc("1") And Shift = 4
                 lblSamtykke.Focus()
-            Case Asc("a") And Shift = 4
+            Case Asc("A") And Shift = 4
                 lblSamtykke.Focus()
             Case Asc("2") And Shift = 4
                 txtBT.Focus()
-            Case Asc("b") And Shift = 4
+            Case Asc("B") And Shift = 4
                 txtBT.Focus()
             Case Asc("3") And Shift = 4
                 lblForeldreBarn.Focus()
-            Case Asc("c") And Shift = 4
+            Case Asc("C") And Shift = 4
                 lblForeldreBarn.Focus()
             Case Asc("4") And Shift = 4
                 lblKost.Focus()
-            Case Asc("d") And Shift = 4
+            Case Asc("D") And Shift = 4
                 lblKost.Focus()
             Case Asc("5") And Shift = 4
                 lblHjerte.Focus()
-            Case Asc("e") And Shift = 4
+            Case Asc("E") And Shift = 4
                 lblHjerte.Focus()
             Case Asc("6") And Shift = 4
                 txtM_HbA1c.Focus()
-            Case Asc("f") And Shift = 4
+            Case Asc("F") And Shift = 4
                 txtM_HbA1c.Focus()
             Case Asc("7") And Shift = 4
                 AxvaSpread1.Focus()
-            Case Asc("g") And Shift = 4
+            Case Asc("G") And Shift = 4
                 AxvaSpread1.Focus()
             Case Asc("I") And Shift = 4
                 cmdHjelp.Focus()
