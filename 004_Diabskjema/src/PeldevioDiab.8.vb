@@ -5,6 +5,8 @@ Imports System.Drawing.Printing
 Partial Friend Class PeldevioDiab
 	Inherits System.Windows.Forms.Form
 	
+	Private mRisikoTip As ToolTip
+	
 	
 	Private Sub ChangeColor()
 		Me.BackColor = System.Drawing.ColorTranslator.FromOle(dblBackColor)
@@ -71,9 +73,10 @@ Partial Friend Class PeldevioDiab
 	End Sub
 	Private Sub SettBehandlingsMaal()
 		Dim xdato As Date = Now
-		' DateDiff by year counts calendar-year boundaries, not birthdays, so the age can be one
-		' year too high before the birthday.
+		' DateDiff by year counts calendar-year boundaries, not birthdays, so one year is taken
+		' off before the birthday.
 		Dim xAar As Object = DateDiff(DateInterval.Year, mFDato, xdato)
+		If xdato < DateAdd(DateInterval.Year, xAar, mFDato) Then xAar = xAar - 1
 		' At 80 or older only the HbA1c target gets a default. The other targets are left as they
 		' are.
 		If xAar >= 80 Then
@@ -133,7 +136,8 @@ Partial Friend Class PeldevioDiab
 		
 		Dim dblBackColor As Double = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.FromArgb(255, 255, 255))
 		Dim risikoStr As String
-		Dim ToolTip1 As New ToolTip
+		If mRisikoTip Is Nothing Then mRisikoTip = New ToolTip
+		Dim ToolTip1 As ToolTip = mRisikoTip
 		
 		ToolTip1.AutoPopDelay = 30000
 		ToolTip1.InitialDelay = 100
@@ -144,6 +148,7 @@ Partial Friend Class PeldevioDiab
 		Try
 			
 			rAlder = DateDiff(DateInterval.Year, mFDato, Now)
+			If Now < DateAdd(DateInterval.Year, rAlder, mFDato) Then rAlder = rAlder - 1
 			
 			' At 80 or older no estimate is made. The reason goes in the tooltip.
 			If rAlder >= 80 Then
@@ -337,6 +342,7 @@ Partial Friend Class PeldevioDiab
 		' Get the size of the form.
 		Dim s As Size = Me.Size
 		' Create a bitmap object from the form's graphics object.
+		If memoryImage IsNot Nothing Then memoryImage.Dispose()
 		memoryImage = New Bitmap(s.Width, s.Height, myGraphics)
 		Dim myGraphics2 As Graphics = Graphics.FromImage(memoryImage)
 		Dim hdcScreen As IntPtr
@@ -349,6 +355,8 @@ Partial Friend Class PeldevioDiab
 		'    Release the device context resources back to the operating system.
 		myGraphics.ReleaseHdc(hdcScreen)
 		myGraphics2.ReleaseHdc(hdcBitmap)
+		myGraphics2.Dispose()
+		myGraphics.Dispose()
 		
 	End Sub
 	Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
