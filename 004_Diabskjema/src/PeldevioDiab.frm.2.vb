@@ -201,7 +201,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblFkort.Caption = "" Then
                 myPeldevioDiab.lblFkort.Caption = "?"
                 myPeldevioDiab.lblFkort.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblFkort.Caption <> "?" Then
                 myPeldevioDiab.lblFkort.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblFkort.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picFkort.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
@@ -227,7 +227,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblKoronarDebut.Caption = "" Then
                 myPeldevioDiab.lblKoronarDebut.Caption = "?"
                 myPeldevioDiab.lblKoronarDebut.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblKoronarDebut.Caption <> "?" Then
                 myPeldevioDiab.lblKoronarDebut.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblKoronarDebut.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picKoronarDebut.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
@@ -252,7 +252,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblHjerneslagDebut.Caption = "" Then
                 myPeldevioDiab.lblHjerneslagDebut.Caption = "?"
                 myPeldevioDiab.lblHjerneslagDebut.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblHjerneslagDebut.Caption <> "?" Then
                 myPeldevioDiab.lblHjerneslagDebut.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblHjerneslagDebut.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picHjerneslagDebut.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
@@ -277,7 +277,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblLaser.Caption = "" Then
                 myPeldevioDiab.lblLaser.Caption = "?"
                 myPeldevioDiab.lblLaser.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblLaser.Caption <> "?" Then
                 myPeldevioDiab.lblLaser.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblLaser.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picLaser.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
@@ -302,7 +302,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblAmputasjonDebut.Caption = "" Then
                 myPeldevioDiab.lblAmputasjonDebut.Caption = "?"
                 myPeldevioDiab.lblAmputasjonDebut.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblAmputasjonDebut.Caption <> "?" Then
                 myPeldevioDiab.lblAmputasjonDebut.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblAmputasjonDebut.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picAmputasjonDebut.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
@@ -325,7 +325,7 @@ Partial Friend Class PeldevioDiab
             If myPeldevioDiab.lblInsulinAdm.Caption = "" Then
                 myPeldevioDiab.lblInsulinAdm.Caption = "?"
                 myPeldevioDiab.lblInsulinAdm.ActiveCaption = "?"
-            Else
+            ElseIf myPeldevioDiab.lblInsulinAdm.Caption <> "?" Then
                 myPeldevioDiab.lblInsulinAdm.CtlBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.lblInsulinAdm.ActiveBackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
                 myPeldevioDiab.picInsulinAdm.BackColor = System.Drawing.ColorTranslator.FromOle(RGButfylt)
