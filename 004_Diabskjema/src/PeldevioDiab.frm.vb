@@ -147,7 +147,7 @@ Partial Friend Class PeldevioDiab
 	
     Private Sub txtM_BT_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtM_BT.Leave
         Dim VenstreDel, HoyreDel As String
-        Dim VenstreNum, HoyreNum As Short
+        Dim VenstreNum, HoyreNum As Integer
         Tekstnavn = txtM_BT
         With Tekstnavn
             If Trim(.Text) = "" Then Exit Sub
