@@ -22,8 +22,8 @@ Public Class frmLimInn
 	End Sub
 
     ''' <summary>
-    ''' Adds a tblSkjulDialog row for this user only if none exists yet, so toggling the box
-    ''' repeatedly never creates a duplicate BrukerID.
+    ''' Adds a tblSkjulDialog row for this user when checked, only if none exists yet, so toggling the box
+    ''' repeatedly never creates a duplicate BrukerID; removes the row when unchecked.
     ''' </summary>
     Private Sub CheckBox1_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CheckBox1.CheckedChanged
         Dim blnFinnesFrs As Boolean = False
@@ -38,10 +38,14 @@ Public Class frmLimInn
                 .MoveNext()
             Loop
         End With
-        If blnFinnesFrs = False Then
+        If CheckBox1.Checked And blnFinnesFrs = False Then
             SQLsetn = "INSERT INTO tblSkjulDialog (BrukerID) VALUES('" & Replace(OperatorSign, "'", "''") & "') ;"
             dbNOKL2skj.Execute(SQLsetn)
-
+        ElseIf Not CheckBox1.Checked And blnFinnesFrs Then
+            SQLsetn = "PARAMETERS pBrukerID Text ( 255 ); DELETE FROM tblSkjulDialog Where BrukerID=[pBrukerID] ;"
+            Dim qdfSkjul As DAO.QueryDef = dbNOKL2skj.CreateQueryDef("", SQLsetn)
+            qdfSkjul.Parameters("pBrukerID").Value = OperatorSign
+            qdfSkjul.Execute()
         End If
         ' Pairs with AApneDB at the start; every path through this handler reaches it.
         LukkDB()

@@ -192,6 +192,10 @@ Namespace DAO
                                       Optional ByVal LockEdit As Object = Nothing) As Recordset
             Return New Recordset(db, sqlText, If(Type, RecordsetTypeEnum.dbOpenDynaset), mParameters.Values())
         End Function
+
+        Public Sub Execute(Optional ByVal Options As Object = Nothing)
+            db.Run(sqlText, mParameters.Values())
+        End Sub
     End Class
 
     Public Class Parameters
