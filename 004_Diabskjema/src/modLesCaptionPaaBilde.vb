@@ -99,6 +99,7 @@ Module modLesCaptionPaaBilde
         RootWnd = hWnd
         start = 0
         GetWnd = 0
+        FrameParam = ""
         Dim capText As StringBuilder
         Do
             ' ** Leser tittel (caption)'
@@ -401,7 +402,7 @@ Module modLesCaptionPaaBilde
             start2 = FrameParam.IndexOf("[")
             LegeSign = ""
             If start2 > 0 Then
-                ' Errors here are swallowed, leaving LegeNavn and LegeSign as far as they got.
+                ' Errors here are swallowed and leave LegeNavn and LegeSign empty.
                 Try
                     LegeSign = FrameParam.Substring(start2 + 1)
                     Dim sp() As String = LegeSign.Split(" "c)
@@ -409,7 +410,8 @@ Module modLesCaptionPaaBilde
                     LegeNavn = sp2(0).Trim
                     LegeSign = sp2(1).Trim
                 Catch ex As Exception
-
+                    LegeNavn = ""
+                    LegeSign = ""
                 End Try
             End If
             ' The same name and sign means the doctor is logged in personally. A different
@@ -448,6 +450,7 @@ Module modLesCaptionPaaBilde
             RootWnd = hWnd
             start = 0
             GetWnd = 0
+            FrameParam = ""
 
             Dim capText As StringBuilder
             Do
