@@ -102,7 +102,7 @@ Partial Public Module modSkjSjekk
                 If Not IsDBNull(DataReader("signature")) Then FrameParam = FrameParam & "#" & Trim(
                     CStr(DataReader("signature")))
                 If Not IsDBNull(DataReader("usersign")) Then
-                    If Trim(CStr(DataReader("usersign"))) <> Trim(CStr(DataReader("signature"))) Then _
+                    If Trim(CStr(DataReader("usersign"))) <> Trim(DataReader("signature").ToString) Then _
                         FrameParam = FrameParam & "#" & Trim(CStr(DataReader("usersign")))
                 End If
             End If
@@ -256,6 +256,7 @@ Partial Public Module modSkjSjekk
         If FrameParam = "##" Then
             If AutoTrigget = False Then MsgBox("Diabetesskjema finner ingen åpen pasientjournal i WinMed3.",
                        MsgBoxStyle.Information, "VALNEVIK diabetesskjema")
+            If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
             Exit Sub
         End If
 
@@ -282,7 +283,7 @@ Partial Public Module modSkjSjekk
         LoggStatus("Hentet HPR nummer fra WinMed3 databasen")
 
         'Check age
-        If DateDiff(DateInterval.Year, dob, Now) < 18 Then
+        If dob.AddYears(18) > Now Then
             If AutoTrigget = False Then
                 Dim frmOK As New frmOK
                 frmOK.Label1.Text = "Pasienten er yngre enn 18 år." & vbCrLf & "VALNEVIK diabetesskjema blir derfor ikke åpnet."
@@ -349,7 +350,7 @@ Partial Public Module modSkjSjekk
             LoggStatus("Avsluttes normalt fordi pasienten ikke har diabetesdiagnose")
         Else
             Dim dobS As String = dob.ToString("dd.MM.yyyy")
-            ' The displayed age uses the same year-boundary count as the age check above.
+            ' The displayed age uses a year-boundary count.
             PeldevioDiab.DefInstance.tlblFodt.Text = dobS & "  (" & CStr(DateDiff(DateInterval.Year, dob, Now)) & " år)"
             PeldevioDiab.DefInstance.tlblNavn.Text = mPasNavn
             'Check if the fee has already been sent this year
