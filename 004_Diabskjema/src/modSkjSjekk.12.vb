@@ -139,6 +139,7 @@ Partial Public Module modSkjSjekk
 			oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 			oDataReader = oCmd.ExecuteReader
 		Catch excp As Exception
+			If dbConnected.State = ConnectionState.Open Then dbConnected.Close()
 			If AutoTrigget = False Then
 				MsgBox(excp.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 			End If
@@ -205,6 +206,7 @@ Partial Public Module modSkjSjekk
 			oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 			oDataReader = oCmd.ExecuteReader
 		Catch excp As Exception
+			If dbConnected.State = ConnectionState.Open Then dbConnected.Close()
 			Try
 				dbsProviderCString = "Provider=Lcpi.IBPROVIDER;Password=<dbread-password>;User ID=DBREAD;Data Source=" & InterBaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
 				dbConnected = New Oledb.OleDbConnection(dbsProviderCString)
@@ -305,8 +307,8 @@ Partial Public Module modSkjSjekk
 	End Sub
 
 	''' <summary>
-	''' The main query has no ORDER BY, so repeated codes are skipped only when their rows happen to
-	''' be adjacent.
+	''' The main query is ordered by ATC code, so rows of one code arrive together and repeated
+	''' codes are skipped.
 	''' </summary>
 	Public Sub HentW3FastMed(ByVal OppdaterSkjema As Boolean)
 
@@ -327,7 +329,8 @@ Partial Public Module modSkjSjekk
              "INNER JOIN dbo.UserPosition AS createUser ON createUser.positionId = dr.createPositionId " & _
              "INNER JOIN dbo.FestV2DrugInUse AS lib ON lib.prescriptionId = p.id " & _
              "WHERE (1 = 1) AND (lib.deleted <> 1) " & _
-             "AND (NOT EXISTS (SELECT 'X' AS Expr1 FROM dbo.FestV2Prescription AS p2 WHERE (p.id = associatedPrescriptionId))) AND p.usageType IN(1) AND lib.discontinuedDate is NULL AND j.patientID=?"
+             "AND (NOT EXISTS (SELECT 'X' AS Expr1 FROM dbo.FestV2Prescription AS p2 WHERE (p.id = associatedPrescriptionId))) AND p.usageType IN(1) AND lib.discontinuedDate is NULL AND j.patientID=? " & _
+             "ORDER BY p.atcCode"
         If Environment.MachineName = "DEV01-LAPTOP" Then
             SQLsetn = "SELECT [Date], atcCode as ATC_CODE, EndDate from CurrentMed WHERE PatientID=? AND StartDate<='" & dt.ToString("yyyyMMdd") & "' " & _
              " AND endDate is NULL and Bruk='1' ORDER BY atcCode, [Date] DESC"
@@ -529,7 +532,7 @@ Partial Public Module modSkjSjekk
 				FastMedISTR = FastMedISTR & ATC5 & ";"
 			End If
 			
-			If GluFast = True Then
+			If GluFast = True And Oppdaterskjema = True Then
 				PeldevioDiab.DefInstance.lblAndreD.Caption = "ja"
 			End If
 			
