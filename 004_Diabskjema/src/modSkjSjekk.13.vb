@@ -116,6 +116,8 @@ Partial Public Module modSkjSjekk
             recTmp = dbNOKL2skj.OpenRecordset(LtblNavn, DAO.RecordsetTypeEnum.dbOpenTable)
         Catch ex As Exception
             MsgBox(ex.ToString() & vbNewLine & vbNewLine & SQLsetn, vbCritical, "VALNEVIK diabetesskjema")
+            LukkDB()
+            Exit Sub
         End Try
         LoggStatus("Temp-fil er laget")
 
@@ -151,6 +153,7 @@ Partial Public Module modSkjSjekk
             recBT = command.ExecuteReader()
         Catch exErr As Exception
             LoggStatus("Feiler på bruker READIT med følgende SQL query:" & vbNewLine & SQLsetn)
+            If Not IsNothing(connection) Then connection.Close()
             Try
                 connectionString = "Provider=Lcpi.IBPROVIDER;Password=PLACEHOLDER_PASSWORD_2;User ID=DBREAD;Data Source=" & InterBaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 connection = New OleDbConnection(connectionString)
@@ -168,6 +171,10 @@ Partial Public Module modSkjSjekk
                 If Not AutoTrigget Then
                     MsgBox(exErr.ToString(), vbCritical, "VALNEVIK diabetesskjema")
                 End If
+                If Not IsNothing(connection) Then connection.Close()
+                recTmp.Close()
+                recTmp = Nothing
+                LukkDB()
                 Exit Sub
             End Try
         End Try
@@ -289,9 +296,9 @@ Partial Public Module modSkjSjekk
         ' Forsøker å trekke ut blodtrykk og vekt fra fritekstnotatene.
         LoggStatus("Henter blodtrykk fra fritekst")
         ' Free-text notes are read only for the last two years. The limit goes into the SQL as
-        ' day/month/year text.
+        ' year-month-day text.
         Dim datoGrenseBt As Date = DateAdd(Microsoft.VisualBasic.DateInterval.Year, -2, Now.Date)
-        Dim Dato2ar As String = datoGrenseBt.ToString("dd/MM/yyyy")
+        Dim Dato2ar As String = datoGrenseBt.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         SQLsetn = "Select NOTEDATE As NOTATDATO, NOTE As NOTAT, DOCINIT AS SIGNATUR FROM JOURNAL WHERE ID=?" &
             " AND NOTEDATE >= '" & Dato2ar & "' ORDER BY NOTEDATE"
         LoggStatus("Henter blodtrykk fra fritekst basert på følgende spørring: " & SQLsetn)
@@ -402,7 +409,7 @@ Partial Public Module modSkjSjekk
                             j = InStr(StartPos, BtStreng, "/", CompareMethod.Binary)
                         End If
                     Catch ex As Exception
-
+                        j = InStr(j + 1, BtStreng, "/", CompareMethod.Binary)
                     End Try
                 End While
 
@@ -452,8 +459,10 @@ Partial Public Module modSkjSjekk
             End While
 
             LoggStatus("Antall blodtrykk funnet i fritekst: " & AntallBtNotat.ToString)
+            recPT.Close()
 
         End If
+        connection.Close()
 
         'Overført fra modPasient
         'Henter data for BT eller og Vekt fra Valnevik databasen hvis det finnes en verdi
