@@ -138,7 +138,7 @@ Partial Module modSkjSjekk
 			' PASIENTID is compared as a number, so mPasID must convert with CDbl. If it does not,
 			' the Catch below ends the application.
 			cmd.Parameters.AddWithValue("?", CDbl(mPasID))
-			readerOrg = cmd.ExecuteReader()
+			readerOrg = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 		Catch ex As Exception
 			MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema, hent lab")
 			Try
@@ -228,7 +228,7 @@ Partial Module modSkjSjekk
 			
 			cmd = New OleDbCommand(SQLsetn, conn)
 			cmd.Parameters.AddWithValue("?", CDbl(mPasID))
-			readerOrgUSign = cmd.ExecuteReader()
+			readerOrgUSign = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 		Catch ex As Exception
 			MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema, hent usign lokal lab")
 			Try
@@ -302,7 +302,7 @@ Partial Module modSkjSjekk
 			
 			cmd = New OleDbCommand(SQLsetn, conn)
 			cmd.Parameters.AddWithValue("?", CDbl(mPasID))
-			readerORgUSignExt = cmd.ExecuteReader()
+			readerORgUSignExt = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 		Catch ex As Exception
 			MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema, hent usign ext lab")
 			Try
@@ -387,7 +387,7 @@ Partial Module modSkjSjekk
 			
 			cmd = New OleDbCommand(SQLsetn, conn)
 			cmd.Parameters.AddWithValue("?", CDbl(mPasID))
-			readerORgBT = cmd.ExecuteReader()
+			readerORgBT = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 		Catch ex As Exception
 			MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 			Try
@@ -535,6 +535,7 @@ Partial Module modSkjSjekk
 						' KtrBT must contain "/" with systolic before it. The part after it may be
 						' followed by "#" and a date.
 						LabSkjema = Split(.Fields("KtrBT").Value, "/")
+						If LabSkjema.Length < 2 Then LabSkjema = New String() {LabSkjema(0), ""}
 						Dim ktrBtTid() As String
 						ktrBtTid = LabSkjema(1).Split("#"c)
 						LabSkjema(1) = ktrBtTid(0)
