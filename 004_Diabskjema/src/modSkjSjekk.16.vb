@@ -20,10 +20,10 @@ Partial Public Module modSkjSjekk
         Dim Skjernr As Integer
         Skjernr = 2015
 
-        ' Array.Initialize only runs constructors for value-type elements, so string slots keep
-        ' whatever an earlier load left in them. Every read below that skips a null field leaves
-        ' the old value in place. Only the explicit "" assignments clear a slot.
+        ' Array.Initialize only runs constructors for value-type elements, so string slots are
+        ' emptied here. A read below that skips a null field then leaves its slot as "".
         xML0.Initialize()
+        For PeldevioFelt = 0 To xML0.Length - 1 : xML0(PeldevioFelt) = "" : Next
         Dim EnDatotekst As String
         EnDatotekst = ""
         Dim Mltall As Integer
@@ -338,10 +338,10 @@ Partial Public Module modSkjSjekk
                 ' is dropped before parsing.
                 Dim EndreHbAc As String = recPeldevioDiab.Fields(SkjemaNavn).Value.Replace(",", ".").Replace("%", "").Trim()
                 Dim EndreHbAentall As Double = Val(EndreHbAc)
-                ' A value under 20 is taken as a percentage and turned into mmol/mol with the
+                ' A value above 0 and under 20 is taken as a percentage and turned into mmol/mol with the
                 ' standard HbA1c master equation. A value of 20 or more is kept as stored.
                 ' Example: 7,0 % gives (7.0 - 2.152) / 0.09148 = 52.99, shown as "53".
-                If EndreHbAentall < 20 Then
+                If EndreHbAentall > 0 AndAlso EndreHbAentall < 20 Then
                     EndreHbAentall = (EndreHbAentall - 2.152) / 0.09148
                     xML0(PeldevioFelt) = EndreHbAentall.ToString("##0")
                 Else
@@ -630,7 +630,7 @@ Partial Public Module modSkjSjekk
             ' top.
             Mltall = InStr(Trim(xML0(PeldevioFelt)), "/")
             If Mltall > 0 Then
-                PeldevioDiab.DefInstance.txtM_BT.Text = xML0(PeldevioFelt) : JusterTekst()
+                Tekstnavn = PeldevioDiab.DefInstance.txtM_BT : Tekstnavn.Text = xML0(PeldevioFelt) : JusterTekst()
                 MaalSystBT2 = CInt(SjkNum(Left(Trim(xML0(PeldevioFelt)), Mltall - 1)))
                 MaalDiasBT2 = CInt(SjkNum(Mid(Trim(xML0(PeldevioFelt)), Mltall + 1)))
             Else
