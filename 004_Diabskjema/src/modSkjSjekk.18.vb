@@ -54,6 +54,7 @@ Start0:
                 ODBCVisionConn.Open()
             Catch
                 connFailed = True
+                If ODBCVisionConn IsNot Nothing Then ODBCVisionConn.Dispose()
             Finally
 
             End Try
@@ -65,6 +66,7 @@ Start0:
         If workingConn > 0 Then
             ' The returned connection is a fresh, unopened object built from the working string,
             ' so the caller must open it.
+            ODBCVisionConn.Close()
             ODBCVisionConn = New System.Data.Odbc.OdbcConnection(connectionStrings(workingConn))
         Else
             ' With no working string the process ends; the message is shown only when the run was
@@ -86,8 +88,8 @@ Start0:
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
-        mdRs.Close()
-        mdCnADO.Close()
+        If mdRs.State = ADODB.ObjectStateEnum.adStateOpen Then mdRs.Close()
+        If mdCnADO.State = ADODB.ObjectStateEnum.adStateOpen Then mdCnADO.Close()
 
     End Sub
     Private Sub AapneVisionOleDb()
@@ -205,8 +207,10 @@ Start0:
         AApneDB()
         Try
             dbNOKL2skj.Execute(SQLsetn)
-        Catch
+        Catch X As Exception
+            LoggStatus("Feil ved årsavslutning av skjema: " + X.ToString)
         End Try
+        LukkDB()
 
         blnSkrivRappMelding = False
 
@@ -367,6 +371,7 @@ Start0:
 
         ' InnNyttAar = True leaves DatoRapp null, so the next AarsSjekk keeps GmlDato as
         ' XSkrevetDato.
+        LukkDB()
         LagGjeldendeAarTabell(InnAar, True)
         LukkDB()
 
@@ -440,11 +445,13 @@ Start0:
         End With
 
         recX = Nothing
+        LukkDB()
         If blnSkrivRappMelding Then Return True
         Exit Function
 L0:
         ' Any error, such as a missing tblAarsRapp, returns False. blnSkrivRappMelding keeps
         ' whatever value it had.
+        LukkDB()
         Return False
     End Function
 

@@ -2,6 +2,11 @@
 ' modSkjSjekk names. Its only callers (AapneVisionADODB, AapneSystemX_ADO) are reached by no job;
 ' there is no ADO provider here, so opening fails.
 
+Public Enum ObjectStateEnum
+    adStateClosed = 0
+    adStateOpen = 1
+End Enum
+
 Public Enum CursorLocationEnum
     adUseNone = 1
     adUseServer = 2
@@ -10,6 +15,7 @@ End Enum
 
 Public Class Connection
     Public Property CursorLocation As CursorLocationEnum = CursorLocationEnum.adUseServer
+    Public ReadOnly Property State As ObjectStateEnum = ObjectStateEnum.adStateClosed
 
     Public Sub Open(ByVal ConnectionString As String)
         Throw New NotSupportedException("ADO er ikke tilgjengelig: " & ConnectionString)
@@ -25,6 +31,8 @@ Public Class Recordset
             Return 0
         End Get
     End Property
+
+    Public ReadOnly Property State As ObjectStateEnum = ObjectStateEnum.adStateClosed
 
     Public Sub Open(ByVal Source As String, ByVal ActiveConnection As Connection)
         Throw New NotSupportedException("ADO er ikke tilgjengelig")
