@@ -172,20 +172,16 @@ Partial Public Module modSkjSjekk
 
             If IsNumeric(strAA) Then
                 ' Unlike SjekkDato, a year above the current one (below 70) gives no message here.
-                If CInt(strAA) > intAA And CInt(strAA) < 70 Then
-
-                Else
-                    If IsNumeric(strMnd) Then
-                        If CInt(strMnd) < 1 Or CInt(strMnd) > 12 Then
-                            ValueError = True
-                            MsgBox("Måned må være mellom 1 og 12!", MsgBoxStyle.Exclamation)
-                            Return "Error"
-                        End If
-                    Else
+                If IsNumeric(strMnd) Then
+                    If CInt(strMnd) < 1 Or CInt(strMnd) > 12 Then
                         ValueError = True
-                        MsgBox("Måned angis med to siffer!", MsgBoxStyle.Exclamation)
+                        MsgBox("Måned må være mellom 1 og 12!", MsgBoxStyle.Exclamation)
                         Return "Error"
                     End If
+                Else
+                    ValueError = True
+                    MsgBox("Måned angis med to siffer!", MsgBoxStyle.Exclamation)
+                    Return "Error"
                 End If
 
             Else
@@ -525,6 +521,9 @@ Partial Public Module modSkjSjekk
                 If IsNumeric(arrInfVer(intV)) And IsNumeric(arrExeVer(intV)) Then
                     If CInt(arrInfVer(intV)) < CInt(arrExeVer(intV)) Then
                         blnNyVersjon = True
+                    End If
+                    If CInt(arrInfVer(intV)) <> CInt(arrExeVer(intV)) Then
+                        Exit For
                     End If
                 End If
             Next
