@@ -74,7 +74,7 @@ Partial Public Module modSkjSjekk
                 If LoggOmr <> "" Then LoggOmr = LoggOmr & "\Logg\"
                 System.IO.Directory.CreateDirectory(LoggOmr)
                 SlettLoggFiler()
-                Klokketxt = Now.ToString("yyyyMMddhhmmss")
+                Klokketxt = Now.ToString("yyyyMMddHHmmss")
                 FileOpen(PrintNr, LoggOmr & "DL" & Klokketxt & "_" & System.Environment.MachineName & ".txt", OpenMode.Output)
                 blnPrintLogg = True
                 LoggStatus("Loggfil åpnet")
