@@ -73,10 +73,11 @@ Partial Public Module modSkjSjekk
                 RunningProc.Kill()
                 'Wait until application is really terminated
                 Dim i As Integer = 0
-                ' The wait is 1000 message-pump passes, not a set time. A process still running
+                ' The wait is up to 1000 passes of 10 ms each, with the message pump run in each. A process still running
                 ' after that returns False at once, and later matches are left running.
                 While RunningProc.HasExited = False And i < 1000
                     i = i + 1
+                    RunningProc.WaitForExit(10)
                     Application.DoEvents()
                 End While
                 If i >= 1000 Then
