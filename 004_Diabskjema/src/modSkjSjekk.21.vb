@@ -451,7 +451,8 @@ Partial Public Module modSkjSjekk
             ' both BT baselines stay 0.
             Dim t4 As Integer = InStr(VB.Trim(xMLhistorikk(i)), "/")
             If t4 > 0 Then
-                PeldevioDiab.DefInstance.txtM_BT.Text = xMLhistorikk(i)
+                Tekstnavn = PeldevioDiab.DefInstance.txtM_BT
+                Tekstnavn.Text = xMLhistorikk(i)
                 JusterTekst()
                 MaalSystBT2 = SjkNum(VB.Left(VB.Trim(xMLhistorikk(i)), t4 - 1))
                 MaalDiasBT2 = SjkNum(VB.Mid(VB.Trim(xMLhistorikk(i)), t4 + 1))
