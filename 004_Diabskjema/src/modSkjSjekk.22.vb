@@ -171,8 +171,9 @@ Partial Module modSkjSjekk
 		
 		' The BT target is "systolic/diastolic", split at the first slash. Example: "140/85" gives
 		' aa = 4, Left takes "140" and Mid from position 5 takes "85". With no slash, or when
-		' empty, the box is cleared and MaalSystBT2 and MaalDiasBT2 keep the values they held
-		' before.
+		' empty, the box is cleared and MaalSystBT2 and MaalDiasBT2 are 0.
+		MaalSystBT2 = 0
+		MaalDiasBT2 = 0
 		If Trim(xML1(b)).Length > 0 Then
             Dim aa As Integer = InStr(Trim(xML1(b)), "/")
             If aa > 0 Then
