@@ -143,7 +143,7 @@ Partial Module modSkjSjekk
 		i = 0
 		StartPos = 0
 		For i = 0 To (tmpStringArray.Length() - 1)
-			ii = tmpStringArray2.GetLength(1)
+			ii = tmpStringArray2.GetLength(0)
 			StartPos = tmpStringArray(i).IndexOf(":")
 			If StartPos = -1 Then StartPos = tmpStringArray(i).IndexOf(" ")
 			If StartPos > 0 Then
