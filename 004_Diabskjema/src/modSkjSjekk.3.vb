@@ -25,7 +25,7 @@ Partial Module modSkjSjekk
         '- finn manglende omr
         DormelixOmr = ""
         If JournalOmr <> "" Then DormelixOmr = JournalOmr
-        If Right(LCase(DormelixOmr), 8) <> "\dormelix" Then
+        If Right(LCase(DormelixOmr), 9) <> "\dormelix" Then
             '- legg til navn på dormelix-mappe
             DormelixOmr &= "\Dormelix"
         End If
@@ -70,13 +70,13 @@ Partial Module modSkjSjekk
 
         '- TRENGER BARE Å GJØRE DENNE SJEKKEN HVIS VI IKKE ER TILKOPLET NÆRSERVER.
         If DormelixOmr.Length > 3 Then
-            If Right(LCase(DormelixOmr), 8) <> "\dormelix" Then
+            If Right(LCase(DormelixOmr), 9) <> "\dormelix" Then
                 DormelixOmr &= "\Dormelix" '- legg til navn på dormelix-mappe
             End If
         Else
             '- vi antar at dette er en regulær PC-installasjon
             If Dir(DormelixOmr & "\Data\Nokl2Skj.mdb") = "" Then
-                If Right(LCase(DormelixOmr), 8) <> "\dormelix" Then
+                If Right(LCase(DormelixOmr), 9) <> "\dormelix" Then
                     DormelixOmr &= "\Dormelix" '- legg til navn på dormelix-mappe
                 End If
             End If
@@ -172,15 +172,20 @@ Partial Module modSkjSjekk
                         End Try
                     End If
                 End If
-                ' This must come after the date check, because it loads whichever record the
-                ' cursor is on.
-                Call LastSkjemaData(False)
-                '- Men sjekk om siste skjema er avsluttet:
-                If IsDate(.Fields("SkjemaAvsluttet").Value) Then
+                If .BOF Then
                     AapentSkjemaID = 0
+                    Call FyllTomArray()
                 Else
-                    AapentSkjemaID = CInt(.Fields("SkjemaID").Value)
-                    .MovePrevious()
+                    ' This must come after the date check, because it loads whichever record the
+                    ' cursor is on.
+                    Call LastSkjemaData(False)
+                    '- Men sjekk om siste skjema er avsluttet:
+                    If IsDate(.Fields("SkjemaAvsluttet").Value) Then
+                        AapentSkjemaID = 0
+                    Else
+                        AapentSkjemaID = CInt(.Fields("SkjemaID").Value)
+                        .MovePrevious()
+                    End If
                 End If
             Else
                 AapentSkjemaID = 0
@@ -336,7 +341,7 @@ Partial Module modSkjSjekk
         PeldevioDiab.DefInstance.tlblFodt.Text = mFDato.ToString("dd.MM.yyyy")
         PeldevioDiab.DefInstance.tlblFodt.Text &= "  (" & DateDiff(DateInterval.Year, mFDato, Now) & " år)"
         '- dersom pasienten er under 18 år: skal ikke skjema åpnes umiddelbart
-        If DateDiff(DateInterval.Year, mFDato, Now) < 18 Then
+        If DateAdd(DateInterval.Year, 18, mFDato) > Now Then
             '- beskjed og stopp:
             If AutoTrigget = False Then
                 Dim frm As New frmOK

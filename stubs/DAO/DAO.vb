@@ -327,6 +327,12 @@ Namespace DAO
             End Get
         End Property
 
+        Public ReadOnly Property BOF As Boolean
+            Get
+                Return pos < 0
+            End Get
+        End Property
+
         Public ReadOnly Property NoMatch As Boolean
             Get
                 Return mNoMatch
