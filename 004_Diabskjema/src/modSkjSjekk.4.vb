@@ -84,6 +84,7 @@ Partial Public Module modSkjSjekk
 			'Execute the SQL command.
 			rsPas = Moja_komanda.ExecuteReader
 		Catch eksxs As Exception
+			If Moja_veza IsNot Nothing Then Moja_veza.Close()
 			'Neste script skal kjøre mot basen via VALNEVIK
 			Try 
 				tmpConn = "Provider=Lcpi.IBPROVIDER" & _
@@ -110,6 +111,7 @@ Partial Public Module modSkjSjekk
 				If AutoTrigget = False Then
 					MsgBox(eksxs.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 				End If
+				If Moja_veza IsNot Nothing Then Moja_veza.Close()
 				Return
 			End Try
 			
@@ -158,11 +160,10 @@ Partial Public Module modSkjSjekk
             LoggStatus("Fant ikke pasienten i kartotek")
         End If
 		
-		' DateDiff with DateInterval.Year counts calendar-year boundaries crossed, not completed
-		' years. Someone born 31.12.2007 counts as 18 on 01.01.2025. If no patient row was read,
-		' d1 keeps the default date and the check passes. End below terminates the whole
-		' application, not just this method.
-		If DateDiff(DateInterval.Year, d1, Now) < 18 Then
+		' Only completed years count: the patient is under 18 until the 18th birthday. If no
+		' patient row was read, d1 keeps the default date and the check passes. End below
+		' terminates the whole application, not just this method.
+		If d1.AddYears(18) > Now Then
 			If AutoTrigget = False Then
 				Dim frmOK1 As New frmOK
                 frmOK1.Label1.Text = "Pasienten er yngre enn 18 år." & vbNewLine & "VALNEVIK diabetesskjema blir derfor ikke åpnet."
@@ -295,7 +296,7 @@ Partial Public Module modSkjSjekk
 		LoggStatus("Søker brukerdata")
 		Dim DatoStr As String
 		DatoStr = d1.ToString("dd.MM.yyyy")
-		' The age shown uses the same calendar-year count as the under-18 check.
+		' The age shown counts calendar-year boundaries with DateDiff.
 		PeldevioDiab.DefInstance.tlblFodt.Text = DatoStr & "  (" & DateDiff(DateInterval.Year, d1, Now) & " år)"
         PeldevioDiab.DefInstance.tlblNavn.Text = mPasNavn
 
