@@ -176,6 +176,7 @@ Partial Public Module modSkjSjekk
             'OleDbCommand eller Datareader ble ikke etablerte korrekt
             If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 
+            If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
             Exit Sub 'Main
         End Try
 
@@ -191,6 +192,8 @@ Partial Public Module modSkjSjekk
         If AutoTrigget = False Then
             If mPasID.Trim = "" Then
                 If AutoTrigget = False Then MsgBox("Klarte ikke å finne database ID-nummer på pasient. Spørringen som ble kjørt mot arkivet: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+                dbread.Close()
+                If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
                 Exit Sub 'MAIN
             End If
         End If
@@ -205,11 +208,10 @@ Partial Public Module modSkjSjekk
 
         mFDato = FodtDato
 
-        ' DateDiff with DateInterval.Year counts calendar-year boundaries, not full years. A
-        ' patient born in December of year Y gets 18 on the first day of year Y+18 while still 17.
+        ' The 18th birthday is compared with today, so a patient counts as 18 from that day on.
         ' The End below stops the whole application, also when AutoTrigget is True, so nothing
         ' after it runs for a younger patient.
-        If DateDiff(DateInterval.Year, FodtDato, Now) < 18 Then
+        If FodtDato.AddYears(18) > Now Then
             'Skjemaet skal bare brukes for pasienter over 18 år.
             If AutoTrigget = False Then
                 Dim frmOK As New frmOK
@@ -263,6 +265,7 @@ Partial Public Module modSkjSjekk
         Catch ex As Exception
             'OleDbCommand eller Datareader ble ikke etablerte korrekt
             If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+            If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
             Exit Sub 'Main
         End Try
 
@@ -347,6 +350,7 @@ Partial Public Module modSkjSjekk
                 Catch ex As Exception
                     'OleDbCommand eller Datareader ble ikke etablerte korrekt
                     If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+                    If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
                     Exit Sub 'Main
                 End Try
 
@@ -416,6 +420,7 @@ Partial Public Module modSkjSjekk
                     Catch ex As Exception
                         'OleDbCommand eller Datareader ble ikke etablerte korrekt
                         If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+                        If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
                         Exit Sub 'Main
                     End Try
 
@@ -455,6 +460,7 @@ Partial Public Module modSkjSjekk
                 Catch ex As Exception
                     'OleDbCommand eller Datareader ble ikke etablerte korrekt
                     If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+                    If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
                     Exit Sub 'Main
                 End Try
 
@@ -489,6 +495,7 @@ Partial Public Module modSkjSjekk
                 Catch ex As Exception
                     'OleDbCommand eller Datareader ble ikke etablerte korrekt
                     If AutoTrigget = False Then MsgBox(ex.ToString & vbNewLine & "Failing query: " & vbNewLine & SQLsetn, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+                    If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
                     Exit Sub 'Main
                 End Try
 
