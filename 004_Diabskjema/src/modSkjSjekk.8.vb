@@ -193,6 +193,8 @@ Partial Public Module modSkjSjekk
                 SkjemaTekst = " " & LabSvar.Item("tekst")
                 dCounter = InStr(blkPosJ, SkjemaTekst, "/")  'utgangspunkt = pos j
                 If dCounter > 0 Then
+                    NumSystBT = 0
+                    NumDiasBT = 0
                     tmpBT = strWashBP(SkjemaTekst, "/")
                     tmpBT_array = tmpBT.Split("/")
                     ' Only a split into exactly two parts is read as systolic/diastolic.
@@ -294,7 +296,7 @@ Partial Public Module modSkjSjekk
                         ' Blood pressure from earlier forms uses labtype 101, like the values from
                         ' notes, and is dated by SkjemaEndret. LabRes is not set here.
                         Dim bTrykkster As String() = Split(.Fields("KtrBT").Value, "/")
-                        If IsNumeric(bTrykkster(0)) And IsNumeric(bTrykkster(1)) Then
+                        If bTrykkster.Length > 1 AndAlso IsNumeric(bTrykkster(0)) AndAlso IsNumeric(bTrykkster(1)) Then
                             recTmp.AddNew()
                             recTmp.Fields("labtype").Value = 101
                             recTmp.Fields("LabDato").Value = .Fields("SkjemaEndret").Value
