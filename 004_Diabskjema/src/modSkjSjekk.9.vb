@@ -103,6 +103,8 @@ Partial Module modSkjSjekk
       recTmp = dbNOKL2skj.OpenRecordset(LtblNavn, DAO.RecordsetTypeEnum.dbOpenTable)
     Catch eh As Exception
       If AutoTrigget = False Then MsgBox("Feil ved åpning av tabell: " & LtblNavn & vbCrLf & "Teknisk feilmelding: " & vbCrLf & eh.ToString(), MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+      LukkDB()
+      Exit Sub
     End Try
 
 
@@ -135,6 +137,10 @@ Partial Module modSkjSjekk
       dr = oCmdOleDb.ExecuteReader()
     Catch e As Exception
       MsgBox(e.ToString(), MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+      recTmp.Close()
+      recTmp = Nothing
+      If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
+      LukkDB()
       Exit Sub
     End Try
 
@@ -204,6 +210,10 @@ Partial Module modSkjSjekk
       dr = oCmdOleDb.ExecuteReader()
     Catch e As Exception
       MsgBox(e.ToString(), MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+      recTmp.Close()
+      recTmp = Nothing
+      If oConnOleDb.State = ConnectionState.Open Then oConnOleDb.Close()
+      LukkDB()
       Exit Sub
     End Try
 
