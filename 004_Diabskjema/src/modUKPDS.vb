@@ -32,7 +32,7 @@ Module modUKPDS
     ''' <summary>
     ''' Risk % = 100 × (1 − exp(−q·1.078^D·(1 − 1.078^t)/(1 − 1.078))), where D is years with
     ''' diabetes capped at 20. For example, diagnosis at 55, male, non-smoker, HbA1c 6.72, SBP
-    ''' 135.7, ratio 1.59, D 0 and t 10 give q 0.0112 and about 14.8 %.
+    ''' 135.7, ratio whose natural log is 1.59, D 0 and t 10 give q 0.0112 and about 14.8 %.
     ''' </summary>
     Public Function UKPDS_CHD(ByVal AAge As Short, ByVal AFemale As Short, ByVal ASmokingStatus As Short, _
      ByVal ASBP As Short, ByVal AHBA1C As Double, ByVal ALipidRatio As Double, ByVal AYearsWithDM As Short, _
@@ -64,7 +64,7 @@ Module modUKPDS
         If ALipidRatio < 0 Then Exit Function
         ' Age at diagnosis is current age minus years with diabetes.
         tmpshort3 = CShort(AAge - AYearsWithDM)
-        dbl1 = (0.0112) * ((1.059) ^ (tmpshort3 - 55)) * ((0.525) ^ AFemale) * ((0.39) ^ (t1)) * ((1.35) ^ (t2)) * ((1.183) ^ (AHBA1C - 6.72)) * ((1.088) ^ ((ASBP - 135.7) / 10)) * ((3.845) ^ (ALipidRatio - 1.59))
+        dbl1 = (0.0112) * ((1.059) ^ (tmpshort3 - 55)) * ((0.525) ^ AFemale) * ((0.39) ^ (t1)) * ((1.35) ^ (t2)) * ((1.183) ^ (AHBA1C - 6.72)) * ((1.088) ^ ((ASBP - 135.7) / 10)) * ((3.845) ^ (Math.Log(ALipidRatio) - 1.59))
         ' This is 1 − 1.078, the denominator of the geometric sum over t years.
         tmpdbl4 = -(1.078 - 1)
         '' Calculate variable components of equation
