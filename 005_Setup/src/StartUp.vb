@@ -36,6 +36,7 @@ Module StartUp
                     If InStr(SplitArr(0), "Header", CompareMethod.Text) > 0 Then Header = SplitArr(1)
                 End If
             End While
+            oFileReader.Close()
 
 
         Catch ex As Exception
@@ -197,9 +198,9 @@ Module StartUp
         If pvDBAlias = "" Then pvDBAlias = tmpDBAlias
 
 
-        ' This tests the Pvision.ini values, not the merged ones. A client therefore stops when
-        ' Pvision.ini lacks them, even if Dormelix.ini already has both.
-        If tmpDBPath = "" Or tmpDBAlias = "" Then
+        ' This tests the merged values. A client stops only when neither Dormelix.ini nor
+        ' Pvision.ini supplies them.
+        If pvDBPath = "" Or pvDBAlias = "" Then
             If server Then
             Else
                 Dim message As String = vbCrLf + "Installasjonsprogrammet finner ikke opplysninger om Visioninstallasjonen " + vbCrLf + _
@@ -299,8 +300,8 @@ Module StartUp
         Dim W3Server As String = ""
         Dim W3Name As String = ""
 
-        ' Only an exception aborts here. Empty DataSource or DatabaseName values are written to
-        ' Dormelix.ini as they are.
+        ' An exception aborts here, as does a needed DataSource or DatabaseName value that is
+        ' missing from the settings file.
         If DBServer = "" Or DBName = "" Then
             Try
                 Dim w3IniFile As String = clsConfigFunctions.GetConfigurationFilePathFromShortcut("WinMedSettings.xml")
@@ -313,6 +314,13 @@ Module StartUp
                 MsgBox(message, MsgBoxStyle.Critical, "Dormelix melding")
                 End
             End Try
+
+            If (DBServer = "" And W3Server = "") Or (DBName = "" And W3Name = "") Then
+                Dim message As String = vbCrLf + "Installasjonsprogrammet finner ikke veien til CGM installasjonen " + vbCrLf + _
+                "på denne maskinen. Installasjonen avbrytes."
+                MsgBox(message, MsgBoxStyle.Critical, "Dormelix melding")
+                End
+            End If
 
         End If
 
