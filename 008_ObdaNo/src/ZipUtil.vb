@@ -120,6 +120,7 @@ Public Class ZipUtil
         Dim objStreamReader As FileStream = File.OpenRead(inputFile)
         Dim buffer(objStreamReader.Length - 1) As Byte
         objStreamReader.Read(buffer, 0, buffer.Length)
+        objStreamReader.Close()
         objZipStream.Write(buffer, 0, buffer.Length)
 
 
@@ -171,6 +172,7 @@ Public Class ZipUtil
                 objStreamReader = File.OpenRead(Fil)
                 Dim buffer(objStreamReader.Length - 1) As Byte
                 objStreamReader.Read(buffer, 0, buffer.Length)
+                objStreamReader.Close()
                 objZipStream.Write(buffer, 0, buffer.Length)
             End If
         Next
@@ -231,6 +233,7 @@ Public Class ZipUtil
         End If
         Dim theEntry As ZipEntry
         Dim tmpEntry As String = String.Empty
+        Try
 
         While InlineAssignHelper(theEntry, s.GetNextEntry()) IsNot Nothing
 
@@ -262,6 +265,7 @@ Public Class ZipUtil
                         End If
 
                         Dim streamWriter As FileStream = File.Create(fullPath)
+                        Try
                         Dim size As Integer = 2048
                         Dim data As Byte() = New Byte(2047) {}
                         While True
@@ -275,13 +279,17 @@ Public Class ZipUtil
                             End If
                         End While
 
+                        Finally
                         streamWriter.Close()
+                        End Try
                     End If
                 End If
             End If
 
         End While
+        Finally
         s.Close()
+        End Try
 
         ' The archive is deleted only after the input stream is closed, so the file is no longer
         ' held open.
