@@ -699,6 +699,7 @@ Friend Class frmFenlaLor
 
             Else
                 strMeld = "Noe gikk galt under sending. Filen er ikke mottatt hos VALNEVIK."
+                blnByggAvbrutt = True
                 SkrivStatus(strMeld)
                 lblStatus.Text = strMeld
                 lblStatus.ForeColor = System.Drawing.Color.Red
@@ -729,6 +730,8 @@ Friend Class frmFenlaLor
             ' without ":\" falls through, writes nothing and returns an empty string.
             If Len(strPinner) = 3 Then
                 If Mid$(strPinner, 2) = ":\" Then
+                    Do
+                    intSvar = MsgBoxResult.Cancel
                     Try
                         FileCopy(strZipFil, strPinner & objStrFileName)
                         Try
@@ -755,8 +758,10 @@ Friend Class frmFenlaLor
                         If intSvar <> MsgBoxResult.Ok Then
                             SkrivStatus(vTmp & " ikke skrevet!")
                             blnSkrivPinne = True
+                            blnByggAvbrutt = True
                         End If
                     End Try
+                    Loop While intSvar = MsgBoxResult.Ok
                 End If
             Else
                 SkrivStatus("Finner ingen minnepinne å skrive filen til...")
