@@ -160,6 +160,7 @@ Module modDiabRapp
         fn = FreeFile()
         'Åpne resultatfilen for utskrift ----------------------
         FileOpen(fn, XMLFilNavn, OpenMode.Output)
+        Try
         PrintLine(fn, "<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
         PrintLine(fn, "<Diabetes>")
         PrintLine(fn, "")
@@ -271,7 +272,7 @@ Module modDiabRapp
                 PrintXMLFelt("ED_MEMBER", KonvYN(!OpplPasOrg), "T")
                 PrintXMLFelt("WEIGHT", KonvNumTilTxt(!LabVekt, 3), "T")
                 ' LabHoyde is multiplied by 100 before sending, so 1.78 becomes 178 in HEIGHT.
-                PrintXMLFelt("HEIGHT", KonvNumTilTxt(!LabHoyde * 100, 3), "T")
+                PrintXMLFelt("HEIGHT", KonvNumTilTxt(If(IsDBNull(!LabHoyde), !LabHoyde, !LabHoyde * 100), 3), "T")
                 PrintXMLFelt("BP_SYS", KonvNumTilTxt(!KtrSystBT, 3), "T")
                 PrintXMLFelt("BP_DIA", KonvNumTilTxt(!KtrDiasBT, 3), "T")
                 PrintXMLFelt("BG_F_LAB", KonvNumTilTxt(!LabFastGluc, 4), "T")
@@ -325,6 +326,12 @@ Module modDiabRapp
             .Close()
 
         End With
+        Catch
+            FileClose(fn)
+            dbDRapp.Close()
+            dbDRapp = Nothing
+            Throw
+        End Try
 
         recRapp = Nothing
         PrintLine(fn, "  </Tabell>")
