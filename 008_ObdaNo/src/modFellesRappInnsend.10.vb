@@ -201,6 +201,7 @@ Partial Module modFellesRappInnsend
 
             XNavn = Trim(SjkTxt(rad("PAT_FIRSTNAME")))
             ' Initials are first name then last name. A single space is used when both are blank.
+            XPasInit = ""
             If Len(XNavn) > 0 Then XPasInit = FinnInit(XNavn)
             XNavn = Trim(SjkTxt(rad("PAT_LASTNAME")))
             If Len(XNavn) > 0 Then XPasInit = XPasInit & FinnInit(XNavn)
@@ -274,6 +275,7 @@ Partial Module modFellesRappInnsend
 
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "Feil i PVHentHPRnr")
+            PVHentSign = "0"
             Exit Function
         Finally
             If ODBCVisionConn1.State = ConnectionState.Open Then ODBCVisionConn1.Close()
@@ -315,6 +317,7 @@ Partial Module modFellesRappInnsend
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "Feil i PVHentMedInfo")
             Exit Sub
         Finally
+            If ODBCVisionConn.State = ConnectionState.Open Then ODBCVisionConn.Close()
         End Try
 
         For Each rad As DataRow In VisionDT.Rows
@@ -513,7 +516,7 @@ Partial Module modFellesRappInnsend
         End Try
 
         Dim strKoder As String = ","
-        If IsDBNull(IBkomm) = False Then
+        If IBkomm IsNot Nothing Then
             Dim Nr As Integer
             Dim Init As String
             Do While IBkomm.Read()
