@@ -44,9 +44,9 @@ Partial Module modFellesRappInnsend
 
                 'legesignatur
                 If InnLegeSign.Length > 2 Then
-                    ' Only the last character is removed, so "abc_m" becomes "abc_" and then
-                    ' "ABC_" after the upper-casing below.
-                    If InnLegeSign.Substring(InnLegeSign.Length - 2, 2) = "_m" Then InnLegeSign = InnLegeSign.Remove(InnLegeSign.Length - 1)
+                    ' The two-character suffix is removed, so "abc_m" becomes "abc" and then
+                    ' "ABC" after the upper-casing below.
+                    If InnLegeSign.Substring(InnLegeSign.Length - 2, 2) = "_m" Then InnLegeSign = InnLegeSign.Remove(InnLegeSign.Length - 2)
                 End If
                 InnLegeSign = InnLegeSign.ToUpper
 
@@ -146,6 +146,7 @@ Partial Module modFellesRappInnsend
             nk6DBrec = fastlegekodetabell.ExecuteReader
 
         Catch exf6aredb As Exception
+            If NK6sorgDb IsNot Nothing Then NK6sorgDb.Close()
             ' The READIT login is tried first and DBREAD second; if both fail, the error is shown
             ' and the thread ends.
             Try
