@@ -44,13 +44,14 @@ Partial Module modFellesRappInnsend
             "Data Source=" & InterbaseAdr & ";" & _
             "Auto_commit=True;unicode_mode=true;" & _
             "ctype=NONE;" & _
-            "ctype_non=WIN1252"
+            "ctype_none=WIN1252"
             con = New OleDb.OleDbConnection(conStr)
             If con.State = ConnectionState.Closed Then con.Open()
             Kommando = New OleDb.OleDbCommand
             Kommando = New OleDb.OleDbCommand(SQLsetn, con)
             res = Kommando.ExecuteReader
         Catch exC As Exception
+            If con IsNot Nothing AndAlso con.State = ConnectionState.Open Then con.Close()
             Try
                 conStr = "Provider=Lcpi.IBPROVIDER;" & _
                 "Password=YOUR_DBREAD_PASSWORD;" & _
@@ -67,6 +68,7 @@ Partial Module modFellesRappInnsend
             Catch exise As Exception
                 MsgBox(exise.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
                 Application.ExitThread()
+                Exit Sub
             End Try
         End Try
         If IsDBNull(res) Then GoTo NesteSk2
@@ -215,8 +217,8 @@ NesteSk2:
                 recSkjema.Seek("=", XPasID)
                 If Not recSkjema.NoMatch Then
                     ' The loop stops when PasID changes or the table ends.
+                    XEkstern = False
                     Do While recSkjema.Fields("PasID").Value = XPasID
-                        XEkstern = False
                         XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget").Value)
                         If XRegDato <> #1/1/2050# And XRegDato > SisteDato And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret").Value)
@@ -278,6 +280,8 @@ NesteSk2:
                     Catch ex As Exception
                         MsgBox(ex.ToString, MsgBoxStyle.Critical, "SXHentDiagnose3")
                         Application.ExitThread()
+                        .CancelUpdate()
+                        Exit Sub
                     End Try
                 End Try
 

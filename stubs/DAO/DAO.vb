@@ -411,6 +411,11 @@ Namespace DAO
             End If
         End Sub
 
+        Public Sub CancelUpdate()
+            If editMode = 0 Then Err.Raise(3020, "DAO.Recordset", "Update or CancelUpdate without AddNew or Edit.")
+            editMode = 0
+        End Sub
+
         Public Sub Delete()
             CheckUpdatable()
             Current()
