@@ -26,6 +26,7 @@ Partial Module modFellesRappInnsend
             cmdetn = New OleDbCommand(SQLsetn, conetn)
             rsetn = cmdetn.ExecuteReader
         Catch ex As Exception
+            If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
             Try
                 strconnetn = "Provider=Lcpi.IBPROVIDER;Password=DBREAD_PASSWORD;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;unicode_mode=true;ctype=NONE;ctype_none=WIN1252"
                 conetn = New OleDbConnection(strconnetn)
@@ -38,6 +39,7 @@ Partial Module modFellesRappInnsend
             Catch ex1 As Exception
                 MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
                 Application.ExitThread()
+                Exit Sub
             End Try
            
         End Try
@@ -213,7 +215,7 @@ Partial Module modFellesRappInnsend
                             End If
                           
                             Application.DoEvents()
-                            rsetn2.Close()
+                            If rsetn2 IsNot Nothing Then rsetn2.Close()
                             Application.DoEvents()
                             rsetn2 = Nothing
                             If conetn.State = ConnectionState.Open Then
@@ -258,10 +260,11 @@ Partial Module modFellesRappInnsend
                 If recSkjema.NoMatch = False Then
                     ' Walks the consecutive PasID index entries for this patient, stopping at the
                     ' first other PasID or at the end of the table.
+                    XEkstern = False
                     While recSkjema.Fields("PasID").Value = XPasID
-                        XEkstern = False
                         XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget").Value)
                         If XRegDato <> #1/1/2050# And XRegDato > DAaar And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
+                            XEkstern = False
 
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret").Value)
                             XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet").Value)
@@ -346,15 +349,15 @@ Partial Module modFellesRappInnsend
 
                             If XDia <> #1/1/2050# Then
                                 ' Age in months at the diagnosis date, else the change date, else
-                                ' the registration date. DateDiff counts month boundaries crossed,
-                                ' not whole months: born 15 Mar 1950 and diagnosed 10 Mar 2020
-                                ' gives 840, which is age 70.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDia)
+                                ' the registration date, in whole months. A month is taken off
+                                ' when the day is before the birth day: born 15 Mar 1950 and
+                                ' diagnosed 10 Mar 2020 gives 839, which is age 69.
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDia) - If(XDia.Day < XFDato.Day, 1, 0)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
                                 End If
                             End If
                             ' A negative age adds 100 years: -240 becomes 960, stored as age 80.

@@ -77,7 +77,8 @@ Public Class ReportTests
             Dim g As frmSpread = o.Report(o.Start(), "*", 1)
             Assert.Equal("Nr.|Pasientnavn|Født|Kjønn|Alder|Samtykke|DiabType|Siste diagn|Siste skjema|Fastlege",
                          String.Join("|", Enumerable.Range(1, 10).Select(Function(c) Office.Cell(g, c, 1))))
-            Dim ageOla As Integer = CInt(DateDiff(DateInterval.Month, #6/15/1950#, Today.AddMonths(-10))) \ 12
+            Dim diagOla As Date = Today.AddMonths(-10)
+            Dim ageOla As Integer = diagOla.Year - 1950 - If(diagOla < New Date(diagOla.Year, 6, 15), 1, 0)
             Dim ageKari As Integer = CInt(DateDiff(DateInterval.Month, #2/1/1960#, Today.AddMonths(-12))) \ 12
             Assert.Equal({
                 "1|BERG, PER|1970.01.01|M|" & (CInt(DateDiff(DateInterval.Month, #1/1/1970#, Today.AddMonths(-8))) \ 12) & " år|||" & D(Today.AddMonths(-8)) & "||XYZ",
