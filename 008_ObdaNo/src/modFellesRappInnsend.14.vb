@@ -30,6 +30,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
@@ -40,6 +41,7 @@ Partial Module modFellesRappInnsend
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SX_HentDiabetesDiagnose1Aar")
                 Application.ExitThread()
+                Exit Sub
             End Try
         End Try
 
@@ -84,7 +86,8 @@ Partial Module modFellesRappInnsend
             ' SXHentKartotekInfo returns its results through module variables (XFDato, XKjonn,
             ' XSign, blnListePas). They must be copied here before the next call overwrites them.
             SXHentKartotekInfo(DPasid(ITaktPas))
-            If IsDBNull(XFDato) = False Then
+            DFDato(ITaktPas) = Nothing
+            If IsDBNull(XFDato) = False AndAlso blnFantPas Then
                 ' The code treats 2050-01-01 as "no birth date"; otherwise only year and month are
                 ' kept, for example "1956-03".
                 If XFDato <> #2050-01-01# Then DFDato(ITaktPas) = XFDato.ToString("yyyy-MM")
@@ -93,7 +96,7 @@ Partial Module modFellesRappInnsend
             ' unchanged.
             If XKjonn = "M" Then XKjonn = "1"
             If XKjonn = "K" Then XKjonn = "2"
-            DKjonn(ITaktPas) = XKjonn
+            If blnFantPas Then DKjonn(ITaktPas) = XKjonn Else DKjonn(ITaktPas) = Nothing
             ' "0" means no regular doctor. XSign holds the DOC_ID number, and is used only when
             ' DOC_ID > 0 set blnListePas.
             DFastLege(ITaktPas) = "0"
@@ -162,6 +165,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
@@ -226,6 +230,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
@@ -295,6 +300,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
@@ -395,6 +401,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(strSQL, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
@@ -452,6 +459,7 @@ Partial Module modFellesRappInnsend
             MyCommand = New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
+            If MyConnection IsNot Nothing Then MyConnection.Close()
             Try
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
