@@ -88,6 +88,7 @@ Partial Module modFellesRappInnsend
         Dim blnKontorFerdig As Boolean = False
         Dim blnHentKontor As Boolean = True
         strPraksisNavn = IPHentKontorInfo()
+        Dim strPraksisNavnXml As String = System.Security.SecurityElement.Escape(strPraksisNavn & "")
         Dim blnKontorStart As Boolean = False
 
         ' Åpner XML-filene og setter opp topp-objektene
@@ -103,12 +104,12 @@ Partial Module modFellesRappInnsend
         fn1 = FreeFile()
         FileOpen(fn1, XMLFilNavn1, OpenMode.Output)
         PrintLine(fn1, "<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
-        PrintLine(fn1, "<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
+        PrintLine(fn1, "<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavnXml & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
 
         Rapport2Line.AppendLine("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
-        Rapport2Line.AppendLine("<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
+        Rapport2Line.AppendLine("<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavnXml & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
         ForskrLine.AppendLine("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
-        ForskrLine.AppendLine("<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
+        ForskrLine.AppendLine("<rapport " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavnXml & """ versjon=""" & strVersjon & """ applikasjon=""DORMELIX"">")
 
         ' Forms created or changed since the from-date and created up to the to-date. Sorting by
         ' PasID with newest first matters: labs and prescriptions are fetched once per patient,
@@ -123,6 +124,7 @@ Partial Module modFellesRappInnsend
         ' triggers a lab and prescription fetch.
         XML_FNr = "&"
         XFnr1 = "&"
+        Dim blnLesFeil As Boolean = False
 
         Try
             With RSK
@@ -210,6 +212,8 @@ Partial Module modFellesRappInnsend
                         If IsNumeric(XPasIDstr) Then
                             IPHentKartotekInfo(CInt(XPasIDstr))
                             If Trim(XSign) <> "" Then XFnr0 = GetHPRfromSign(XSign)
+                        Else
+                            blnFantPas = False
                         End If
 
                         Dim blnUnder18 As Boolean = False
@@ -361,6 +365,8 @@ neste:
 
         Catch exMsg As Exception
             MsgBox("Feil ved henting av Lab_Info: " & exMsg.ToString)
+            blnLesFeil = True
+            blnByggAvbrutt = True
         End Try
         RSK = Nothing
 
@@ -394,6 +400,13 @@ neste:
 
         ForskrLine = Nothing
 
+        ' An incomplete read must not leave files that look finished.
+        If blnLesFeil Then
+            File.Delete(XMLFilNavn1)
+            File.Delete(XMLFilNavn2)
+            File.Delete(XMLFilNavn5)
+        End If
+
         Dim blnFjernLink As Boolean = True
         ' The journal link and form database are closed here; the patient list below is written
         ' from the arrays only.
@@ -407,7 +420,7 @@ neste:
         fn3 = FreeFile()
         FileOpen(fn3, XMLFilNavn3, OpenMode.Output)
         PrintLine(fn3, "<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
-        PrintLine(fn3, "<pasientliste " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"">")
+        PrintLine(fn3, "<pasientliste " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavnXml & """ xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"">")
 
         For iPos = 0 To DAntPas - 1
             ' An error on one patient is swallowed and the loop goes on with the next.
@@ -430,7 +443,7 @@ neste:
         fn4 = FreeFile()
         FileOpen(fn4, XMLFilNavn4, OpenMode.Output)
         PrintLine(fn4, "<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
-        PrintLine(fn4, "<analysenavn " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"">")
+        PrintLine(fn4, "<analysenavn " & "praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavnXml & """ xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"">")
         Dim analysen As String
         analysen = AnalyseNavnSamling.HentOgFjern()
         ' HentOgFjern drains the collection and returns this marker when it is empty.
