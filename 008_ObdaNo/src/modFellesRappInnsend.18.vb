@@ -271,7 +271,7 @@ Module modMapDrive
 
     Private Declare Function WNetAddConnection Lib "mpr.dll" Alias "WNetAddConnectionA" _
         (ByVal lpszNetPath As String, _
-         ByVal lpszstrPassword As String, ByVal lpszLocalName As String) As Long
+         ByVal lpszstrPassword As String, ByVal lpszLocalName As String) As Integer
 
     ''' <summary>
     ''' Returns a drive for strOkPath. A drive already mapped there is returned as listed by
