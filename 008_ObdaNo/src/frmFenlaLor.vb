@@ -569,7 +569,7 @@ Friend Class frmFenlaLor
                 Dim Filnavn As String
                 Filnavn = ""
                 'Finner navn på kryptert fil
-                If blnXML Then
+                If blnXML And Not blnByggAvbrutt Then
                     'Følgende rutine kopierer de ferdige XML-filene inn i en ZIP-fil
                     Filnavn = ZipVALNEVIK()
                 End If

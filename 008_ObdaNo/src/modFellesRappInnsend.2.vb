@@ -20,12 +20,13 @@ Partial Module modFellesRappInnsend
 
             End Try
             Try
-                ' When the copy fails, the message is shown and the build still goes on to open
-                ' the database.
+                ' When the copy fails, the message is shown and the build stops.
                 IO.File.Copy(fs.FullName, fs2.FullName)
             Catch ex As Exception
                 MsgBox("Klarer ikke å kopiere " & fs.FullName & vbCrLf & "til " & fs2.FullName & vbCrLf & vbCrLf & _
                     "Teknisk feilmelding: " & vbCrLf & ex.ToString, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Valnevik rapport")
+                blnByggAvbrutt = True
+                Exit Sub
             End Try
             'Med tom base
             Try
@@ -318,6 +319,8 @@ Partial Module modFellesRappInnsend
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "W3_FinnAlbumin")
             Application.ExitThread()
+            If ConnW3.State = ConnectionState.Open Then ConnW3.Close()
+            Exit Sub
         End Try
 
         If Not IsDBNull(DR) Then
@@ -365,6 +368,7 @@ Partial Module modFellesRappInnsend
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "IP_HentKartotekInfo")
             Application.ExitThread()
+            If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
         End Try
 
         blnFantPas = False
@@ -375,9 +379,9 @@ Partial Module modFellesRappInnsend
         XPasInit = ""
         XFDato = #1/1/2050#
         XKjonn = " "
-        ' When no row matches, blnFantPas stays False and the defaults set above remain. When
-        ' several rows match, the values from the last row are kept.
-        Do While DR.Read()
+        ' When no row matches, or the query failed, blnFantPas stays False and the defaults set
+        ' above remain. When several rows match, the values from the last row are kept.
+        Do While DR IsNot Nothing AndAlso DR.Read()
             blnFantPas = True
             Kode = ""
 
@@ -442,7 +446,7 @@ Partial Module modFellesRappInnsend
 
         Loop
 
-        DR.Close()
+        If DR IsNot Nothing Then DR.Close()
         DR = Nothing
 
         If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
@@ -474,7 +478,7 @@ Partial Module modFellesRappInnsend
             DR = kmd.ExecuteReader()
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString, MsgBoxStyle.Critical, "W3_HentKartotekInfo")
         End Try
 
         blnFantPas = False
