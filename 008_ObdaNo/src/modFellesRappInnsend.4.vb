@@ -54,7 +54,7 @@ Partial Module modFellesRappInnsend
             System.Windows.Forms.Application.ExitThread()
         End Try
 
-        If Not IsDBNull(rs) Then
+        If rs IsNot Nothing Then
             While rs.Read()
                 XPasID = SjkNum(rs("RegKontaktID"))
 
@@ -69,7 +69,7 @@ Partial Module modFellesRappInnsend
                 End If
             End While
         End If
-        rs.Close()
+        If rs IsNot Nothing Then rs.Close()
         rs = Nothing
         If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
 
@@ -137,7 +137,7 @@ Partial Module modFellesRappInnsend
                                 End While
                             End If
                             System.Windows.Forms.Application.DoEvents()
-                            rsopsett.Close()
+                            If rsopsett IsNot Nothing Then rsopsett.Close()
                             System.Windows.Forms.Application.DoEvents()
                             rsopsett = Nothing
                             If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
@@ -175,15 +175,15 @@ Partial Module modFellesRappInnsend
                 Dim XPreDato As Date = DateAdd(DateInterval.Year, -50, Now) 'Lar oss ikke ta hensyn til 2ic Fostermor, Dxnn m.m.
                 recSkjema.Seek("=", XPasID)
                 If recSkjema.NoMatch = False Then
+                    XEkstern = False
                     Do While recSkjema.Fields("PasID").Value = XPasID
-                        XEkstern = False
                         XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget").Value)
                         If XRegDato <> #1/1/1900# And XRegDato > XPreDato And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret").Value)
                             XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet").Value)
-                            If Not (IsDBNull(recSkjema.Fields("Ekstern").Value)) Then XEkstern = CBool(recSkjema.Fields("Ekstern").Value)
-                            If Not (IsDBNull(recSkjema.Fields("Samtykke").Value)) Then strSamtykke = CStr(recSkjema.Fields("Samtykke").Value)
-                            If Not (IsDBNull(recSkjema.Fields("DiabType").Value)) Then strDiabType = CStr(recSkjema.Fields("DiabType").Value)
+                            If Not (IsDBNull(recSkjema.Fields("Ekstern").Value)) Then XEkstern = CBool(recSkjema.Fields("Ekstern").Value) Else XEkstern = False
+                            If Not (IsDBNull(recSkjema.Fields("Samtykke").Value)) Then strSamtykke = CStr(recSkjema.Fields("Samtykke").Value) Else strSamtykke = Nothing
+                            If Not (IsDBNull(recSkjema.Fields("DiabType").Value)) Then strDiabType = CStr(recSkjema.Fields("DiabType").Value) Else strDiabType = Nothing
                             XPreDato = XRegDato
                         End If
                         recSkjema.MoveNext()
@@ -198,8 +198,8 @@ Partial Module modFellesRappInnsend
                         .Fields("Samtykke").Value = strSamtykke
                         .Fields("DiabType").Value = strDiabType
                     End If
-                    ' XEkstern is reset for each form row, so this stores the value from the last
-                    ' walked row only if that row was accepted.
+                    ' XEkstern is reset for each patient and set from each accepted form, so this
+                    ' stores the value from the form whose date was chosen.
                     .Fields("Ekstern").Value = XEkstern
                 End If
                 'Legger til pasientens navn og fødsledato
@@ -216,7 +216,7 @@ Partial Module modFellesRappInnsend
                     System.Windows.Forms.Application.ExitThread()
                 End Try
 
-                If Not IsDBNull(rsKontakt) Then
+                If rsKontakt IsNot Nothing Then
                     While rsKontakt.Read()
                         XNavn = SjkTxt(rsKontakt("ETTERNAVN")).ToString.Trim
                         If Len(XNavn) > 0 Then XNavn = XNavn & ", "
@@ -262,7 +262,7 @@ Partial Module modFellesRappInnsend
                         .Fields("PasKjonn").Value = Left(XKjonn, 1)
                     End While
                 End If
-                rsKontakt.Close()
+                If rsKontakt IsNot Nothing Then rsKontakt.Close()
                 rsKontakt = Nothing
                 If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
                 ' OperatorID is only written when a doctor signature was chosen.
