@@ -57,7 +57,7 @@ Partial Module modFellesRappInnsend
             MsgBox(myex.ToString, MsgBoxStyle.Critical, "W3_LesDiagnoser")
             Application.ExitThread()
         End Try
-		If Not IsDBNull(Drs2) Then
+		If Not (Drs2 Is Nothing) Then
 			While Drs2.Read
 				XPasIDstr = SjkGuid(Drs2.Item("PATIENTID"))
                 BDiagDato = SjkDato(Drs2.Item("DDATO"))
@@ -74,7 +74,7 @@ Partial Module modFellesRappInnsend
                 End If
 			End While
 		End If
-		Drs2.Close()
+		If Not (Drs2 Is Nothing) Then Drs2.Close()
 		Drs2 = Nothing
         If ConnW3.State = ConnectionState.Open Then ConnW3.Close()
         ' DoEvents keeps the window responsive between the long database passes.
@@ -183,9 +183,9 @@ Partial Module modFellesRappInnsend
                         ' adjacent rows after the Seek. It stops at the first row with another
                         ' PasID, or at EOF.
                         Do While recSkjema.Fields("PasID").Value = XPasIDstr
-                            XEkstern = False
                             XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget").Value)
                             If XRegDato <> #1/1/2050# And XRegDato > DDiagDato Then
+                                XEkstern = False
                                 XEndrDato = SjkDato(recSkjema.Fields("skjemaendret").Value)
 								XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet").Value)
 								If Not IsDBNull(recSkjema.Fields("Ekstern").Value) Then XEkstern = recSkjema.Fields("Ekstern").Value
@@ -200,7 +200,7 @@ Partial Module modFellesRappInnsend
                         ' form was created inside the build range. Ekstern is written whenever the
                         ' patient has any form.
                         If DDiagDato >= DatoFraBygg And DDiagDato <= DatoTilBygg Then
-                            .Fields("SkjemaLaget").Value = XRegDato
+                            .Fields("SkjemaLaget").Value = DDiagDato
                             If XEndrDato <> #1/1/2050# Then .Fields("skjemaendret").Value = XEndrDato
                             If XAvsluttDato <> #1/1/2050# Then .Fields("SkjemaAvsluttet").Value = XAvsluttDato
                             .Fields("Samtykke").Value = strSamtykke
@@ -506,6 +506,7 @@ Partial Module modFellesRappInnsend
         a = 0
         Do While a < DAntPas
             W3HentKartotekInfo(DPasIDstr(a))
+            DFDato(a) = " "
             If Not IsDBNull(XFDato) Then
                 If XFDato <> #1/1/2050# Then DFDato(a) = XFDato.ToString("yyyy-MM")
             End If
