@@ -276,6 +276,7 @@ Partial Module modFellesRappInnsend
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "IPHentLabInfo")
             Application.ExitThread()
+            Exit Sub
         End Try
 
         While rstHPR.Read()
@@ -424,6 +425,7 @@ Partial Module modFellesRappInnsend
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "W3HentLabInfo")
             Application.ExitThread()
+            Return SB
         End Try
 
         If Environment.MachineName = "DEV-LAPTOP.example" Then
