@@ -78,6 +78,7 @@ Partial Module modFellesRappInnsend
 
         While i < DAntPas
             WMHentKartotekInfo(DPasid(i))
+            If Not blnFantPas Then XFDato = #1/1/2050# : XKjonn = " " : XSign = " " : blnListePas = False
             If Not IsDBNull(XFDato) Then
                 If Not XFDato = #1/1/2050# Then
                     ' The date is formatted like "1956-03". With no birth date the slot is left as
@@ -158,6 +159,7 @@ Partial Module modFellesRappInnsend
             blnListePas = SjkBool(re1("ERRTVFAST"))
             XNavn = Trim$(SjkTxt(re1("FORNAVN")))
 
+            XPasInit = ""
             If Len(XNavn) > 0 Then XPasInit = FinnInit(XNavn)
 
             XNavn = Trim$(SjkTxt(re1("ETTERNAVN")))
@@ -435,6 +437,7 @@ TaUt:
 
         re4a.Close()
         re4a = Nothing
+        If DbOleConnection.State = ConnectionState.Open Then DbOleConnection.Close()
 
         SQLsetn = "select DATOSVAR, SIGNATUR, PRØVEID, SVAR, BENEVNING from TBL00076 where PASIENTID = " & IPasID & " AND NOT SIGNERT order by SIGNATUR ; "
 
