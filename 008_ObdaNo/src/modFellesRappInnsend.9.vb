@@ -27,7 +27,7 @@ Partial Module modFellesRappInnsend
             Dim MyCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
             MyCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, MyConnection)
 
-            MyReader = MyCommand.ExecuteReader()
+            MyReader = MyCommand.ExecuteReader(CommandBehavior.CloseConnection)
         Catch Excep As System.Exception
             ' ExitThread does not stop this method. MyReader stays Nothing and the check below
             ' ends it.
@@ -49,6 +49,7 @@ Partial Module modFellesRappInnsend
 
             BrukMed(XATCNr, XRefPkt)
         Loop
+        MyReader.Close()
     End Sub
     ''' <summary>
     ''' Fills tblDiabDiagRpt with diabetes patients for the build period. Diagnosis patients come
@@ -290,8 +291,8 @@ Partial Module modFellesRappInnsend
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret"))
                             XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet"))
                             If Not IsDBNull(recSkjema.Fields("Ekstern").Value) Then XEkstern = recSkjema.Fields("Ekstern").Value
-                            If Not IsDBNull(recSkjema.Fields("Samtykke").Value) Then strSamtykke = recSkjema.Fields("Samtykke").Value
-                            If Not IsDBNull(recSkjema.Fields("DiabType").Value) Then strDiabType = recSkjema.Fields("DiabType").Value
+                            If Not IsDBNull(recSkjema.Fields("Samtykke").Value) Then strSamtykke = recSkjema.Fields("Samtykke").Value Else strSamtykke = ""
+                            If Not IsDBNull(recSkjema.Fields("DiabType").Value) Then strDiabType = recSkjema.Fields("DiabType").Value Else strDiabType = ""
                             XEldstDato = XRegDato
                         End If
                         recSkjema.MoveNext()
@@ -299,7 +300,7 @@ Partial Module modFellesRappInnsend
                     Loop
                     ' Form fields are copied only when a form in the build period was accepted.
                     ' Otherwise XEldstDato stays 50 years back.
-                    If XEldstDato > DatoFraBygg And XEldstDato <= DatoTilBygg Then
+                    If XEldstDato >= DatoFraBygg And XEldstDato <= DatoTilBygg Then
                         recPasDB.Fields("SkjemaLaget").Value = XEldstDato
                         If XEndrDato <> #1/1/2050# Then recPasDB.Fields("skjemaendret").Value = XEndrDato
                         If XAvsluttDato <> #1/1/2050# Then recPasDB.Fields("SkjemaAvsluttet").Value = XAvsluttDato
