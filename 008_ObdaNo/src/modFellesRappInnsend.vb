@@ -352,7 +352,7 @@ Partial Module modFellesRappInnsend
         If Not JournalOmr = "" Then DormelixOmr = JournalOmr
 
         If DormelixOmr.Length > 3 Then
-            If Right$(LCase(DormelixOmr), 8) <> "\dormelix" Then
+            If Right$(LCase(DormelixOmr), 9) <> "\dormelix" Then
                 DormelixOmr = DormelixOmr + "\Dormelix"
             End If
         Else
@@ -360,7 +360,7 @@ Partial Module modFellesRappInnsend
             ' as it is only when the forms database sits directly beneath it.
             If System.IO.File.Exists(DormelixOmr + "\Data\Nokl2Skj.mdb") Then
             Else
-                If Right$(LCase(DormelixOmr), 8) <> "\dormelix" Then
+                If Right$(LCase(DormelixOmr), 9) <> "\dormelix" Then
                     DormelixOmr = DormelixOmr + "\Dormelix"
                 End If
             End If
