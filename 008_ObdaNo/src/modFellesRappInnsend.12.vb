@@ -305,17 +305,17 @@ NesteSk2:
                         ' When there is no form date, the diagnosis date stands in for it.
                         If XRegDato = #1/1/2050# Then XRegDato = SjkDato(.Fields("DiagDato").Value)
                         ' Age is measured at the diagnosis date if there is one, otherwise at the
-                        ' form's change date, otherwise at the registration date. DateDiff counts
-                        ' calendar month boundaries. Born 15 Mar 1960 and diagnosed 10 Feb 2020
-                        ' gives 719 months, stored as 59 years.
+                        ' form's change date, otherwise at the registration date, in whole months.
+                        ' Born 15 Mar 1960 and diagnosed 10 Feb 2020 gives 718 months, stored as
+                        ' 59 years.
                         If XFDato <> #1/1/2050# Then
                             If DDato <> #1/1/2050# Then
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDato)
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDato) - If(DDato.Day < XFDato.Day, 1, 0)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
                                 End If
                             End If
                             ' A negative month count is moved forward 100 years. For example, -300

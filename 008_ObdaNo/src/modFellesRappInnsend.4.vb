@@ -236,15 +236,15 @@ Partial Module modFellesRappInnsend
                         If XFDato <> #1/1/1900# Then 'Vi har allerede en fødsledato
                             If XDiagDato <> #1/1/1900# Then
                                 ' Age is measured at the diagnosis date, then the form change
-                                ' date, then the form creation date. DateDiff counts month
-                                ' boundaries. For example, born 15 Mar 1960 and diagnosed 10 Feb
-                                ' 2020 gives 719 months.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDiagDato)
+                                ' date, then the form creation date, in whole months. For
+                                ' example, born 15 Mar 1960 and diagnosed 10 Feb 2020 gives 718
+                                ' months.
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDiagDato) - If(XDiagDato.Day < XFDato.Day, 1, 0)
                             ElseIf XEndrDato <> #1/1/1900# Then
                                 'Skjema er endret, da bruker vi denne datoen
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
                             Else
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
                             End If
                             ' A negative month count gets 1200 months (100 years) added. For
                             ' example, -10 becomes 1190.

@@ -241,15 +241,14 @@ Partial Module modFellesRappInnsend
                             ' the diagnosis date.
                             If XFDato <> #1/1/2050# Then
                                 If BDiagDato <> #1/1/2050# Then
-                                    ' DateDiff by month counts calendar-month boundaries and
-                                    ' ignores the day. Born 1950-03-28 with a diagnosis on
-                                    ' 2010-05-01 gives 722 months, so PasAlder becomes 60.
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, BDiagDato)
+                                    ' Whole months are counted. Born 1950-03-28 with a diagnosis
+                                    ' on 2010-05-01 gives 721 months, so PasAlder becomes 60.
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, BDiagDato) - If(BDiagDato.Day < XFDato.Day, 1, 0)
                                 Else
                                     If XEndrDato <> #1/1/2050# Then
-                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
+                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
                                     Else
-                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
+                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
                                     End If
                                 End If
                                 ' A negative month count gets 100 years (1200 months) added. For

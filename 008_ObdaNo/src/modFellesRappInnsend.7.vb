@@ -331,15 +331,15 @@ Partial Module modFellesRappInnsend
                         If XFDato <> #1/1/2050# Then
                             If DDiagDato <> #1/1/2050# Then
                                 ' Age is measured to the diagnosis date, else the form-change
-                                ' date, else the form date. DateDiff counts month boundaries
-                                ' crossed, so 31 Jan 1950 to 1 Feb 2020 gives 841 months, which
-                                ' becomes age 70 after the division below.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDiagDato)
+                                ' date, else the form date, in whole months, so 31 Jan 1950 to
+                                ' 1 Feb 2020 gives 840 months, which becomes age 70 after the
+                                ' division below.
+                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDiagDato) - If(DDiagDato.Day < XFDato.Day, 1, 0)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato)
+                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
                                 End If
                             End If
                             ' A negative month count means the birth date came out after the
