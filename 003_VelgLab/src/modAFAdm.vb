@@ -278,7 +278,7 @@ Module modAFAdm
 
         DormelixOmr = ""
         If JournalOmr <> "" Then DormelixOmr = JournalOmr
-        If Right(LCase(DormelixOmr), 8) <> "\dormelix" Then
+        If Right(LCase(DormelixOmr), 9) <> "\dormelix" Then
             DormelixOmr += "\Dormelix"
         End If
         DiabFil = ""
