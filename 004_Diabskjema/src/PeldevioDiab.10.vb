@@ -215,8 +215,9 @@ Partial Friend Class PeldevioDiab
                         arrX(hovedR, 8) = VB.Format(.Fields("LabRes").Value, "##0")
                         Try
                             Dim aSendt As Integer = .Fields("LabRes").Value
-                            ' Age is the difference in calendar years, not in completed birthdays.
+                            ' Age counts completed birthdays.
                             Dim alder As Integer = DateDiff(Microsoft.VisualBasic.DateInterval.Year, mFDato, Now)
+                            If Now < DateAdd(Microsoft.VisualBasic.DateInterval.Year, alder, mFDato) Then alder = alder - 1
 
                             If alder > 0 And aSendt > 0 Then
                                 Dim REGFR As Double = 0

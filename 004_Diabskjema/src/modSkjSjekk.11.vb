@@ -102,7 +102,7 @@ Partial Public Module modSkjSjekk
             wAAMMDD = DateAdd(Microsoft.VisualBasic.DateInterval.Year, 100, wAAMMDD)
         End If
 
-        If DateDiff(Microsoft.VisualBasic.DateInterval.Year, wAAMMDD, Now) < 18 Then
+        If DateAdd(Microsoft.VisualBasic.DateInterval.Year, 18, wAAMMDD) > Now Then
 
             If Not AutoTrigget Then
 
