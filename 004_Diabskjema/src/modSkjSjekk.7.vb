@@ -379,6 +379,7 @@ Partial Module modSkjSjekk
                         ' KtrBT is stored as "sys/dia#date". The part after '#' is parsed as a
                         ' Norwegian date.
                         Dim strBT() As String = Split(.Fields("KtrBT").Value, "/")
+                        If strBT.Length < 2 Then strBT = New String() {strBT(0), ""}
                         Dim dato2() As String = strBT(1).Split("#")
                         strBT(1) = dato2(0)
                         If IsNumeric(strBT(0)) And IsNumeric(strBT(1)) Then
