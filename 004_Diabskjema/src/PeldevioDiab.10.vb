@@ -135,8 +135,8 @@ Partial Friend Class PeldevioDiab
                         Dim kSendt As String = .Fields("LabRes").Value.ToString.Replace(",", ".").Replace("%", "").Trim
                         Dim kres As Double = VB.Val(kSendt)
 
-                        If kres < 20 Then
-                            ' Results below 20 are read as HbA1c in percent and converted to
+                        If kres > 0 AndAlso kres < 20 Then
+                            ' Results above 0 and below 20 are read as HbA1c in percent and converted to
                             ' mmol/mol. For example, 7.0 gives (7.0 - 2.152) / 0.09148 = 53.0,
                             ' shown as "53". Larger values are taken as already in mmol/mol.
                             kres = (kres - (2.152)) / (0.09148)

@@ -230,8 +230,8 @@ Partial Public Module modSkjSjekk
                 ' read as 6 instead of 6.5. A "%" sign and spaces are removed for the same reason.
                 Dim tempStr As String = .Fields(felt).Value.ToString.Replace(",", ".").Replace("%", "").Trim
                 Dim tempDbl As Double = Val(tempStr)
-                If tempDbl < 20 Then
-                    ' Stored values below 20 are converted and rounded to a whole number, e.g. 7
+                If tempDbl > 0 AndAlso tempDbl < 20 Then
+                    ' Stored values above 0 and below 20 are converted and rounded to a whole number, e.g. 7
                     ' gives (7 - 2.152) / 0.09148 ≈ 53.0, shown as "53". Values of 20 or more are
                     ' kept exactly as stored.
                     tempDbl = (tempDbl - 2.152) / 0.09148 ' IFCC -> DCCT!!
