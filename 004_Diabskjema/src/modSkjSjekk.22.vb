@@ -179,7 +179,8 @@ Partial Module modSkjSjekk
             If aa > 0 Then
                 ' The box gets the untrimmed text, while the split positions come from the trimmed
                 ' text.
-                PeldevioDiab.DefInstance.txtM_BT.Text = xML1(b)
+                Tekstnavn = PeldevioDiab.DefInstance.txtM_BT
+                Tekstnavn.Text = xML1(b)
                 JusterTekst()
                 MaalSystBT2 = CInt(SjkNum(Left(Trim(xML1(b)), aa - 1)))
                 MaalDiasBT2 = CInt(SjkNum(Mid(Trim(xML1(b)), aa + 1)))
