@@ -56,7 +56,8 @@ Partial Public Module modSkjSjekk
 
     Public pos As String
     Public TastNede As Short
-    Public SystNum, DiasNum, KtrSystBT, KtrDiasBT, MaalSystBT, MaalDiasBT As Short
+    Public SystNum, DiasNum As Integer
+    Public KtrSystBT, KtrDiasBT, MaalSystBT, MaalDiasBT As Short
     Public BokMerke, SisteSkjema, AapentSkjemaID, AapentSkjemaID_RoSa As Integer
     Public Editering, Historikk, RecTom, LagreAvslutt, EndreAvslutt, RecTemp As Boolean
     Public mPasID, mPasNavn, mPasKjonn, mHPR As String
