@@ -284,13 +284,13 @@ Partial Module modFellesRappInnsend
                 If Not recSkjema.NoMatch Then
                     ' Seek lands on the first form for the patient. The loop stops on a new PasID
                     ' or at EOF, because reading Fields at EOF would fail.
+                    XEkstern = False
                     Do While recSkjema.Fields("PasID").Value = XPasID
-                        XEkstern = False
                         XRegDato = SjkDato(recSkjema.Fields("SkjemaLaget"))
                         If XRegDato <> #1/1/2050# And XRegDato > XEldstDato And XRegDato >= DatoFraBygg And XRegDato <= DatoTilBygg Then
                             XEndrDato = SjkDato(recSkjema.Fields("skjemaendret"))
                             XAvsluttDato = SjkDato(recSkjema.Fields("SkjemaAvsluttet"))
-                            If Not IsDBNull(recSkjema.Fields("Ekstern").Value) Then XEkstern = recSkjema.Fields("Ekstern").Value
+                            If Not IsDBNull(recSkjema.Fields("Ekstern").Value) Then XEkstern = recSkjema.Fields("Ekstern").Value Else XEkstern = False
                             If Not IsDBNull(recSkjema.Fields("Samtykke").Value) Then strSamtykke = recSkjema.Fields("Samtykke").Value Else strSamtykke = ""
                             If Not IsDBNull(recSkjema.Fields("DiabType").Value) Then strDiabType = recSkjema.Fields("DiabType").Value Else strDiabType = ""
                             XEldstDato = XRegDato
@@ -307,8 +307,8 @@ Partial Module modFellesRappInnsend
                         recPasDB.Fields("Samtykke").Value = strSamtykke
                         recPasDB.Fields("DiabType").Value = strDiabType
                     End If
-                    ' Written for every patient with at least one form. It is False unless the
-                    ' last form read was accepted and marked external.
+                    ' Written for every patient with at least one form: the external flag of the
+                    ' form whose date was chosen, False when none was accepted.
                     recPasDB.Fields("Ekstern").Value = XEkstern
                 End If
 
