@@ -103,6 +103,7 @@ Partial Module modFellesRappInnsend
             cmdpas = New OleDbCommand(SQLsetn, conetn)
             rsetn = cmdpas.ExecuteReader
         Catch ex As Exception
+            If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
             Try
                 strconnetn = "Provider=Lcpi.IBPROVIDER;Password=DBREAD_PASSWORD;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 conetn = New OleDbConnection(strconnetn)
@@ -115,6 +116,7 @@ Partial Module modFellesRappInnsend
             Catch ex1 As Exception
                 MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
                 Application.ExitThread()
+                Exit Sub
             End Try
            
         End Try
@@ -325,7 +327,7 @@ Partial Module modFellesRappInnsend
                     End Try
                    
                 End Try
-                If IsDBNull(rsetn2) = False Then
+                If rsetn2 IsNot Nothing Then
                     While rsetn2.Read
                         XNavn = Trim(SjkTxt(rsetn2("ENAVN")))
                         If Len(XNavn) > 0 Then XNavn += ", "
@@ -385,7 +387,7 @@ Partial Module modFellesRappInnsend
                         End If
                     End While
                 End If
-                rsetn2.Close()
+                If rsetn2 IsNot Nothing Then rsetn2.Close()
                 rsetn2 = Nothing
                 If conetn.State = ConnectionState.Open Then
                     conetn.Close()

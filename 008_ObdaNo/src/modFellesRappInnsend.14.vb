@@ -176,6 +176,7 @@ Partial Module modFellesRappInnsend
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXFinnAlbumin")
                 Application.ExitThread()
+                Exit Sub
             End Try
         End Try
 
@@ -244,7 +245,7 @@ Partial Module modFellesRappInnsend
             End Try
         End Try
 
-        If IsDBNull(MyReader) = False Then
+        If MyReader IsNot Nothing Then
             While MyReader.Read
                 If IsDBNull(MyReader.Item("OFFICENAME")) = False Then
                     strKontor = MyReader.Item("OFFICENAME")
@@ -317,7 +318,7 @@ Partial Module modFellesRappInnsend
         blnFantPas = False
         blnListePas = False
 
-        While MyReader.Read
+        While MyReader IsNot Nothing AndAlso MyReader.Read
             IDokID = 0
 
             blnFantPas = True
@@ -375,7 +376,7 @@ Partial Module modFellesRappInnsend
             If XKjonn = "F" Then XKjonn = "2"
         End While
 
-        MyReader.Close()
+        If MyReader IsNot Nothing Then MyReader.Close()
         MyReader = Nothing
         If MyConnection.State = ConnectionState.Open Then MyConnection.Close()
 
@@ -470,6 +471,7 @@ Partial Module modFellesRappInnsend
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentLabInfo")
                 Application.ExitThread()
+                Return SB
             End Try
         End Try
 

@@ -349,7 +349,7 @@ Partial Module modFellesRappInnsend
 
         Dim a As Integer = 0
         DAntPas = 0
-        If Not IsDBNull(ipRs) Then
+        If Not (ipRs Is Nothing) Then
             While ipRs.Read
                 XPasID = SjkNum(ipRs.Item("RegKontaktID"))
                 ' Only positive ids are collected.
@@ -365,7 +365,7 @@ Partial Module modFellesRappInnsend
                 End If
             End While
         End If
-        ipRs.Close()
+        If Not (ipRs Is Nothing) Then ipRs.Close()
         ipRs = Nothing
         If ConnIP.State = ConnectionState.Open Then ConnIP.Close()
         System.Windows.Forms.Application.DoEvents()
