@@ -79,10 +79,10 @@ Partial Module modFellesRappInnsend
         While i < DAntPas
             WMHentKartotekInfo(DPasid(i))
             If Not blnFantPas Then XFDato = #1/1/2050# : XKjonn = " " : XSign = " " : blnListePas = False
+            DFDato(i) = " "
             If Not IsDBNull(XFDato) Then
                 If Not XFDato = #1/1/2050# Then
-                    ' The date is formatted like "1956-03". With no birth date the slot is left as
-                    ' it was.
+                    ' The date is formatted like "1956-03". With no birth date the slot stays " ".
                     DFDato(i) = XFDato.ToString("yyyy-MM")
                 End If
             End If
