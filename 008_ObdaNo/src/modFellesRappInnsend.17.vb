@@ -67,7 +67,7 @@ Partial Module modFellesRappInnsend
         ' bytes written by PrintLine have to use the same character set.
         sOutput.Append("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
         sOutput.Append(vbCrLf)
-        sOutput.Append("<listepasienter praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ versjon=""" & strVersjon & """ applikasjon=""MEDIATA"">")
+        sOutput.Append("<listepasienter praksisid=""" & strSenterID & """ praksisnavn=""" & System.Security.SecurityElement.Escape(strPraksisNavn & "") & """ versjon=""" & strVersjon & """ applikasjon=""MEDIATA"">")
 
         Dim TellLege As Integer = 0
         For i = 0 To rader - 1
@@ -177,7 +177,7 @@ Partial Module modFellesRappInnsend
         Dim sOutput As New System.Text.StringBuilder
         sOutput.Append("<?xml version=""1.0"" encoding=""ISO-8859-1""?>")
         sOutput.Append(vbCrLf)
-        sOutput.Append("<listepasienter praksisid=""" & strSenterID & """ praksisnavn=""" & strPraksisNavn & """ versjon=""" & strVersjon & """ applikasjon=""MEDIATA"">")
+        sOutput.Append("<listepasienter praksisid=""" & strSenterID & """ praksisnavn=""" & System.Security.SecurityElement.Escape(strPraksisNavn & "") & """ versjon=""" & strVersjon & """ applikasjon=""MEDIATA"">")
 
         Dim TellLege As Integer = 0
         For i = 0 To rader - 1
