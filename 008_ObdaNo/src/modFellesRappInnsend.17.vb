@@ -608,6 +608,7 @@ LukkSkjemaFeil:
 
         If FunketStreng > 0 Then
             ' Both connections are built fresh from the working string and left closed here.
+            ODBCVisionConn.Close()
             ODBCVisionConn = New System.Data.Odbc.OdbcConnection(ConnectionStringer(FunketStreng))
             ODBCVisionConn1 = New System.Data.Odbc.OdbcConnection(ConnectionStringer(FunketStreng))
         Else
