@@ -303,7 +303,7 @@ Module modMapDrive
             ' Each drive root is converted to its UNC form, and a match is reused instead of
             ' mapping a new letter.
             Dim strNet As String = ConvertToUncPath(strDrive)
-            If strNet = strOkPath Then
+            If String.Equals(strNet, strOkPath, StringComparison.OrdinalIgnoreCase) Then
                 ldriveFunnet = True
                 strNewDriveName = strDrive
             End If
@@ -340,8 +340,8 @@ Module modMapDrive
             Loop
 
             strTillegg = strTillegg & ":"
-            Dim name As String = ""
-            Dim strPath As String = strOkPath
+            Dim name As String = Nothing
+            Dim strPath As String = strOkPath.TrimEnd("\"c)
 
             'strPath is the network resource to connect to the free drive letter
             lngReturned = WNetAddConnection(strPath, name, strTillegg)
@@ -371,7 +371,7 @@ Module modMapDrive
         Dim q As New System.Management.ObjectQuery( _
             "select * from Win32_LogicalDisk")
 
-        Dim mgmtSearcher As Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(q)
+        Using mgmtSearcher As Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher(q)
 
         For Each queryObj As System.Management.ManagementObject In mgmtSearcher.Get()
             ' DriveType 4 is a network drive in Win32_LogicalDisk; ProviderName holds its UNC
@@ -383,6 +383,7 @@ Module modMapDrive
                 End If
             End If
         Next
+        End Using
 
         ' For a drive that is not a network drive, uncPath equals the volume name, so the path
         ' comes back unchanged.
