@@ -501,6 +501,7 @@ Partial Module modFellesRappInnsend
             IBkomm = IBkommD.ExecuteReader()
 
         Catch ex As Exception
+            If IBConnection IsNot Nothing Then IBConnection.Close()
             Try
                 Dim ibtxt As String = "Provider=Lcpi.IBPROVIDER;Password=PASSWORD_PLACEHOLDER;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 IBConnection = New OleDb.OleDbConnection(ibtxt)

@@ -188,6 +188,7 @@ Partial Module modFellesRappInnsend
                                 cmdetn = New OleDbCommand(SQLsetPas, conetn)
                                 rsetn2 = cmdetn.ExecuteReader
                             Catch ex As Exception
+                                If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
                                 Try
                                     strconnetn = "Provider=Lcpi.IBPROVIDER;Password=DBREAD_PASSWORD;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                                     conetn = New OleDbConnection(strconnetn)
@@ -312,6 +313,7 @@ Partial Module modFellesRappInnsend
                     cmdetn = New OleDbCommand(SQLsetn, conetn)
                     rsetn2 = cmdetn.ExecuteReader
                 Catch ex As Exception
+                    If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
                     Try
                         strconnetn = "Provider=Lcpi.IBPROVIDER;Password=DBREAD_PASSWORD;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                         conetn = New OleDbConnection(strconnetn)
