@@ -88,11 +88,13 @@ Public Class FormJobsTests
             TypeIn(f.txtHoyde, "180")
             TypeIn(f.txtBT, "135-85")
             Assert.Equal("Blodtrykk må oppgis med skråstrek som skilletegn. Eksempel: 130/80", answers.Messages.Last())
+            TypeIn(f.txtBT, "40000/80")
+            Assert.Equal("Systolisk blodtrykk kan ikke være under 50 eller over 250", answers.Messages.Last())
             TypeIn(f.txtBT, "135/85")
             TypeIn(f.txtDiagAar, "1950")
             Assert.Equal("FEIL I ÅRSTALL! Det er angitt før pasientens fødselsår!", answers.Messages.Last())
             TypeIn(f.txtDiagAar, "2012")
-            Assert.Equal(4, answers.Messages.Count)
+            Assert.Equal(6, answers.Messages.Count)
         End Using
         Assert.Equal("81", f.txtVekt.Text)
         Assert.Equal("25,0", f.txtKMI.Text)
@@ -114,12 +116,13 @@ Public Class FormJobsTests
             TypeIn(f.txtM_LDL, "2,5")
             TypeIn(f.txtM_Trigl, "11")
             TypeIn(f.txtM_Trigl, "1,7")
+            TypeIn(f.txtM_BT, "40000/80")
             TypeIn(f.txtM_BT, "80/90")
             TypeIn(f.txtM_BT, "135/85")
             TypeIn(f.txtM_Vekt, "2")
             TypeIn(f.txtM_Vekt, "80")
             Assert.Equal({"Urimelig mål for HbA1c i mmol/mol!", "Urimelig mål for Kolesterol/HDL ratio!", "Urimelig mål for LDL!",
-                          "Urimelig mål for triglyserider!", "Systolisk blodtrykk må være høyere enn diastolisk!", "Urimelig verdi for vekt!"},
+                          "Urimelig mål for triglyserider!", "Urimelig mål for Systolisk blodtrykk!", "Systolisk blodtrykk må være høyere enn diastolisk!", "Urimelig verdi for vekt!"},
                          answers.Messages.Distinct())
         End Using
         Assert.Equal({"53,0", "4,3", "2,5", "1,7", "135/85", "80"},
@@ -146,6 +149,25 @@ Public Class FormJobsTests
         Answer(f, f.lblRoyk, "aldri røykt daglig")
         Assert.InRange(Risk(), 1, smoker - 1)
         Assert.Equal("aldri daglig", f.lblRoyk.Caption)
+    End Sub
+
+    ''' <summary>The start reads last year's form whatever it holds: a blank HbA1c target stays blank, and a
+    ''' blood pressure without a slash is not read as a value.</summary>
+    <Fact>
+    Public Sub Start_ReadsAFormWithABlankTargetAndABloodPressureWithoutSlash()
+        RunScript(Mdb(Dir), "UPDATE tblPeldevioDiab SET MalHbA1c = '  ', KtrBT = '140'")
+        Dim f = Open()
+        Assert.Equal("53", f.txtM_HbA1c.Text.Trim())
+        Assert.Equal({"101|150/90"}, Rows(Mdb(Dir), "SELECT LabType, LabResTxt FROM tmpLab_AH WHERE LabType = 101"))
+    End Sub
+
+    ''' <summary>A patient whose only form is one made for RoSa reporting (31.12.2014) gets a new form.</summary>
+    <Fact>
+    Public Sub Start_WithOnlyARoSaForm_OpensANewForm()
+        RunScript(Mdb(Dir), "UPDATE tblPeldevioDiab SET SkjemaLaget = '2014-12-31 00:00:00'")
+        Dim f = Open()
+        Assert.Equal(0, AapentSkjemaID)
+        Assert.Equal("?", f.lblSamtykke.Caption)
     End Sub
 
     <Fact>
@@ -232,6 +254,10 @@ Public Class FormJobsTests
         Key(f, Keys.Escape)
         Assert.False(f.altList.Visible)
         Key(f, Keys.Alt Or Keys.D2)
+        Assert.Same(f.txtBT, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.F)
+        Assert.Same(f.txtM_HbA1c, f.ActiveControl)
+        Key(f, Keys.Alt Or Keys.B)
         Assert.Same(f.txtBT, f.ActiveControl)
         Key(f, Keys.Alt Or Keys.D6)
         Assert.Same(f.txtM_HbA1c, f.ActiveControl)

@@ -174,15 +174,18 @@ Public Class StartTests
     <InlineData("diagnosis", "Pasienten har ingen diabetesdiagnose.")>
     Public Sub ManualStart_RefusesWithTheProgramsMessage(refusal As String, message As String)
         Dim title As String = PatientWindow
+        Dim fakeDate As String = Nothing
         If refusal = "age" Then
-            Dim born As New Date(Today.Year - 10, 1, 24)
+            ' Started on 1 June, the patient turns 18 in November: still 17.
+            Dim born As New Date(Today.Year - 18, 11, 24)
             RunScript(Idsys, "UPDATE REGKONTAKT SET FodtDato = @p0 WHERE RegKontaktID = 1001", born.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
-            title = title.Replace("1945", born.Year.ToString())
+            title = title.Replace("24.01.1945", born.ToString("dd.MM.yyyy"))
+            fakeDate = Today.Year & "-06-01 10:00:00"
         Else
             RunScript(Idsys, "UPDATE JOUDIAGNOSE SET VALUE = 'K86'")
         End If
         OpenRecordSystem(title)
-        Start()
+        Start("", fakeDate)
         Assert.True(WaitForWindow("^" & Regex.Escape(message) & "$"), Log())
         Keys("^VALNEVIK diabetesskjema - melding$", "Return")
         Assert.True(WaitForEnd())
