@@ -20,6 +20,17 @@ Public Class SenderJobTests
         End Using
     End Sub
 
+    ' A ServerDir that already ends in the Dormelix folder finds the same folders.
+    <Fact>
+    Public Sub Start_WithServerDirEndingInDormelix_FindsTheSameFolders()
+        Using box As New Sandbox()
+            Dim ini As String = Path.Combine(box.WinDir, "Dormelix.ini")
+            File.WriteAllText(ini, File.ReadAllText(ini).Replace("ServerDir=" & box.Root, "ServerDir=" & box.Root & "\Dormelix"))
+            box.StartForm()
+            Assert.Equal(Path.Combine(box.Root, "Dormelix", "Data"), modFellesRappInnsend.DataBaseOmr.Replace("\", "/"))
+        End Using
+    End Sub
+
     ' Job 2: send over Helsenett: the five XML files, zipped with the password, put on the SFTP server; the send
     ' date is recorded, a copy kept in Data\Lager and the working files removed.
     <Fact>
@@ -27,6 +38,7 @@ Public Class SenderJobTests
         Using box As New Sandbox(), server As New SftpServer()
             File.AppendAllText(Path.Combine(box.WinDir, "Dormelix.ini"), server.IniSection())
             AddOffice(box)
+            RunScript(box.Infodoc, "UPDATE SYSINSTALLATIONSETTINGS SET InstallationValue = 'Lege & Co'")
             AddPatient(box, 1, #3/14/1960#, "12345", "M")
             AddDiagnosis(box, 1, "T90", New Date(box.Y, 5, 10, 10, 0, 0))
             AddForm(box, 1, New Date(box.Y, 6, 2), "ja")
@@ -40,6 +52,7 @@ Public Class SenderJobTests
             Dim docs = ReadZip(zipFile)
             Assert.Equal({"XMLDA_.xml", "XMLDD_.xml", "XMLDF_.xml", "XMLDK_.xml", "XMLDL_.xml"}, docs.Keys.OrderBy(Function(k) k).ToArray())
             Assert.Equal("140360" & "12345", CStr(docs("XMLDK_.xml").Descendants("konsultasjon").Single().Attribute("pasientid")))
+            Assert.StartsWith("Lege & Co,", CStr(docs("XMLDK_.xml").Root.Attribute("praksisnavn")))
             Assert.Single(docs("XMLDD_.xml").Descendants("kjønn"))
             Assert.Equal(Now.Date, CDate(Query(box.Nokl2skj, "SELECT DatoRapp FROM tblAarsRapp")).Date)
             Assert.True(File.Exists(Path.Combine(box.DataDir, "Lager", zipName)))
@@ -95,6 +108,7 @@ Public Class SenderJobTests
             AddForm(box, 1, #12/31/2014#, "nei")
             AddForm(box, 1, #5/5/2013#, "ja")
             RunScript(box.Nokl2skj, "UPDATE tblPeldevioDiab SET NDV_HENV_ENDO = 'ja'")
+            RunScript(box.Infodoc, "UPDATE SYSINSTALLATIONSETTINGS SET InstallationValue = 'Lege & Co'")
             Dim f As frmFenlaLor = box.StartForm()
             PressShift(f, Keys.F11)
 
