@@ -74,6 +74,9 @@ Public Class ReportTests
     Public Sub Report1_ListsThePatientsWithADiabetesDiagnosisInThePeriod()
         Using o As New Office()
             Practice(o)
+            ' Kari's form is external; an older form outside the period, read after it, does not undo that.
+            RunScript(o.Nokl2skj, "UPDATE tblPeldevioDiab SET Ekstern = 1 WHERE PasID = '2'")
+            o.Form(2, Today.AddYears(-5), "ABC")
             Dim g As frmSpread = o.Report(o.Start(), "*", 1)
             Assert.Equal("Nr.|Pasientnavn|Født|Kjønn|Alder|Samtykke|DiabType|Siste diagn|Siste skjema|Fastlege",
                          String.Join("|", Enumerable.Range(1, 10).Select(Function(c) Office.Cell(g, c, 1))))
@@ -82,7 +85,7 @@ Public Class ReportTests
             Dim ageKari As Integer = CInt(DateDiff(DateInterval.Month, #2/1/1960#, Today.AddMonths(-12))) \ 12
             Assert.Equal({
                 "1|BERG, PER|1970.01.01|M|" & (CInt(DateDiff(DateInterval.Month, #1/1/1970#, Today.AddMonths(-8))) \ 12) & " år|||" & D(Today.AddMonths(-8)) & "||XYZ",
-                "2|HANSEN, KARI|1960.02.01|K|" & ageKari & " år|nei|1|" & D(Today.AddMonths(-12)) & "|" & D(Today.AddMonths(-7).AddDays(1)) & ". Låst|ABC",
+                "2|*** HANSEN, KARI|1960.02.01|K|" & ageKari & " år|nei|1|" & D(Today.AddMonths(-12)) & "|" & D(Today.AddMonths(-7).AddDays(1)) & ". Låst|ABC",
                 "3|NORDMANN, OLA|1950.06.15|M|" & ageOla & " år|ja|2|" & D(Today.AddMonths(-10)) & "|" & D(Today.AddMonths(-9)) & ". Åpent|ABC"},
                 Office.Rows(g, 10))
             Assert.Equal("Kjøringen er ferdig", frmObdaNo.DefInstance.txtStatus.Text)
