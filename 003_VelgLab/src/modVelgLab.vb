@@ -180,8 +180,7 @@ Module modVelgLab
 
                 oleDbConnection = New System.Data.OleDb.OleDbConnection(oleDbConnectionString)
                 If oleDbConnection.State = ConnectionState.Closed Then oleDbConnection.Open()
-                Dim oleDbCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                oleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, oleDbConnection)
+                Dim oleDbCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, oleDbConnection)
                 oleDbDataReader = oleDbCommand.ExecuteReader()
             Catch ex As Exception
                 MessageBox.Show(ex.ToString)
@@ -213,8 +212,7 @@ Module modVelgLab
                 oleDbConnection = New System.Data.OleDb.OleDbConnection(oleDbConnectionString)
                 If oleDbConnection.State = ConnectionState.Closed Then oleDbConnection.Open()
 
-                Dim oleDbCommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                oleDbCommand2 = New System.Data.OleDb.OleDbCommand(s, oleDbConnection)
+                Dim oleDbCommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(s, oleDbConnection)
 
                 oleDbDataReader2 = oleDbCommand2.ExecuteReader()
             Catch ex As Exception
@@ -362,8 +360,7 @@ Module modVelgLab
                 If IBConnection.State = ConnectionState.Closed Then
                     IBConnection.Open()
                 End If
-                Dim oleDbCommandIB As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                oleDbCommandIB = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
+                Dim oleDbCommandIB As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
                 oleDbDataReader = oleDbCommandIB.ExecuteReader()
             Catch ex As Exception
                 Try
@@ -380,8 +377,7 @@ Module modVelgLab
                     If IBConnection.State = ConnectionState.Closed Then
                         IBConnection.Open()
                     End If
-                    Dim oleDbCommandIB As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                    oleDbCommandIB = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
+                    Dim oleDbCommandIB As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
                     oleDbDataReader = oleDbCommandIB.ExecuteReader()
                 Catch ex2 As Exception
 
@@ -419,8 +415,7 @@ Module modVelgLab
             Try
                 If IBConnection.State = ConnectionState.Closed Then IBConnection.Open()
 
-                Dim oleDbCommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                oleDbCommand2 = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
+                Dim oleDbCommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, IBConnection)
 
                 oleDbDataReader = oleDbCommand2.ExecuteReader()
             Catch ex As Exception
@@ -731,8 +726,7 @@ Module modVelgLab
 
                 SQLconnection = New System.Data.OleDb.OleDbConnection(SQLconnectionString)
                 If SQLconnection.State = ConnectionState.Closed Then SQLconnection.Open()
-                Dim SQLcommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                SQLcommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
+                Dim SQLcommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                 oleDbDataReader = SQLcommand.ExecuteReader()
             Catch ex As Exception
                 If SQLconnection IsNot Nothing Then SQLconnection.Close()
@@ -750,8 +744,7 @@ Module modVelgLab
 
                         SQLconnection = New System.Data.OleDb.OleDbConnection(SQLconnectionString)
                         If SQLconnection.State = ConnectionState.Closed Then SQLconnection.Open()
-                        Dim SQLcommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                        SQLcommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
+                        Dim SQLcommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                         oleDbDataReader = SQLcommand.ExecuteReader()
                     Catch ex2 As Exception
                         If SQLconnection IsNot Nothing Then SQLconnection.Close()
@@ -781,8 +774,7 @@ Module modVelgLab
                 ' The connection from the count query is reused. The previous reader is closed
                 ' first because an OleDbConnection allows only one open data reader at a time.
                 If SQLconnection.State = ConnectionState.Closed Then SQLconnection.Open()
-                Dim SQLcommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-                SQLcommand2 = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
+                Dim SQLcommand2 As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, SQLconnection)
                 oleDbDataReader = SQLcommand2.ExecuteReader()
             Catch ex As Exception
                 SQLconnection.Close()
