@@ -65,8 +65,7 @@ Partial Public Module modSkjSjekk
                 SQLserverName & ";Initial Catalog=" & DatabaseName & ";Connect Timeout=30;User Id=valnevik_user;Password=<DB_PASSWORD>;"
             oConnOleDb = New OleDb.OleDbConnection(Tilkobling)
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim oCmdOleDb As New OleDb.OleDbCommand
-            oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim oCmdOleDb As New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             oCmdOleDb.Parameters.AddWithValue("@contactId", ContactID)
             DataReader = oCmdOleDb.ExecuteReader()
 
@@ -76,8 +75,7 @@ Partial Public Module modSkjSjekk
                 ";Initial Catalog=" & DatabaseName & ";Connect Timeout=30;Integrated Security=SSPI;"
                 oConnOleDb = New OleDb.OleDbConnection(Tilkobling)
                 If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-                Dim oCmdOleDb As New OleDb.OleDbCommand
-                oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+                Dim oCmdOleDb As New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
                 oCmdOleDb.Parameters.AddWithValue("@contactId", ContactID)
                 DataReader = oCmdOleDb.ExecuteReader()
             Catch ex2 As Exception
@@ -161,8 +159,7 @@ Partial Public Module modSkjSjekk
                     End If
                     Try
                         If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-                        Dim oCmdOleDb As New OleDb.OleDbCommand
-                        oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+                        Dim oCmdOleDb As New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
                         oCmdOleDb.Parameters.AddWithValue("@firstname", Str(0))
                         oCmdOleDb.Parameters.AddWithValue("@lastname", Str(1))
                         DataReader = oCmdOleDb.ExecuteReader()
@@ -263,8 +260,7 @@ Partial Public Module modSkjSjekk
         SQLsetn = "SELECT HealthNO FROM Operator WHERE Signature=?"
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim oCmdOleDb As New OleDb.OleDbCommand
-            oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim oCmdOleDb As New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             oCmdOleDb.Parameters.AddWithValue("@signature", LegeSign)
             DataReader = oCmdOleDb.ExecuteReader()
         Catch ex As Exception
@@ -299,8 +295,7 @@ Partial Public Module modSkjSjekk
         SQLsetn = "SELECT DiagnoseCode, DiagnoseType FROM Diagnoses WHERE patientId=?"
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim oCmdOleDb As New OleDb.OleDbCommand
-            oCmdOleDb = New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim oCmdOleDb As New OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             ' Removes the quotes put around mPasID above so the parameter holds the bare ID.
             oCmdOleDb.Parameters.AddWithValue("@patientId", mPasID.Trim("'"c))
             DataReader = oCmdOleDb.ExecuteReader()

@@ -160,8 +160,7 @@ Partial Public Module modSkjSjekk
             ptOleDB = New System.Data.OleDb.OleDbConnection(wServerL)
 
             If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
             rs = cmd.ExecuteReader
         Catch ex As Exception
             If Not AutoTrigget Then MsgBox(ex.ToString & vbCrLf & "Failing query: " & vbCrLf & SQLsetn & vbCrLf & vbCrLf & "VFPOleDB Connection string: " & wServerL, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
@@ -218,8 +217,7 @@ Partial Public Module modSkjSjekk
             ptOleDB = New System.Data.OleDb.OleDbConnection(wServerL)
 
             If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
             rsICPC = cmd.ExecuteReader
 
         Catch ex As Exception
@@ -292,8 +290,7 @@ Partial Public Module modSkjSjekk
             ptOleDB = New System.Data.OleDb.OleDbConnection(wServerL)
 
             If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
             cmd.Parameters.AddWithValue("Signatur", LegeSign)
             rsHcOleDB = cmd.ExecuteReader
 
@@ -348,8 +345,7 @@ Partial Public Module modSkjSjekk
 
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             xrs = cmd.ExecuteReader
         Catch ex As Exception
             Exit Function
@@ -391,8 +387,7 @@ Partial Public Module modSkjSjekk
             ptOleDB = New System.Data.OleDb.OleDbConnection(pString)
 
             If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
             rs = cmd.ExecuteReader
         Catch ex As Exception
             If Not AutoTrigget Then MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
@@ -436,8 +431,7 @@ Partial Public Module modSkjSjekk
             ptOleDB = New System.Data.OleDb.OleDbConnection(pString)
 
             If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
             rs = cmd.ExecuteReader
         Catch ex As Exception
             Try
@@ -445,8 +439,7 @@ Partial Public Module modSkjSjekk
                 ptOleDB = New System.Data.OleDb.OleDbConnection(pString)
 
                 If ptOleDB.State = ConnectionState.Closed Then ptOleDB.Open()
-                Dim cmd As New System.Data.OleDb.OleDbCommand
-                cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
+                Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ptOleDB)
                 rs = cmd.ExecuteReader
             Catch ex2 As Exception
                 If Not AutoTrigget Then MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
@@ -526,8 +519,7 @@ Partial Public Module modSkjSjekk
 
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim cmd As New System.Data.OleDb.OleDbCommand
-            cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             xrs = cmd.ExecuteReader
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")

@@ -41,8 +41,7 @@ Partial Public Module modSkjSjekk
 
 
 			If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-			oCmd = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
+			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
 			oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 			oDataReader = oCmd.ExecuteReader
 			
@@ -59,8 +58,7 @@ Partial Public Module modSkjSjekk
                      "WHERE jr.Rptype=1 And SepositDatetm is NULL And jk.RegKontaktID=?"
 
 				If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-				Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-				oCmd = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
+				Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
 				oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 				oDataReader = oCmd.ExecuteReader
 			Catch e As Exception
@@ -134,8 +132,7 @@ Partial Public Module modSkjSjekk
 			dbsProviderCString = "Provider=VFPOLEDB.1;Data Source=" & JournalOmr & ";Mode=Read|Share Deny None;Collating Sequence=general"
 			dbConnected = New Oledb.OleDbConnection(dbsProviderCString)
 			If dbConnected.State = ConnectionState.Closed Then dbConnected.Open()
-			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-			oCmd = New Oledb.OleDbCommand(SQLsetn, dbConnected)
+			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, dbConnected)
 			oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 			oDataReader = oCmd.ExecuteReader
 		Catch excp As Exception
@@ -201,8 +198,7 @@ Partial Public Module modSkjSjekk
 			dbsProviderCString = "Provider=Lcpi.IBPROVIDER;Password=<readit-password>;User ID=READIT;Data Source=" & InterBaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
 			dbConnected = New Oledb.OleDbConnection(dbsProviderCString)
 			If dbConnected.State = ConnectionState.Closed Then dbConnected.Open()
-			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-			oCmd = New Oledb.OleDbCommand(SQLsetn, dbConnected)
+			Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, dbConnected)
 			oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 			oDataReader = oCmd.ExecuteReader
 		Catch excp As Exception
@@ -211,8 +207,7 @@ Partial Public Module modSkjSjekk
 				dbsProviderCString = "Provider=Lcpi.IBPROVIDER;Password=<dbread-password>;User ID=DBREAD;Data Source=" & InterBaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
 				dbConnected = New Oledb.OleDbConnection(dbsProviderCString)
 				If dbConnected.State = ConnectionState.Closed Then dbConnected.Open()
-				Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-				oCmd = New Oledb.OleDbCommand(SQLsetn, dbConnected)
+				Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, dbConnected)
 				oCmd.Parameters.AddWithValue("?", CLng(mPasID))
 				oDataReader = oCmd.ExecuteReader
 			Catch e As Exception
@@ -341,8 +336,7 @@ Partial Public Module modSkjSjekk
         Try
 
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand
-            oCmd = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
+            Dim oCmd As Oledb.OleDbCommand = New Oledb.OleDbCommand(SQLsetn, oConnOleDb)
             oCmd.Parameters.AddWithValue("?", CLng(mPasID))
             oDataReader = oCmd.ExecuteReader
 

@@ -76,8 +76,7 @@ Partial Public Module modSkjSjekk
 				Moja_veza.Open()
 			End If
 			
-			Dim Moja_komanda As New OleDbCommand
-			Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+			Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
 			' OLE DB parameters are positional, so the name "?" is not used for matching.
 			Moja_komanda.Parameters.AddWithValue("?", mPasID)
 			
@@ -101,8 +100,7 @@ Partial Public Module modSkjSjekk
 					Moja_veza.Open()
 				End If
 				
-				Dim Moja_komanda As New OleDbCommand
-				Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+				Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
 				Moja_komanda.Parameters.AddWithValue("?", mPasID)
 				
 				'Execute the SQL command.
@@ -195,8 +193,7 @@ Partial Public Module modSkjSjekk
                 Moja_veza.Open()
             End If
 
-            Dim Moja_komanda As New OleDbCommand
-            Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+            Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
             Moja_komanda.Parameters.AddWithValue("?", mPasID)
 
             'Execute the SQL command.
@@ -218,8 +215,7 @@ Partial Public Module modSkjSjekk
                     Moja_veza.Open()
                 End If
                 
-                Dim Moja_komanda As New OleDbCommand
-                Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+                Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
                 Moja_komanda.Parameters.AddWithValue("?", mPasID)
                 
                 'Execute the SQL command.
@@ -326,8 +322,7 @@ Partial Public Module modSkjSjekk
                 Moja_veza.Open()
             End If
 
-            Dim Moja_komanda As New OleDbCommand
-            Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+            Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
 
             'Execute the SQL command.
             rsPas = Moja_komanda.ExecuteReader
@@ -348,8 +343,7 @@ Partial Public Module modSkjSjekk
                     Moja_veza.Open()
                 End If
                 
-                Dim Moja_komanda As New OleDbCommand
-                Moja_komanda = New OleDbCommand(SQLsetn, Moja_veza)
+                Dim Moja_komanda As New OleDbCommand(SQLsetn, Moja_veza)
                 
                 'Execute the SQL command.
                 rsPas = Moja_komanda.ExecuteReader

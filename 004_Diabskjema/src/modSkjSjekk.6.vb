@@ -158,7 +158,6 @@ Partial Public Module modSkjSjekk
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-            dbCmd = New OleDbCommand
             dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
             ' OLE DB binds "?" markers by position, not by name, so parameters must be added in
             ' the same order as the markers in SQLsetn. The birth date is passed as a yyyyMMdd
@@ -256,7 +255,6 @@ Partial Public Module modSkjSjekk
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-            dbCmd = New OleDbCommand
             dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
             dbCmd.Parameters.AddWithValue("?", mPasID)
 
@@ -341,7 +339,6 @@ Partial Public Module modSkjSjekk
                 Try
                     If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-                    dbCmd = New OleDbCommand
                     dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
                     dbCmd.Parameters.AddWithValue("?", mPasID)
 
@@ -411,7 +408,6 @@ Partial Public Module modSkjSjekk
                     Try
                         If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-                        dbCmd = New OleDbCommand
                         dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
                         dbCmd.Parameters.AddWithValue("?", mPasID)
 
@@ -447,7 +443,6 @@ Partial Public Module modSkjSjekk
                 Try
                     If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-                    dbCmd = New OleDbCommand
                     dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
                     ' Without wildcards LIKE compares the whole value. The second pattern also
                     ' matches a signature stored with a trailing "!". If several rows match, the
@@ -482,7 +477,6 @@ Partial Public Module modSkjSjekk
                 Try
                     If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
 
-                    dbCmd = New OleDbCommand
                     dbCmd = New OleDbCommand(SQLsetn, oConnOleDb)
                     ' Spaces are removed on both sides, so spacing differences between the card
                     ' text and a.Navn do not block a match. On a hit LegeSign becomes the database

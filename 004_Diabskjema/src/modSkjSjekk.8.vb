@@ -72,7 +72,6 @@ Partial Public Module modSkjSjekk
         Dim dbCmdB As System.Data.OleDb.OleDbCommand
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            dbCmdB = New System.Data.OleDb.OleDbCommand
             dbCmdB = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             ' OLE DB binds "?" placeholders by position, not by name. Only the order of
             ' AddWithValue calls matters.
@@ -159,7 +158,6 @@ Partial Public Module modSkjSjekk
         Dim dbCmdC As System.Data.OleDb.OleDbCommand
         Try
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
-            dbCmdC = New System.Data.OleDb.OleDbCommand
             dbCmdC = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
             dbCmdC.Parameters.AddWithValue("?", mPasID)
 

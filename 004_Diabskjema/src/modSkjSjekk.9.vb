@@ -131,7 +131,6 @@ Partial Module modSkjSjekk
       End If
 
       'Perform query.
-      oCmdOleDb = New System.Data.OleDb.OleDbCommand
       oCmdOleDb = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
       'Read the data.
       dr = oCmdOleDb.ExecuteReader()
@@ -204,7 +203,6 @@ Partial Module modSkjSjekk
       End If
 
       'Perform query.
-      oCmdOleDb = New System.Data.OleDb.OleDbCommand
       oCmdOleDb = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
       'Read the data.
       dr = oCmdOleDb.ExecuteReader()
@@ -260,7 +258,6 @@ Partial Module modSkjSjekk
       End If
 
       'Perform query.
-      oCmdOleDb = New System.Data.OleDb.OleDbCommand
       oCmdOleDb = New System.Data.OleDb.OleDbCommand(SQLsetn, oConnOleDb)
       'Read the data.
       dr = oCmdOleDb.ExecuteReader()
