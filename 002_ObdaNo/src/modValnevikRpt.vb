@@ -113,7 +113,6 @@ Module modValnevikRpt
               "Data Source=" & DataFilNavn & ";"
             dbs1p = New OleDb.OleDbConnection(strDBNavn)
             If dbs1p.State = ConnectionState.Closed Then dbs1p.Open()
-            cmd1p = New OleDb.OleDbCommand
             cmd1p = New OleDb.OleDbCommand(SQLsetn, dbs1p)
             rde1p = cmd1p.ExecuteReader()
         Catch Ex As Exception
@@ -584,7 +583,6 @@ PrintNei:
               "Data Source=" & SkjemaFil & ";"
             dbs1p = New OleDb.OleDbConnection(strDBNavn)
             If dbs1p.State = ConnectionState.Closed Then dbs1p.Open()
-            cmd1p = New OleDb.OleDbCommand
             cmd1p = New OleDb.OleDbCommand(SQLsetn, dbs1p)
             rde1p = cmd1p.ExecuteReader()
         Catch Ex As Exception
@@ -954,7 +952,6 @@ PrintNei:
                "Data Source=" & SkjemaFil & ";"
             dbs1p = New OleDb.OleDbConnection(strDBNavn)
             If dbs1p.State = ConnectionState.Closed Then dbs1p.Open()
-            cmd1p = New OleDb.OleDbCommand
             cmd1p = New OleDb.OleDbCommand(SQLsetn, dbs1p)
             rde1p = cmd1p.ExecuteReader()
         Catch Ex As Exception
@@ -1505,7 +1502,6 @@ PrintNei:
               "Data Source=" & SkjemaFil & ";"
             dbs1p = New OleDb.OleDbConnection(strDBNavn)
             If dbs1p.State = ConnectionState.Closed Then dbs1p.Open()
-            cmd1p = New OleDb.OleDbCommand
             cmd1p = New OleDb.OleDbCommand(SQLsetn, dbs1p)
             rde1p = cmd1p.ExecuteReader()
         Catch Ex As Exception

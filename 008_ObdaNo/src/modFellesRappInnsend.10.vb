@@ -496,8 +496,7 @@ Partial Module modFellesRappInnsend
             Dim ibtxt As String = "Provider=Lcpi.IBPROVIDER;Password=PASSWORD_PLACEHOLDER;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             IBConnection = New OleDb.OleDbConnection(ibtxt)
             If IBConnection.State = ConnectionState.Closed Then IBConnection.Open()
-            Dim IBkommD As New OleDb.OleDbCommand
-            IBkommD = New OleDb.OleDbCommand(SQLsetn, IBConnection)
+            Dim IBkommD As New OleDb.OleDbCommand(SQLsetn, IBConnection)
             IBkomm = IBkommD.ExecuteReader()
 
         Catch ex As Exception
@@ -506,8 +505,7 @@ Partial Module modFellesRappInnsend
                 Dim ibtxt As String = "Provider=Lcpi.IBPROVIDER;Password=PASSWORD_PLACEHOLDER;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 IBConnection = New OleDb.OleDbConnection(ibtxt)
                 If IBConnection.State = ConnectionState.Closed Then IBConnection.Open()
-                Dim IBkommD As New OleDb.OleDbCommand
-                IBkommD = New OleDb.OleDbCommand(SQLsetn, IBConnection)
+                Dim IBkommD As New OleDb.OleDbCommand(SQLsetn, IBConnection)
                 IBkomm = IBkommD.ExecuteReader()
 
             Catch ex2 As Exception

@@ -140,8 +140,7 @@ Partial Module modFellesRappInnsend
             NK6sorgDb = New OleDbConnection(DBiKS)
             If NK6sorgDb.State = ConnectionState.Closed Then NK6sorgDb.Open()
 
-            Dim fastlegekodetabell As OleDbCommand = New OleDbCommand()
-            fastlegekodetabell = New OleDbCommand(SQLsetnSX, NK6sorgDb)
+            Dim fastlegekodetabell As OleDbCommand = New OleDbCommand(SQLsetnSX, NK6sorgDb)
 
             nk6DBrec = fastlegekodetabell.ExecuteReader
 
@@ -154,8 +153,7 @@ Partial Module modFellesRappInnsend
                 NK6sorgDb = New OleDbConnection(DBiKS)
                 If NK6sorgDb.State = ConnectionState.Closed Then NK6sorgDb.Open()
 
-                Dim fastlegekodetabell As OleDbCommand = New OleDbCommand()
-                fastlegekodetabell = New OleDbCommand(SQLsetnSX, NK6sorgDb)
+                Dim fastlegekodetabell As OleDbCommand = New OleDbCommand(SQLsetnSX, NK6sorgDb)
 
                 nk6DBrec = fastlegekodetabell.ExecuteReader
             Catch ex6 As Exception

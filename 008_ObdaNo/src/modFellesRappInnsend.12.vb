@@ -47,7 +47,6 @@ Partial Module modFellesRappInnsend
             "ctype_none=WIN1252"
             con = New OleDb.OleDbConnection(conStr)
             If con.State = ConnectionState.Closed Then con.Open()
-            Kommando = New OleDb.OleDbCommand
             Kommando = New OleDb.OleDbCommand(SQLsetn, con)
             res = Kommando.ExecuteReader
         Catch exC As Exception
@@ -62,7 +61,6 @@ Partial Module modFellesRappInnsend
                 "ctype_none=WIN1252"
                 con = New OleDb.OleDbConnection(conStr)
                 If con.State = ConnectionState.Closed Then con.Open()
-                Kommando = New OleDb.OleDbCommand
                 Kommando = New OleDb.OleDbCommand(SQLsetn, con)
                 res = Kommando.ExecuteReader
             Catch exise As Exception
@@ -140,7 +138,6 @@ NesteSk2:
                                 "ctype_none=WIN1252"
                                 con = New OleDb.OleDbConnection(conStr)
                                 If con.State = ConnectionState.Closed Then con.Open()
-                                Kommando = New OleDb.OleDbCommand
                                 Kommando = New OleDb.OleDbCommand(strSjekk, con)
                                 Sjekk = Kommando.ExecuteReader
                             Catch exWc As Exception
@@ -154,7 +151,6 @@ NesteSk2:
                                     "ctype_none=WIN1252"
                                     con = New OleDb.OleDbConnection(conStr)
                                     If con.State = ConnectionState.Closed Then con.Open()
-                                    Kommando = New OleDb.OleDbCommand
                                     Kommando = New OleDb.OleDbCommand(strSjekk, con)
                                     Sjekk = Kommando.ExecuteReader
                                 Catch ex As Exception
@@ -259,8 +255,7 @@ NesteSk2:
                     "ctype_none=WIN1252"
                     con = New OleDb.OleDbConnection(conStr)
                     If con.State = ConnectionState.Closed Then con.Open()
-                    Dim Kommando2 As New OleDb.OleDbCommand
-                    Kommando2 = New OleDb.OleDbCommand(SQLsetn, con)
+                    Dim Kommando2 As New OleDb.OleDbCommand(SQLsetn, con)
                     Sjekk = Kommando2.ExecuteReader
                 Catch exX As Exception
                     Try

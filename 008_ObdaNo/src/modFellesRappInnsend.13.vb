@@ -22,8 +22,7 @@ Partial Module modFellesRappInnsend
             If conetn.State = ConnectionState.Closed Then
                 conetn.Open()
             End If
-            Dim cmdetn As OleDbCommand = New OleDbCommand
-            cmdetn = New OleDbCommand(SQLsetn, conetn)
+            Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
             rsetn = cmdetn.ExecuteReader
         Catch ex As Exception
             If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
@@ -33,8 +32,7 @@ Partial Module modFellesRappInnsend
                 If conetn.State = ConnectionState.Closed Then
                     conetn.Open()
                 End If
-                Dim cmdetn As OleDbCommand = New OleDbCommand
-                cmdetn = New OleDbCommand(SQLsetn, conetn)
+                Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
                 rsetn = cmdetn.ExecuteReader
             Catch ex1 As Exception
                 MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
@@ -99,8 +97,7 @@ Partial Module modFellesRappInnsend
             If conetn.State = ConnectionState.Closed Then
                 conetn.Open()
             End If
-            Dim cmdpas As OleDbCommand = New OleDbCommand
-            cmdpas = New OleDbCommand(SQLsetn, conetn)
+            Dim cmdpas As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
             rsetn = cmdpas.ExecuteReader
         Catch ex As Exception
             If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
@@ -110,8 +107,7 @@ Partial Module modFellesRappInnsend
                 If conetn.State = ConnectionState.Closed Then
                     conetn.Open()
                 End If
-                Dim cmdpas As OleDbCommand = New OleDbCommand
-                cmdpas = New OleDbCommand(SQLsetn, conetn)
+                Dim cmdpas As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
                 rsetn = cmdpas.ExecuteReader
             Catch ex1 As Exception
                 MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
@@ -184,8 +180,7 @@ Partial Module modFellesRappInnsend
                                 If conetn.State = ConnectionState.Closed Then
                                     conetn.Open()
                                 End If
-                                Dim cmdetn As OleDbCommand = New OleDbCommand
-                                cmdetn = New OleDbCommand(SQLsetPas, conetn)
+                                Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetPas, conetn)
                                 rsetn2 = cmdetn.ExecuteReader
                             Catch ex As Exception
                                 If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
@@ -195,8 +190,7 @@ Partial Module modFellesRappInnsend
                                     If conetn.State = ConnectionState.Closed Then
                                         conetn.Open()
                                     End If
-                                    Dim cmdetn As OleDbCommand = New OleDbCommand
-                                    cmdetn = New OleDbCommand(SQLsetPas, conetn)
+                                    Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetPas, conetn)
                                     rsetn2 = cmdetn.ExecuteReader
                                 Catch ex1 As Exception
                                     MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose2")
@@ -309,8 +303,7 @@ Partial Module modFellesRappInnsend
                     If conetn.State = ConnectionState.Closed Then
                         conetn.Open()
                     End If
-                    Dim cmdetn As OleDbCommand = New OleDbCommand
-                    cmdetn = New OleDbCommand(SQLsetn, conetn)
+                    Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
                     rsetn2 = cmdetn.ExecuteReader
                 Catch ex As Exception
                     If conetn IsNot Nothing AndAlso conetn.State = ConnectionState.Open Then conetn.Close()
@@ -320,8 +313,7 @@ Partial Module modFellesRappInnsend
                         If conetn.State = ConnectionState.Closed Then
                             conetn.Open()
                         End If
-                        Dim cmdetn As OleDbCommand = New OleDbCommand
-                        cmdetn = New OleDbCommand(SQLsetn, conetn)
+                        Dim cmdetn As OleDbCommand = New OleDbCommand(SQLsetn, conetn)
                         rsetn2 = cmdetn.ExecuteReader
                     Catch ex1 As Exception
                         MsgBox(ex1.ToString, MsgBoxStyle.Critical, "SXHentDiagnose3")

@@ -26,8 +26,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -35,8 +34,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+                Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SX_HentDiabetesDiagnose1Aar")
@@ -161,8 +159,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -170,8 +167,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+                Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXFinnAlbumin")
@@ -227,8 +223,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -236,8 +231,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+                Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentKontorInfo")
@@ -297,8 +291,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -306,8 +299,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+                Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentKartotekInfo")
@@ -398,8 +390,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(strSQL, MyConnection)
+            Dim MyCommand As New OleDbCommand(strSQL, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -407,8 +398,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(strSQL, MyConnection)
+                Dim MyCommand As New OleDbCommand(strSQL, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentSign")
@@ -456,8 +446,7 @@ Partial Module modFellesRappInnsend
             MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_PASSWORD>;User ID=READIT;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
             MyConnection = New OleDbConnection(MyConnStr)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-            Dim MyCommand As New OleDbCommand
-            MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
             MyReader = MyCommand.ExecuteReader()
         Catch ex As Exception
             If MyConnection IsNot Nothing Then MyConnection.Close()
@@ -465,8 +454,7 @@ Partial Module modFellesRappInnsend
                 MyConnStr = "Provider=Lcpi.IBPROVIDER;Password=<DB_FALLBACK_PASSWORD>;User ID=DBREAD;Data Source=" & InterbaseAdr & ";Auto_commit=True;ctype=NONE;unicode_mode=true;ctype_none=WIN1252"
                 MyConnection = New OleDbConnection(MyConnStr)
                 If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
-                Dim MyCommand As New OleDbCommand
-                MyCommand = New OleDbCommand(SQLsetn, MyConnection)
+                Dim MyCommand As New OleDbCommand(SQLsetn, MyConnection)
                 MyReader = MyCommand.ExecuteReader()
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentLabInfo")

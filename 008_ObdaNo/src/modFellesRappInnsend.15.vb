@@ -16,8 +16,7 @@ Partial Module modFellesRappInnsend
             If MConn.State = ConnectionState.Closed Then
                 MConn.Open()
             End If
-            Dim MCmd As New OleDb.OleDbCommand
-            MCmd = New OleDb.OleDbCommand(SQLsetn, MConn)
+            Dim MCmd As New OleDb.OleDbCommand(SQLsetn, MConn)
             MDR = MCmd.ExecuteReader
         Catch ex As Exception
             ' Any failure with the first login is retried once with a second login. If that also
@@ -28,8 +27,7 @@ Partial Module modFellesRappInnsend
                 If MConn.State = ConnectionState.Closed Then
                     MConn.Open()
                 End If
-                Dim MCmd2 As New OleDb.OleDbCommand
-                MCmd2 = New OleDb.OleDbCommand(SQLsetn, MConn)
+                Dim MCmd2 As New OleDb.OleDbCommand(SQLsetn, MConn)
                 MDR = MCmd2.ExecuteReader
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentMedInfo")
@@ -172,8 +170,7 @@ Partial Module modFellesRappInnsend
             If MConn.State = ConnectionState.Closed Then
                 MConn.Open()
             End If
-            Dim MCmd As New OleDb.OleDbCommand
-            MCmd = New OleDb.OleDbCommand(SQLsetn, MConn)
+            Dim MCmd As New OleDb.OleDbCommand(SQLsetn, MConn)
             MDR = MCmd.ExecuteReader
         Catch ex As Exception
             MessageBox.Show(ex.ToString)

@@ -312,8 +312,7 @@ Partial Module modFellesRappInnsend
             ' opens it and closes it again.
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
 
-            Dim kmd As New OleDbCommand
-            kmd = New OleDbCommand(SQLsetn, ConnW3)
+            Dim kmd As New OleDbCommand(SQLsetn, ConnW3)
             DR = kmd.ExecuteReader()
 
         Catch ex As Exception
@@ -361,8 +360,7 @@ Partial Module modFellesRappInnsend
         Try
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
 
-            Dim kmd As New OleDbCommand
-            kmd = New OleDbCommand(SQLsetn, ConnIP)
+            Dim kmd As New OleDbCommand(SQLsetn, ConnIP)
             DR = kmd.ExecuteReader()
 
         Catch ex As Exception
@@ -470,8 +468,7 @@ Partial Module modFellesRappInnsend
 
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
 
-            Dim kmd As New OleDbCommand
-            kmd = New OleDbCommand(SQLsetn, ConnW3)
+            Dim kmd As New OleDbCommand(SQLsetn, ConnW3)
             ' OLE DB binds parameters by position to the "?" marks, so the name given here has no
             ' effect on the binding.
             kmd.Parameters.AddWithValue("PATIENTID", strPasID)

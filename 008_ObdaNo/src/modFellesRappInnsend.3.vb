@@ -62,8 +62,7 @@ Partial Module modFellesRappInnsend
         Try
             ' The connection is opened only when closed and is always closed again after reading.
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-            Dim Cmd As New System.Data.OleDb.OleDbCommand
-            Cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ConnIP)
+            Dim Cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ConnIP)
             RGDr = Cmd.ExecuteReader()
 
             If Not IsDBNull(RGDr) Then
@@ -138,8 +137,7 @@ Partial Module modFellesRappInnsend
 
         Try
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
-            Dim Cmd As New System.Data.OleDb.OleDbCommand
-            Cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ConnW3)
+            Dim Cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ConnW3)
 
             RGDr = Cmd.ExecuteReader()
 
@@ -197,8 +195,7 @@ Partial Module modFellesRappInnsend
 
         Try
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-            Dim Cmd As New System.Data.OleDb.OleDbCommand
-            Cmd = New System.Data.OleDb.OleDbCommand(SQLsetn, ConnIP)
+            Dim Cmd As New System.Data.OleDb.OleDbCommand(SQLsetn, ConnIP)
             RGDr = Cmd.ExecuteReader()
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "IP_HentMedInfo")

@@ -46,8 +46,7 @@ Partial Module modFellesRappInnsend
         Dim rs As OleDbDataReader
         Try
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-            Dim myCmd As New OleDbCommand
-            myCmd = New OleDbCommand(SQLsetn, ConnIP)
+            Dim myCmd As New OleDbCommand(SQLsetn, ConnIP)
             rs = myCmd.ExecuteReader
         Catch myerror As Exception
             MsgBox(myerror.ToString, MsgBoxStyle.Critical, "IP_LesDiagnoser")
@@ -119,8 +118,7 @@ Partial Module modFellesRappInnsend
                             Dim rsopsett As OleDbDataReader
                             Try
                                 If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-                                Dim myCmd As New OleDbCommand
-                                myCmd = New OleDbCommand(strFLSQL, ConnIP)
+                                Dim myCmd As New OleDbCommand(strFLSQL, ConnIP)
                                 rsopsett = myCmd.ExecuteReader
                             Catch myerror As Exception
                                 MsgBox(myerror.ToString, MsgBoxStyle.Critical, "VALNEVIK: HentDiagnose")
@@ -208,8 +206,7 @@ Partial Module modFellesRappInnsend
                 Dim rsKontakt As OleDbDataReader
                 Try
                     If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-                    Dim myCmd As New OleDbCommand
-                    myCmd = New OleDbCommand(SQLsetn, ConnIP)
+                    Dim myCmd As New OleDbCommand(SQLsetn, ConnIP)
                     rsKontakt = myCmd.ExecuteReader
                 Catch myerror As Exception
                     MsgBox(myerror.ToString, MsgBoxStyle.Critical, "VALNEVIK: Hent Kartotek")

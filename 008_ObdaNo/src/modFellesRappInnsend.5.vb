@@ -49,8 +49,7 @@ Partial Module modFellesRappInnsend
 
         Try
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
-            Dim w3comm1 As OleDbCommand = New OleDbCommand()
-            w3comm1 = New OleDbCommand(SQLsetn, ConnW3)
+            Dim w3comm1 As OleDbCommand = New OleDbCommand(SQLsetn, ConnW3)
             Drs2 = w3comm1.ExecuteReader()
 
         Catch myex As Exception
@@ -119,8 +118,7 @@ Partial Module modFellesRappInnsend
                             SQLtekst = "SELECT LISTEDDOC, LISTEDPATIENT FROM PATIENTS " & " WHERE PATIENTID = '" & Microsoft.VisualBasic.Strings.Replace(XPasIDstr, "'", "''") & "' "
                             Try
                                 If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
-                                Dim w3comm2 As OleDbCommand = New OleDbCommand()
-                                w3comm2 = New OleDbCommand(SQLtekst, ConnW3)
+                                Dim w3comm2 As OleDbCommand = New OleDbCommand(SQLtekst, ConnW3)
                                 Drs = w3comm2.ExecuteReader()
 
                             Catch myex As Exception
@@ -212,8 +210,7 @@ Partial Module modFellesRappInnsend
                     SQLsetn = "SELECT LASTNAME, FIRSTNAME, BIRTHDATE, GENDER, listedDoc as FLEGE, listedPatient as LISTED FROM PATIENTS" & " WHERE PATIENTID = '" & Microsoft.VisualBasic.Strings.Replace(XPasIDstr, "'", "''") & "' "
                     Try
                         If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
-                        Dim w3comm3 As OleDbCommand = New OleDbCommand()
-                        w3comm3 = New OleDbCommand(SQLsetn, ConnW3)
+                        Dim w3comm3 As OleDbCommand = New OleDbCommand(SQLsetn, ConnW3)
                         Drs = w3comm3.ExecuteReader()
 
                     Catch myex As Exception
@@ -338,8 +335,7 @@ Partial Module modFellesRappInnsend
         End If
         Try
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-            Dim ipComm As OleDbCommand = New OleDbCommand()
-            ipComm = New OleDbCommand(SQLsetn, ConnIP)
+            Dim ipComm As OleDbCommand = New OleDbCommand(SQLsetn, ConnIP)
             ipRs = ipComm.ExecuteReader()
 
         Catch myex As Exception
@@ -461,8 +457,7 @@ Partial Module modFellesRappInnsend
 
         Try
             If ConnW3.State = ConnectionState.Closed Then ConnW3.Open()
-            Dim w3comm1 As OleDbCommand = New OleDbCommand()
-            w3comm1 = New OleDbCommand(SQLsetn, ConnW3)
+            Dim w3comm1 As OleDbCommand = New OleDbCommand(SQLsetn, ConnW3)
             Drs = w3comm1.ExecuteReader()
 
         Catch myex As Exception

@@ -78,7 +78,6 @@ Partial Module modFellesRappInnsend
             If dbConnection.State = ConnectionState.Closed Then
                 dbConnection.Open()
             End If
-            command = New System.Data.OleDb.OleDbCommand
             command = New System.Data.OleDb.OleDbCommand(SQLsetn, dbConnection)
             ' Only the two filtered queries carry the "?" placeholder, and SQLsetning3 gets no
             ' parameter. A BrSign of Nothing is sent as an empty string.
@@ -173,8 +172,7 @@ Partial Module modFellesRappInnsend
                                 If dbConnection.State = ConnectionState.Closed Then
                                     dbConnection.Open()
                                 End If
-                                Dim commandn As New System.Data.OleDb.OleDbCommand
-                                commandn = New System.Data.OleDb.OleDbCommand(SQLsettner, dbConnection)
+                                Dim commandn As New System.Data.OleDb.OleDbCommand(SQLsettner, dbConnection)
                                 recT = commandn.ExecuteReader
                             Catch ex As System.Exception
                                 MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK: FinnesSign")
@@ -303,8 +301,7 @@ Partial Module modFellesRappInnsend
                     If dbConnection.State = ConnectionState.Closed Then
                         dbConnection.Open()
                     End If
-                    Dim commandn As New System.Data.OleDb.OleDbCommand
-                    commandn = New System.Data.OleDb.OleDbCommand(SQLsetn, dbConnection)
+                    Dim commandn As New System.Data.OleDb.OleDbCommand(SQLsetn, dbConnection)
                     recT = commandn.ExecuteReader
                 Catch ex As System.Exception
                     MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK: Hent Kartotek")

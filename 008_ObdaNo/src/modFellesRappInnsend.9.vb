@@ -24,8 +24,7 @@ Partial Module modFellesRappInnsend
             Dim MyConnection As System.Data.OleDb.OleDbConnection = New System.Data.OleDb.OleDbConnection(strConn)
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
 
-            Dim MyCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-            MyCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, MyConnection)
+            Dim MyCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand(SQLsetn, MyConnection)
 
             MyReader = MyCommand.ExecuteReader(CommandBehavior.CloseConnection)
         Catch Excep As System.Exception

@@ -420,8 +420,7 @@ Partial Module modFellesRappInnsend
         ' been assigned.
         Try
             If ConnIP.State = ConnectionState.Closed Then ConnIP.Open()
-            Dim CmdOleDB1 As OleDbCommand = New System.Data.OleDb.OleDbCommand
-            CmdOleDB1 = New OleDbCommand(SQLsetn, ConnIP)
+            Dim CmdOleDB1 As OleDbCommand = New OleDbCommand(SQLsetn, ConnIP)
             recBrukereID = CmdOleDB1.ExecuteReader
         Catch ex As Exception
             MsgBox(ex.ToString + vbCrLf + "Failing query: " + vbCrLf + SQLsetn, vbOKOnly + vbCritical, "VALNEVIK rapport/innsending")
