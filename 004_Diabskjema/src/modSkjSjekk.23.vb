@@ -7,7 +7,7 @@ Partial Public Module modSkjSjekk
 	
 	''' <summary>
 	''' Writes "?" back into xML0 for every empty answer it reads. Later readers of xML0 therefore
-	''' see "?" rather than "" at indices 20-23, 25-31 and 56-59.
+	''' see "?" rather than "" at indices 20-23, 25-32 and 56-59.
 	''' </summary>
 	Public Sub GjenopprettMedikamenter()
 		Dim indeks As Integer
@@ -87,7 +87,7 @@ Partial Public Module modSkjSjekk
 		PeldevioDiab.DefInstance.lblAntallBT.Caption = xML0(indeks)
         PeldevioDiab.DefInstance.lblAntallBT.ActiveCaption = xML0(indeks)
         
-        ' The newer drug classes sit at fixed indices 56-59, not after index 31.
+        ' The newer drug classes sit at fixed indices 56-59, not after index 32.
         indeks = 56
         If xML0(indeks) = "" Then
             xML0(indeks) = "?"
