@@ -82,7 +82,7 @@ Partial Public Module modSkjSjekk
 			
 			'Execute the SQL command.
 			rsPas = Moja_komanda.ExecuteReader
-		Catch eksxs As Exception
+		Catch eks As Exception
 			If Moja_veza IsNot Nothing Then Moja_veza.Close()
 			'Neste script skal kjøre mot basen via VALNEVIK
 			Try 
@@ -105,9 +105,9 @@ Partial Public Module modSkjSjekk
 				
 				'Execute the SQL command.
 				rsPas = Moja_komanda.ExecuteReader
-			Catch eks As Exception
+			Catch eks2 As Exception
 				If AutoTrigget = False Then
-					MsgBox(eksxs.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
+					MsgBox(eks.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
 				End If
 				If Moja_veza IsNot Nothing Then Moja_veza.Close()
 				Return
@@ -220,7 +220,7 @@ Partial Public Module modSkjSjekk
                 
                 'Execute the SQL command.
                 rsPas = Moja_komanda.ExecuteReader
-			Catch ekss As Exception
+			Catch eks2 As Exception
                 If AutoTrigget = False Then
                     MsgBox(eks.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
                 End If
@@ -347,7 +347,7 @@ Partial Public Module modSkjSjekk
                 
                 'Execute the SQL command.
                 rsPas = Moja_komanda.ExecuteReader
-			Catch ekss As Exception
+			Catch eks2 As Exception
                 If AutoTrigget = False Then
                     ' Shows the error from the first login attempt, not the fallback.
                     MsgBox(eks.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
