@@ -144,7 +144,7 @@ Partial Module modFellesRappInnsend
 
             nk6DBrec = fastlegekodetabell.ExecuteReader
 
-        Catch exf6aredb As Exception
+        Catch ex As Exception
             If NK6sorgDb IsNot Nothing Then NK6sorgDb.Close()
             ' The READIT login is tried first and DBREAD second; if both fail, the error is shown
             ' and the thread ends.

@@ -63,8 +63,8 @@ Partial Module modFellesRappInnsend
                 If con.State = ConnectionState.Closed Then con.Open()
                 Kommando = New OleDb.OleDbCommand(SQLsetn, con)
                 res = Kommando.ExecuteReader
-            Catch exise As Exception
-                MsgBox(exise.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
+            Catch ex2 As Exception
+                MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentDiagnose1")
                 Application.ExitThread()
                 Exit Sub
             End Try
