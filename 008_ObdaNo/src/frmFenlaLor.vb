@@ -364,10 +364,9 @@ Friend Class frmFenlaLor
             End If
             Dim blnFirstMeld As Boolean = True
             Dim rstFantDiabPas As DAO.Recordset
-            ' 1 is the value of MsgBoxResult.Ok, so the Helsenett path passes the Ok check below
-            ' without any question being asked.
+            ' The Helsenett path passes the Ok check below without any question being asked.
             If blnHelsenett Then
-                intSvar = 1
+                intSvar = MsgBoxResult.Ok
             End If
             If blnMinnePinne Then
                 intSvar = MsgBox("Mot slutten av kjøringen skal det" & Chr(13) & Chr(10) & "skrives til minnepinne. " & Chr(13) & Chr(10) & Chr(13) & Chr(10) &
