@@ -221,9 +221,9 @@ Partial Module modFellesRappInnsend
                 If XEndrDato <> #1/1/2050# Then
                     ' Age is counted to XEndrDato, or to XRegDato when XEndrDato is 1/1/2050.
                     ' Whole months are counted, so 31 Mar 1950 to 1 Apr 2020 gives 840.
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                 Else
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                 End If
                 ' A negative month count gets 1200 months added. For example, -12 becomes 1188.
                 If AldMnd < 0 Then AldMnd = AldMnd + 1200

@@ -305,12 +305,12 @@ NesteSk2:
                         ' 59 years.
                         If XFDato <> #1/1/2050# Then
                             If DDato <> #1/1/2050# Then
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDato) - If(DDato.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, DDato)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                                 End If
                             End If
                             ' A negative month count is moved forward 100 years. For example, -300

@@ -348,12 +348,12 @@ Partial Module modFellesRappInnsend
                                 ' the registration date, in whole months. A month is taken off
                                 ' when the day is before the birth day: born 15 Mar 1950 and
                                 ' diagnosed 10 Mar 2020 gives 839, which is age 69.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDia) - If(XDia.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, XDia)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                                 End If
                             End If
                             ' A negative age adds 100 years: -240 becomes 960, stored as age 80.

@@ -342,15 +342,15 @@ Partial Module modFellesRappInnsend
                     ' Age in months is counted to XEndrDato, or to XRegDato when XEndrDato is
                     ' 2050-01-01; for example 1950-06 to 2020-06 gives 840. A negative result gets
                     ' 1200 months added.
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                 Else
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                 End If
                 If AldMnd < 0 Then AldMnd = AldMnd + 1200
             End If
             ' A result still outside 0..1200 is recounted against today's date.
             If AldMnd < 0 Or AldMnd > 1200 Then
-                AldMnd = DateDiff(DateInterval.Month, XFDato, Now) - If(Now.Day < XFDato.Day, 1, 0)
+                AldMnd = HeleMaaneder(XFDato, Now)
                 If AldMnd < 0 Then AldMnd = AldMnd + 1200
             End If
 

@@ -221,7 +221,7 @@ Partial Module modFellesRappInnsend
                         Dim blnBarn As Boolean
 
                         ' Kun pasienter over 18 år
-                        If DateDiff(DateInterval.Month, XFDato, DateTime.Now) - If(DateTime.Now.Day < XFDato.Day, 1, 0) >= 216 Then
+                        If HeleMaaneder(XFDato, DateTime.Now) >= 216 Then
                             ' Forms whose patient was not found are skipped.
                             If Not blnFantPas Then GoTo neste
                             SkjemaPasientOK = True

@@ -419,9 +419,9 @@ Partial Module modFellesRappInnsend
                 ' Age is counted up to XEndrDato when that is set to a real date, otherwise up to
                 ' XRegDato. 1/1/2050 serves throughout as the "no date" marker.
                 If XEndrDato <> #1/1/2050# Then
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                 Else
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                 End If
                 ' A negative month count gets 1200 months (100 years) added, so -300 becomes 900.
                 ' Only the sign is checked; a count that is already positive is kept as it is.
@@ -525,9 +525,9 @@ Partial Module modFellesRappInnsend
                     AldMnd = 0
                     If XFDato <> #1/1/2050# Then
                         If XEndrDato <> #1/1/2050# Then
-                            AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                            AldMnd = HeleMaaneder(XFDato, XEndrDato)
                         Else
-                            AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                            AldMnd = HeleMaaneder(XFDato, XRegDato)
                         End If
                         ' Same age rule as the IP lookup: the end date is XEndrDato when set,
                         ' otherwise XRegDato, and 1200 months are added when the result is

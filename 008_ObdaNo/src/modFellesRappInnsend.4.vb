@@ -236,12 +236,12 @@ Partial Module modFellesRappInnsend
                                 ' date, then the form creation date, in whole months. For
                                 ' example, born 15 Mar 1960 and diagnosed 10 Feb 2020 gives 718
                                 ' months.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XDiagDato) - If(XDiagDato.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, XDiagDato)
                             ElseIf XEndrDato <> #1/1/1900# Then
                                 'Skjema er endret, da bruker vi denne datoen
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, XEndrDato)
                             Else
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, XRegDato)
                             End If
                             ' A negative month count gets 1200 months (100 years) added. For
                             ' example, -10 becomes 1190.

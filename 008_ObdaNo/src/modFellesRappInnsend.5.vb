@@ -240,12 +240,12 @@ Partial Module modFellesRappInnsend
                                 If BDiagDato <> #1/1/2050# Then
                                     ' Whole months are counted. Born 1950-03-28 with a diagnosis
                                     ' on 2010-05-01 gives 721 months, so PasAlder becomes 60.
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, BDiagDato) - If(BDiagDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, BDiagDato)
                                 Else
                                     If XEndrDato <> #1/1/2050# Then
-                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                                        AldMnd = HeleMaaneder(XFDato, XEndrDato)
                                     Else
-                                        AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                                        AldMnd = HeleMaaneder(XFDato, XRegDato)
                                     End If
                                 End If
                                 ' A negative month count gets 100 years (1200 months) added. For

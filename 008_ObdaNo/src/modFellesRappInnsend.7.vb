@@ -331,12 +331,12 @@ Partial Module modFellesRappInnsend
                                 ' date, else the form date, in whole months, so 31 Jan 1950 to
                                 ' 1 Feb 2020 gives 840 months, which becomes age 70 after the
                                 ' division below.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, DDiagDato) - If(DDiagDato.Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, DDiagDato)
                             Else
                                 If XEndrDato <> #1/1/2050# Then
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                                 Else
-                                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                                 End If
                             End If
                             ' A negative month count means the birth date came out after the
@@ -568,6 +568,12 @@ Partial Module modFellesRappInnsend
         Loop
         SjkHoyde = InnHoyde
         '
+    End Function
+
+    ''' <summary>Whole months from the birth date to the date: a month counts once its day is reached, so
+    ''' 15 Mar 1950 to 10 Mar 2020 gives 839.</summary>
+    Public Function HeleMaaneder(ByVal FraDato As Date, ByVal TilDato As Date) As Integer
+        HeleMaaneder = CInt(DateDiff(DateInterval.Month, FraDato, TilDato)) - If(TilDato.Day < FraDato.Day, 1, 0)
     End Function
 
     Public Function SjkDato(ByVal InnVarD As Object) As Date

@@ -179,9 +179,9 @@ Partial Module modFellesRappInnsend
                 ' Age in months is counted up to XEndrDato, or up to XRegDato when XEndrDato holds
                 ' 1/1/2050, which this code treats as no date.
                 If Not XEndrDato = #1/1/2050# Then
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XEndrDato)
                 Else
-                    AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                    AldMnd = HeleMaaneder(XFDato, XRegDato)
                 End If
                 ' A negative month count gets 1200 months added, so -300 becomes 900.
                 If AldMnd < 0 Then AldMnd = AldMnd + 1200

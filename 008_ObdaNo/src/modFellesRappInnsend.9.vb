@@ -378,13 +378,13 @@ Partial Module modFellesRappInnsend
                                 ' form-changed date, then the registration date, in whole months:
                                 ' born 15 March 1950 and diagnosed 10 February 2010 gives 718
                                 ' months, which is age 59.
-                                AldMnd = DateDiff(DateInterval.Month, XFDato, CDate(recPasDB.Fields("DiagDato").Value)) - If(CDate(recPasDB.Fields("DiagDato").Value).Day < XFDato.Day, 1, 0)
+                                AldMnd = HeleMaaneder(XFDato, CDate(recPasDB.Fields("DiagDato").Value))
                             End If
                         End If
                         ' A zero result is treated as not found, so a patient whose date falls in
                         ' the birth month falls through to the next date.
-                        If AldMnd = 0 Then If XEndrDato <> #1/1/2050# Then AldMnd = DateDiff(DateInterval.Month, XFDato, XEndrDato) - If(XEndrDato.Day < XFDato.Day, 1, 0)
-                        If AldMnd = 0 Then If XRegDato <> #1/1/2050# Then AldMnd = DateDiff(DateInterval.Month, XFDato, XRegDato) - If(XRegDato.Day < XFDato.Day, 1, 0)
+                        If AldMnd = 0 Then If XEndrDato <> #1/1/2050# Then AldMnd = HeleMaaneder(XFDato, XEndrDato)
+                        If AldMnd = 0 Then If XRegDato <> #1/1/2050# Then AldMnd = HeleMaaneder(XFDato, XRegDato)
 
                         ' A negative month count gets 1200 added. For example, -300 becomes 900,
                         ' which is age 75.
