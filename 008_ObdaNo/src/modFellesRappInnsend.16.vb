@@ -124,7 +124,6 @@ Partial Module modFellesRappInnsend
         ' triggers a lab and prescription fetch.
         XML_FNr = "&"
         XFnr1 = "&"
-        Dim blnLesFeil As Boolean = False
 
         Try
             With RSK
@@ -365,7 +364,6 @@ neste:
 
         Catch exMsg As Exception
             MsgBox("Feil ved henting av Lab_Info: " & exMsg.ToString)
-            blnLesFeil = True
             blnByggAvbrutt = True
         End Try
         RSK = Nothing
@@ -400,8 +398,9 @@ neste:
 
         ForskrLine = Nothing
 
-        ' An incomplete read must not leave files that look finished.
-        If blnLesFeil Then
+        ' An incomplete read must not leave files that look finished. The run starts this export
+        ' only when it has not been aborted, so the flag is set here by the read error alone.
+        If blnByggAvbrutt Then
             File.Delete(XMLFilNavn1)
             File.Delete(XMLFilNavn2)
             File.Delete(XMLFilNavn5)
