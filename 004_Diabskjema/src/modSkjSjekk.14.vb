@@ -545,12 +545,12 @@ Partial Module modSkjSjekk
 							recTmp.AddNew()
 							recTmp.Fields("labtype").Value = 101
 							' A date after "#" is parsed as Norwegian (day.month.year). A "#" with
-							' a blank date leaves LabDato empty. With no "#", SkjemaEndret is used
+							' a blank or invalid date leaves LabDato empty. With no "#", SkjemaEndret is used
 							' when it holds a date.
 							If ktrBtTid.Length > 1 Then
 								If ktrBtTid(1).Trim <> "" Then
 									Dim format As DateTimeFormatInfo = New CultureInfo("nb-NO", False).DateTimeFormat
-									recTmp.Fields("LabDato").Value = Date.Parse(ktrBtTid(1), format)
+									If Date.TryParse(ktrBtTid(1), format, DateTimeStyles.None, DatoBT) Then recTmp.Fields("LabDato").Value = DatoBT
 								End If
 							Else
 								If IsDate(.Fields("SkjemaEndret").Value) Then
@@ -584,7 +584,7 @@ Partial Module modSkjSjekk
 							If ktrVektTid.Length > 1 Then
 								If ktrVektTid(1).Trim <> "" Then
 									Dim format As DateTimeFormatInfo = New CultureInfo("nb-NO", False).DateTimeFormat
-									recTmp.Fields("LabDato").Value = Date.Parse(ktrVektTid(1), format)
+									If Date.TryParse(ktrVektTid(1), format, DateTimeStyles.None, DatoBT) Then recTmp.Fields("LabDato").Value = DatoBT
 								End If
 							Else
 								If IsDate(.Fields("SkjemaEndret").Value) Then

@@ -459,8 +459,9 @@ Partial Public Module modSkjSjekk
 
                             ' KtrBT is expected as "systolic/diastolic", with "#date" after it as
                             ' an option, for example "140/85#dd.mm.yyyy". A value with no "/"
-                            ' throws and ends the whole loop through the Catch below.
+                            ' is skipped.
                             BT = Split(.Fields("KtrBT").Value, "/")
+                            If BT.Length < 2 Then BT = New String() {BT(0), ""}
 
                             BTparts = BT(1).Split("#")
 
@@ -478,8 +479,8 @@ Partial Public Module modSkjSjekk
                                     If BTparts(1).Trim <> "" Then
 
                                         ' The date after "#" is parsed with nfno. If "#" is
-                                        ' followed only by blanks, LabDato stays empty.
-                                        recTmp.Fields("LabDato").Value = Date.Parse(BTparts(1), nfno)
+                                        ' followed by blanks or by no valid date, LabDato stays empty.
+                                        If Date.TryParse(BTparts(1), nfno, Globalization.DateTimeStyles.None, BTdato) Then recTmp.Fields("LabDato").Value = BTdato
 
                                     End If
 
@@ -527,7 +528,7 @@ Partial Public Module modSkjSjekk
                                         ' whatever the current culture is.
                                         tsv = New System.Globalization.CultureInfo("nb-NO", False).DateTimeFormat
 
-                                        recTmp.Fields("LabDato").Value = Date.Parse(BTparts(1), tsv)
+                                        If Date.TryParse(BTparts(1), tsv, Globalization.DateTimeStyles.None, BTdato) Then recTmp.Fields("LabDato").Value = BTdato
 
                                     End If
 

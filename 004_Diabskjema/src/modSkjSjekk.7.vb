@@ -121,6 +121,7 @@ Partial Module modSkjSjekk
             If oConnOleDb.State = ConnectionState.Closed Then oConnOleDb.Open()
             selectcmd = New OleDbCommand(SQLsetn, oConnOleDb)
             oOleDbDataReader = selectcmd.ExecuteReader()
+            oOleDbDataReader.Close()
         Catch ex As Exception
             HentInfodocLabBT_OLD(labNavnPrGruppe, recTmp)
             Exit Sub
@@ -148,8 +149,8 @@ Partial Module modSkjSjekk
 
             oOleDbDataReader = selectcmd.ExecuteReader()
         Catch ex As Exception
-            ' Automatic runs suppress the message box. The loop below still reads whatever reader
-            ' is current.
+            ' Automatic runs suppress the message box. The loop below then finds the probe's reader
+            ' closed and reads nothing.
             If Not AutoTrigget Then
                 MsgBox(ex.ToString, MsgBoxStyle.Critical, "VALNEVIK diabetesskjema")
             End If
@@ -158,7 +159,7 @@ Partial Module modSkjSjekk
         Dim ix As Int16
         Dim sTestNavn As String
 
-        Do While oOleDbDataReader.Read
+        Do While Not oOleDbDataReader.IsClosed AndAlso oOleDbDataReader.Read
             LabDatoens = dLabDat
             If Not IsDBNull(oOleDbDataReader("Date")) Then
                 If IsDate(oOleDbDataReader("Date")) Then LabDatoens = CDate(oOleDbDataReader("Date"))
@@ -372,6 +373,7 @@ Partial Module modSkjSjekk
         End Try
 
 
+        Dim KtrDato As Date
         With tdfFlytt
             Do While Not .EOF
                 If Not IsDBNull(.Fields("KtrBT").Value) Then
@@ -386,11 +388,11 @@ Partial Module modSkjSjekk
                             recTmp.AddNew()
                             recTmp.Fields("labtype").Value = 101
                             ' Without '#', the form's SkjemaEndret is used. With '#' followed by
-                            ' blanks, LabDato is left empty.
+                            ' blanks or by no valid date, LabDato is left empty.
                             If dato2.Length > 1 Then
                                 If dato2(1).Trim <> "" Then
                                     Dim myDTFI As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo("nb-NO", False).DateTimeFormat
-                                    recTmp.Fields("LabDato").Value = Date.Parse(dato2(1), myDTFI)
+                                    If Date.TryParse(dato2(1), myDTFI, Globalization.DateTimeStyles.None, KtrDato) Then recTmp.Fields("LabDato").Value = KtrDato
                                 End If
                             Else
                                 If IsDate(.Fields("SkjemaEndret").Value) Then recTmp.Fields("LabDato").Value = .Fields("SkjemaEndret")
@@ -414,7 +416,7 @@ Partial Module modSkjSjekk
                             If str.Length > 1 Then
                                 If str(1).Trim <> "" Then
                                     Dim myDTFI As System.Globalization.DateTimeFormatInfo = New System.Globalization.CultureInfo("nb-NO", False).DateTimeFormat
-                                    recTmp.Fields("LabDato").Value = Date.Parse(str(1), myDTFI)
+                                    If Date.TryParse(str(1), myDTFI, Globalization.DateTimeStyles.None, KtrDato) Then recTmp.Fields("LabDato").Value = KtrDato
                                 End If
                             Else
                                 If IsDate(.Fields("SkjemaEndret").Value) Then recTmp.Fields("LabDato").Value = .Fields("SkjemaEndret")

@@ -151,14 +151,15 @@ Public Class FormJobsTests
         Assert.Equal("aldri daglig", f.lblRoyk.Caption)
     End Sub
 
-    ''' <summary>The start reads last year's form whatever it holds: a blank HbA1c target stays blank, and a
-    ''' blood pressure without a slash is not read as a value.</summary>
+    ''' <summary>The start reads last year's form whatever it holds: a blank HbA1c target stays blank, a
+    ''' blood pressure without a slash is not read as a value, and a weight whose date is no date keeps no date.</summary>
     <Fact>
     Public Sub Start_ReadsAFormWithABlankTargetAndABloodPressureWithoutSlash()
-        RunScript(Mdb(Dir), "UPDATE tblPeldevioDiab SET MalHbA1c = '  ', KtrBT = '140'")
+        RunScript(Mdb(Dir), "UPDATE tblPeldevioDiab SET MalHbA1c = '  ', KtrBT = '140', KtrVekt = '91#ukjent'")
         Dim f = Open()
         Assert.Equal("53", f.txtM_HbA1c.Text.Trim())
         Assert.Equal({"101|150/90"}, Rows(Mdb(Dir), "SELECT LabType, LabResTxt FROM tmpLab_AH WHERE LabType = 101"))
+        Assert.Equal({"91|"}, Rows(Mdb(Dir), "SELECT LabResTxt, LabDato FROM tmpLab_AH WHERE LabType = 8 AND LabResTxt = '91'"))
     End Sub
 
     ''' <summary>A patient whose only form is one made for RoSa reporting (31.12.2014) gets a new form.</summary>
