@@ -41,7 +41,7 @@ Partial Public Module modSkjSjekk
         End If
 
         'Sjekk om ev. legesignatur:
-        Do While Right(FrameParam, 1) = " " Or Right(FrameParam, 1) = "]"
+        Do While Right(FrameParam, 1) = " "
             FrameParam = Microsoft.VisualBasic.Left(FrameParam, Len(FrameParam) - 1)
             If Len(FrameParam) < 10 Then Exit Do
         Loop
@@ -69,7 +69,7 @@ Partial Public Module modSkjSjekk
         Dim wNavn As String, wBirthD As String
 
         wSlTid = ""
-        iStart = InStr(Len(FrameParam) - 8, FrameParam, "-")
+        iStart = InStr(Math.Max(1, Len(FrameParam) - 8), FrameParam, "-")
         If (iStart > 0) And (iStart < Len(FrameParam)) Then
             wSlTid = Mid(FrameParam, iStart + 1).Trim
             FrameParam = Microsoft.VisualBasic.Left(FrameParam, iStart - 1)

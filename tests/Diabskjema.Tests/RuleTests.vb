@@ -144,4 +144,26 @@ Public Class RuleTests
         Assert.Equal("6,5", modSkjSjekk.Tekstnavn.Text)
     End Sub
 
+    ''' <summary>
+    ''' A start on WinMed reads the signature from the patient window's caption; "!" after it marks a staff
+    ''' member. No WinMed data is found here, so the patient lookup after it ends quietly (AutoTrigget).
+    ''' </summary>
+    <Theory>
+    <InlineData("PASIENT, PER 24/01/70- [AH!] FL:AH Adr: Gate 1", True)>
+    <InlineData("PER [AH] FL:AH", False)>
+    Public Sub WinMedCaption_GivesTheSignatureAndMarksAStaffMember(caption As String, staff As Boolean)
+        Dim w As New Form With {.Text = caption}
+        w.Show()
+        Application.DoEvents()
+        Try
+            modSkjSjekk.Medarbeider = False : modSkjSjekk.AutoTrigget = True : modSkjSjekk.JournalOmr = IO.Path.GetTempPath()
+            GetType(modSkjSjekk).GetMethod("HentWinMedPas", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+            Assert.Equal("AH", modSkjSjekk.LegeSign)
+            Assert.Equal(staff, modSkjSjekk.Medarbeider)
+        Finally
+            w.Close()
+            modSkjSjekk.Medarbeider = False : modSkjSjekk.AutoTrigget = False
+        End Try
+    End Sub
+
 End Class
