@@ -877,7 +877,7 @@ tallfunnet:
         'Slår av og slår på Tekstfelter. Inneholder ikke koden for form_keypress() event
 
         With Tekstnavn
-            If Sjekknavn = "ja" Then
+            If Sjekknavn.Caption = "ja" Then
 
                 .Text = ""
 
