@@ -168,7 +168,7 @@ NesteSk2:
                                 Loop
                             End If
                             Application.DoEvents()
-                            Sjekk.Close()
+                            If Not Sjekk Is Nothing Then Sjekk.Close()
                             Application.DoEvents()
                             Sjekk = Nothing
                             If con.State = ConnectionState.Open Then con.Close()

@@ -32,6 +32,7 @@ Partial Module modFellesRappInnsend
             Catch ex2 As Exception
                 MsgBox(ex2.ToString, MsgBoxStyle.Critical, "SXHentMedInfo")
                 Application.ExitThread()
+                Exit Sub
             End Try
         End Try
 
@@ -174,6 +175,7 @@ Partial Module modFellesRappInnsend
             MDR = MCmd.ExecuteReader
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
+            Exit Sub
         End Try
         Do While MDR.Read
             strNavn = " "
