@@ -273,7 +273,7 @@ Partial Module modFellesRappInnsend
         Dim bErLege As Boolean
         Dim sErLege As String
 
-        For i = 0 To rader - 1 Step 2
+        For i = 0 To rader - 1
             sUnique = ""
             If Not IsDBNull(objDsSource.Tables(0).Rows(i).Item("InternalCareProviderID")) Then
                 sUnique = objDsSource.Tables(0).Rows(i).Item("InternalCareProviderID")
