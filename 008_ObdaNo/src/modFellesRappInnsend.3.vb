@@ -388,7 +388,7 @@ Partial Module modFellesRappInnsend
         For Each row In table.Rows
             strBrSign2 = UCase(SjkTxt(row("USER_INITIALS")))
             SQLOK = 0
-            If strBrSign2 = BrSign Then
+            If strBrSign2 = IBrSign Then
                 SQLOK = SjkNum(row("USER_ID"))
             End If
             If SQLOK <> 0 Then
