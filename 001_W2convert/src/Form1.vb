@@ -654,6 +654,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        oleReader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
@@ -669,6 +670,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        odbcreader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
@@ -685,6 +687,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        oleReader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
@@ -701,6 +704,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        oleReader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
@@ -717,6 +721,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        oleReader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
@@ -739,6 +744,7 @@ Public Class Form1
                             Dim LoginShowText1 As Boolean = False : Dim LoginShowSetPassw As Boolean = False : Dim LoginCheck As Boolean = True
                             NewPatientID = W3GetNewPatientID(ProfdocDateOfBirth, OldPatientPersnr, connSQL)
                         End While
+                        oleReader.Close()
                     Catch ex As Exception
                         MsgBox(ex.ToString)
                     End Try
