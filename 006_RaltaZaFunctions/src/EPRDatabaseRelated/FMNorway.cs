@@ -808,9 +808,9 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
                 }
             }
 
-            catch (Exception ee)
+            catch (Exception)
             {
-                return returnTable;
+                throw;
             }
             return returnTable;
         }

@@ -555,7 +555,7 @@ namespace RaltaZa.Functions.EPRDatabaseRelated
 			}
 			catch (Exception)
 			{
-				return returnTable;
+				throw;
 			}
 
             return returnTable;
